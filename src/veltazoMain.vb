@@ -1748,7 +1748,7 @@ myErrorHandler:
             ' GetPrivateProfileString writes at most mIl (128) characters into this buffer.
             lpStr2(iz) = Space(128)
             mIl = Len(lpStr2(iz))
-            ixC = GetPrivateProfileString(lpSec, lpKeyNameIn(iz), lpDefa, _
+            ixC = veltazo_iniFiles.GetPrivateProfileString(lpSec, lpKeyNameIn(iz), lpDefa, _
                                            lpStr2(iz), mIl, lpFile)
             lpStr3(iz) = Trim(lpStr2(iz))
             ixC = InStr(lpStr3(iz), ";")

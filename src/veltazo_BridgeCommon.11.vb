@@ -1,40 +1,4 @@
 Partial Public Module veltazo_bridgeCommon
-    Public bLong As Boolean
-    Public bHasError As Boolean
-    Public Const iNotCorrect As Integer = 9999
-    Public tHpointD() As Double
-    Public tHsingleton() As Integer
-    Public tHvoid() As Integer
-    Public tHevenDist() As Integer
-    Public tH7orMore() As Integer
-    Public sInfoRowLandscape_1 As String
-    Public sInfoRowLandscape_2 As String
-    Public sInfoRowPortrait_1 As String
-    Public sInfoRowPortrait_2 As String
-    Public sInfoRowStatistics_3 As String
-    Public sInfoRowStatistics_4 As String
-    Public sInfoRowStatistics_5 As String
-    Public totDeals As Integer
-    Public Const dHvoid As Double = 0.05106552
-    Public Const dHsingleton As Double = 0.3079141
-    Public Const dHevenDist As Double = 0.6382631
-    Public Const dH7ormore As Double = 0.04032129
-    Public iCountOfResults() As Integer
-    Public iResultCount() As Integer
-    Public iStartingScore() As Integer
-    Public iMaxScoreAmount As Integer
-    Private n As Integer
-    Public iResults(,) As Integer
-    Public totHpointD() As Double
-    Public totHpoint() As Integer
-    Public totHsingleton() As Integer
-    Public totHvoid() As Integer
-    Public totHevenDist() As Integer
-    Public totH7orMore() As Integer
-    Public ArRe(,) As String
-    Public ArSc(,) As String
-    Public iSumSC() As Integer
-    Public iResultAmount() As Integer
 #If 1 Then
     Public Function makeInfoStrings(ByRef iFirst As Integer, ByRef iLast As Integer, ByVal bdbg As Boolean) As Boolean
         Dim i As Integer, j As Integer

@@ -4,44 +4,9 @@ Imports System.IO
 Partial Public Module veltazo_bridgeCommon
 
 #Region " data "
-    Public mHpoint(,) As Integer    ' high(0-3)over all suits 0=N 1=S 2=H 3=D
-    Public mHsingleton(,) As Integer
-    Public mHvoid(,) As Integer
-    Public mHevenDist(,) As Integer
-    Public mSuitLen(,,) As Integer
-    Public mSuitLenSorted(,,) As Integer
-    Public mH7orMore(,) As Integer
-
-    Public tHpointD() As Double
-    Public tHpoint() As Integer 'as sum
-    Public tHsingleton() As Integer 'as sum
-    Public tHvoid() As Integer 'as sum
-    Public tHevenDist() As Integer 'as sum
-    Public tH7orMore() As Integer 'as sum
-    Public tDeals As Integer 'last-first+1
-
-    Public Const sNotCalculated As String = "not calc."
-
-    Public iDealsToPrint As Integer
-    Public iDealsToPrintBeg As Integer
-    Public sFileEventDumpPath As String
-
-    ''' <summary>
-    ''' Size of every per-deal array here. Deal numbers are 1-based, slots 0-based.
-    ''' </summary>
-    Public Const mXDeX As Integer = 160
-    Public mCards(,,) As String
-    ''' <summary>
-    ''' Strain letters read with Mid at positions 1 to 5, matching the strain index of aTrickTab and
-    ''' sMakeableData.
-    ''' </summary>
-    Public Const myContract As String = "NSHDC"
-
     Private n As Integer 'number of deals in pbn file/board set
-    Public myVUstr() As String
-    Public sMakeableData(,,) As String
-    Public sOptimum() As String
-
+    ' flags of fParsePBN: its debug boxes are shown while j, k and l are False, its error box once while m is False
+    Private j, k, l, m As Boolean
 
 #End Region
 

@@ -784,7 +784,7 @@ Partial Public Module veltazo_bridgeCommon
 
             If bAddDate Then
                 ' The date is written as year-month-day with zero padding; March 5 gives "-03-05".
-                sExecStr5 = sTxtHeadArr(3) & " " & Year(Now) & "-" & Right("0" & CStr(Month(Now)), 2) & "-" & Right("0" & CStr(Day(Now)), 2)
+                sExecStr5 = sTxtHeadArr(3) & " " & Year(Now) & "-" & Right("0" & CStr(Month(Now)), 2) & "-" & Right("0" & CStr(Now.Day), 2)
                 nTy.mTxt = cvAsciiToPsNotation(sExecStr5)
             Else
                 nTy.mTxt = cvAsciiToPsNotation(sTxtHeadArr(3))

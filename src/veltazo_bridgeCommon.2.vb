@@ -7,7 +7,6 @@ Partial Public Module veltazo_bridgeCommon
     ' BerIndex  = A .....x for Berbasconi
     ' BerIndexRev  = x .....A for the other system
 
-    Private n As Integer
 
     ''' <summary>
     ''' Returns 1 for a deal with all 52 cards exactly once and a negative code otherwise. Through

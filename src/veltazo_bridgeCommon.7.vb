@@ -1,9 +1,4 @@
 Partial Public Module veltazo_bridgeCommon
-    ''' <summary>
-    ''' 4 * 40 = 160. It sizes the makeable tables for deals 0 to 159 and is also the first-trick
-    ''' value of redoubled notrump.
-    ''' </summary>
-    Public Const mXDeX = 4 * 40
 
     Public Function chDEALnumber(ByRef ctl As Integer) As Integer
         Dim jj, kk, ii, iMaxDeal, iMinDeal As Integer

@@ -332,7 +332,7 @@ errHandler:
         If lngRes = 0 Then
             ' The buffer is 262 null characters. The path is cut at the first null the API leaves
             ' behind.
-            strPath = New String(Chr$(0), 262)
+            strPath = New String(Chr(0), 262)
             If SHGetPathFromIDList(lngPidl, strPath) Then
                 GetShellFolderPath = Left(strPath, InStr(1, strPath, Chr(0)) - 1)
             Else : GetShellFolderPath = "error in GetShellFolderPath=not found"
