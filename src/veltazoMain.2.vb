@@ -122,4 +122,95 @@ Partial Module veltazoMain
     Public stdPrintData As PrintData
     Public usedPrintData As PrintData
 
+    ''' <summary>
+    ''' The key names of [PrintHeaderTags], [DealNumberTags] and [LayoutTags], from index 1: key n
+    ''' is read into sTxtHeadArr, sDealInfoArr or sPrintInfoArr(n - 1). With bNewTables the tables
+    ''' are sized anew first.
+    ''' </summary>
+    Public Function putStringsInArray(ByVal bNewTables As Boolean) As Boolean
+        If bNewTables Then
+            ReDim lpKeyHandRecordHeader(1 + UBound(sTxtHeadArr)), lpDataHandRecordHeader(1 + UBound(sTxtHeadArr))
+            ReDim lpDataHandRecordHeaderPG(1 + UBound(sTxtHeadArr))
+            ReDim lpKeyHandRecordDeals(1 + UBound(sDealInfoArr)), lpDataHandRecordDeals(1 + UBound(sDealInfoArr))
+            ReDim lpKeyLayoutRecords(1 + UBound(sPrintInfoArr)), lpDataLayoutRecords(1 + UBound(sPrintInfoArr))
+            ' myGetPrivateProfile's buffers, one for each key of the largest section, [LayoutTags]
+            ReDim veltazo_iniFiles.lpReturnedstring(1 + UBound(sPrintInfoArr))
+        End If
+        lpKeyHandRecordHeader(1) = "FirstRowLeft"
+        lpKeyHandRecordHeader(2) = "FirstRowRight"
+        lpKeyHandRecordHeader(3) = "SecondRowLeft"
+        lpKeyHandRecordHeader(4) = "SecondRowRight"
+        lpKeyHandRecordHeader(5) = "DataFolder"
+        lpKeyHandRecordHeader(6) = "FileName"
+        lpKeyHandRecordHeader(7) = "Reserved7"
+        lpKeyHandRecordHeader(8) = "Reserved8"
+        lpKeyHandRecordHeader(9) = "GhostscriptDLL"
+        lpKeyHandRecordHeader(10) = "AddEventDate"
+
+        lpKeyHandRecordDeals(1) = "DealsInFile"
+        lpKeyHandRecordDeals(2) = "FirstDealToRead"
+        lpKeyHandRecordDeals(3) = "LastDealToRead"
+        lpKeyHandRecordDeals(4) = "FirstDealToPrint"
+        lpKeyHandRecordDeals(5) = "LastDealToPrint"
+        lpKeyHandRecordDeals(6) = "DealsToPrint"
+        lpKeyHandRecordDeals(7) = "CopyToDesktop"
+        lpKeyHandRecordDeals(8) = "UseInternet"
+
+        lpKeyLayoutRecords(1) = "LandscapeMode"
+        lpKeyLayoutRecords(2) = "UserSettings"
+        lpKeyLayoutRecords(3) = "PrintHPpoints"
+        lpKeyLayoutRecords(4) = "PrintMakeable"
+        lpKeyLayoutRecords(5) = "PrintStatistics"
+        lpKeyLayoutRecords(6) = "SuitSymbol"
+        lpKeyLayoutRecords(7) = "CurtainDoubleSided"
+        lpKeyLayoutRecords(8) = "MaxPerPage"
+        lpKeyLayoutRecords(9) = "BoldCardHead"
+        lpKeyLayoutRecords(10) = "FolderToDesktop"
+        lpKeyLayoutRecords(11) = "PrintLogo"
+        putStringsInArray = True
+    End Function
+
+    ''' <summary>
+    ''' Spreads each normalized deal of mPBNdeal ("N:" and the hands N E S W, each
+    ''' "spades.hearts.diamonds.clubs") over mCards(suit, hand, deal), suit 0 = spades, and sums
+    ''' each hand's high-card points into mHpoint(hand, deal). The range follows normalizeAll.
+    ''' </summary>
+    Public Function dealToMcard(ByRef Count As Int32, Optional ByVal bSubSet As Boolean = False) As Boolean
+        Dim ix As Int32
+        Dim iLo As Int32
+        Dim iHi As Int32
+        Dim iHand As Int32
+        Dim iSuit As Int32
+        Dim iCard As Int32
+        Dim aHands() As String
+        Dim aSuits() As String
+        '
+        On Error GoTo eDM_Error
+        If bSubSet Then
+            iLo = CInt(sDealInfoArr(1)) - 1
+            iHi = CInt(sDealInfoArr(2)) - 1
+        Else
+            iLo = 0
+            iHi = Count - 1
+        End If
+        For ix = iLo To iHi
+            aHands = Mid(mPBNdeal(ix), 3).Trim.Split(" "c)
+            For iHand = 0 To 3
+                aSuits = aHands(iHand).Split("."c)
+                mHpoint(iHand, ix) = 0
+                For iSuit = 0 To 3
+                    mCards(iSuit, iHand, ix) = aSuits(iSuit)
+                    ' A 4, K 3, Q 2, J 1: InStr gives 1 to 4 for them and 0, so 5 Mod 5, for any other card
+                    For iCard = 1 To Len(aSuits(iSuit))
+                        mHpoint(iHand, ix) += (5 - InStr("AKQJ", Mid(aSuits(iSuit), iCard, 1))) Mod 5
+                    Next iCard
+                Next iSuit
+            Next iHand
+        Next ix
+        Return True
+eDM_Error:
+        Debug.WriteLine("error in dealToMcard, deal index: " & ix.ToString)
+        Return False
+    End Function
+
 End Module

@@ -764,8 +764,8 @@ Partial Public Module veltazo_bridgeCommon
             ' line.
             nTy.mXX = xRI(1)
             If bAddEvent Then
-                ' The event name comes from Params(1), with its first letter raised to upper case.
-                sExecStr5 = sTxtHeadArr(1) & " " & UCase(Left(Params(1), 1)) & Mid(Params(1), 2) 'added name of event
+                ' The event name comes from Params(5), with its first letter raised to upper case.
+                sExecStr5 = sTxtHeadArr(1) & " " & UCase(Left(Params(5), 1)) & Mid(Params(5), 2) 'added name of event
                 nTy.mTxt = cvAsciiToPsNotation(sExecStr5)
             Else
                 nTy.mTxt = cvAsciiToPsNotation(sTxtHeadArr(1))
