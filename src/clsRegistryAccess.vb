@@ -286,7 +286,7 @@ Class clsRegistryAccess
 
             ' BufLen is in/out, since the API sets it to the name length. That is why it and Buf
             ' are reset after each name.
-            While RegEnumKeyEx(mainKey, EnumKeys, Buf, BufLen, 0, vbNullString, 0, 0) <> ERROR_NO_MORE_ITEMS
+            While RegEnumKeyEx(mainKey, EnumKeys, Buf, BufLen, 0, "", 0, 0) <> ERROR_NO_MORE_ITEMS
                 ReDim Preserve Key(0 To EnumKeys)
                 Key(EnumKeys) = Left(Buf, BufLen)
                 EnumKeys = EnumKeys + 1
@@ -312,7 +312,7 @@ Class clsRegistryAccess
             HaveSubkey = False
 
             ' Only index 0 is tried. Any result other than ERROR_NO_MORE_ITEMS counts as a subkey.
-            While RegEnumKeyEx(mainKey, index, Buf, BufLen, 0, vbNullString, 0, 0) <> ERROR_NO_MORE_ITEMS
+            While RegEnumKeyEx(mainKey, index, Buf, BufLen, 0, "", 0, 0) <> ERROR_NO_MORE_ITEMS
                 HaveSubkey = True
                 Exit While
             End While

@@ -1,0 +1,109 @@
+Imports System.Diagnostics
+Imports System.Text.RegularExpressions
+
+' The program keeps its state in modules, so the tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Lays the repo's example event out under the one-letter top folder /t (the drive T:\ to the
+''' program) and runs the program on it, the way the README starts it.
+''' </summary>
+Public Module TestEvent
+    Public Const EventsRoot As String = "/t/BOS/Events"
+
+    Public ReadOnly Property ProgramFolder As String
+        Get
+            Return AppDomain.CurrentDomain.BaseDirectory
+        End Get
+    End Property
+
+    Public Function RepoRoot() As String
+        Dim d As New DirectoryInfo(ProgramFolder)
+        Do Until Directory.Exists(Path.Combine(d.FullName, "example"))
+            d = d.Parent
+        Loop
+        Return d.FullName
+    End Function
+
+    ''' <summary>
+    ''' A copy of the example event named sName, its ini keys changed by "Key=Value" entries, and
+    ''' the hidden options file with the given options set to Yes. Returns the ini's path.
+    ''' </summary>
+    Public Function MakeEvent(sName As String, Optional iniChanges() As String = Nothing, Optional hiddenYes() As String = Nothing) As String
+        Dim sSource As String = Path.Combine(RepoRoot(), "example/c/BOS/Events")
+        Dim sEvent As String = EventsRoot & "/" & sName
+        If Directory.Exists(sEvent) Then Directory.Delete(sEvent, True)
+        Directory.CreateDirectory(sEvent & "/data")
+        For Each f In Directory.GetFiles(sSource & "/demo/data")
+            File.Copy(f, sEvent & "/data/" & Path.GetFileName(f))
+        Next
+        Dim sIni As String = File.ReadAllText(sSource & "/demo/PrintPBNdata.ini")
+        sIni = SetKey(sIni, "DataFolder", "\t\BOS\Events\" & sName & "\data")
+        If iniChanges IsNot Nothing Then
+            For Each kv In iniChanges
+                sIni = SetKey(sIni, kv.Split("="c)(0), kv.Substring(kv.IndexOf("="c) + 1))
+            Next
+        End If
+        File.WriteAllText(sEvent & "/PrintPBNdata.ini", sIni)
+        Dim sHidden As String = File.ReadAllText(sSource & "/HiddenForStandardUser.ini")
+        If hiddenYes IsNot Nothing Then
+            For Each k In hiddenYes
+                sHidden = SetKey(sHidden, k, "Yes")
+            Next
+        End If
+        File.WriteAllText(EventsRoot & "/HiddenForStandardUser.ini", sHidden)
+        Return sEvent & "/PrintPBNdata.ini"
+    End Function
+
+    Private Function SetKey(sIni As String, sKey As String, sValue As String) As String
+        Return Regex.Replace(sIni, "(?m)^" & sKey & "=.*?(\r?)$", sKey & "=" & sValue.Replace("\", "\\") & "$1")
+    End Function
+
+    ''' <summary>Starts the program with mono; the caller waits or answers its boxes.</summary>
+    Public Function StartProgram(sArgs As String, Optional sFolder As String = Nothing) As Process
+        Dim psi As New ProcessStartInfo("mono", "HandprintPBN.exe " & sArgs)
+        psi.WorkingDirectory = If(sFolder, ProgramFolder)
+        psi.UseShellExecute = False
+        psi.EnvironmentVariables("MONO_IOMAP") = "all"
+        Return Process.Start(psi)
+    End Function
+
+    ''' <summary>Runs the program to its end; True when it ended within the time.</summary>
+    Public Function RunProgram(sArgs As String, Optional iSeconds As Integer = 120) As Boolean
+        Using p As Process = StartProgram(sArgs)
+            If p.WaitForExit(iSeconds * 1000) Then Return True
+            p.Kill()
+            Return False
+        End Using
+    End Function
+
+    ''' <summary>
+    ''' Waits for a window titled sTitle (a message box) and answers it with sKey; False when none
+    ''' showed within the time.
+    ''' </summary>
+    Public Function AnswerBox(sTitle As String, Optional sKey As String = "Return", Optional iSeconds As Integer = 60) As Boolean
+        Dim dEnd As DateTime = Now.AddSeconds(iSeconds)
+        Do While Now < dEnd
+            Dim sId As String = Xdotool("search --name """ & sTitle & """").Trim
+            If sId <> "" Then
+                Threading.Thread.Sleep(500)
+                Xdotool("windowactivate --sync " & sId.Split(CChar(vbLf))(0) & " key " & sKey)
+                Return True
+            End If
+            Threading.Thread.Sleep(300)
+        Loop
+        Return False
+    End Function
+
+    Private Function Xdotool(sArgs As String) As String
+        Dim psi As New ProcessStartInfo("xdotool", sArgs)
+        psi.UseShellExecute = False
+        psi.RedirectStandardOutput = True
+        psi.RedirectStandardError = True
+        Using p As Process = Process.Start(psi)
+            Dim s As String = p.StandardOutput.ReadToEnd()
+            p.WaitForExit()
+            Return s
+        End Using
+    End Function
+End Module
