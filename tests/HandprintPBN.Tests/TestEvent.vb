@@ -34,6 +34,7 @@ Public Module TestEvent
         Dim sEvent As String = EventsRoot & "/" & sName
         If Directory.Exists(sEvent) Then Directory.Delete(sEvent, True)
         Directory.CreateDirectory(sEvent & "/data")
+        Directory.CreateDirectory(sEvent & "/DUMP")
         For Each f In Directory.GetFiles(sSource & "/demo/data")
             File.Copy(f, sEvent & "/data/" & Path.GetFileName(f))
         Next
@@ -78,16 +79,17 @@ Public Module TestEvent
     End Function
 
     ''' <summary>
-    ''' Waits for a window titled sTitle (a message box) and answers it with sKey; False when none
+    ''' Waits for a message box titled sTitle and clicks its button sButton; False when none
     ''' showed within the time.
     ''' </summary>
-    Public Function AnswerBox(sTitle As String, Optional sKey As String = "Return", Optional iSeconds As Integer = 60) As Boolean
+    Public Function AnswerBox(sTitle As String, Optional sButton As String = "OK", Optional iSeconds As Integer = 60) As Boolean
         Dim dEnd As DateTime = Now.AddSeconds(iSeconds)
         Do While Now < dEnd
-            Dim sId As String = Xdotool("search --name """ & sTitle & """").Trim
-            If sId <> "" Then
+            If Xdotool("search --name ""^" & sTitle & "$""").Trim <> "" Then
                 Threading.Thread.Sleep(500)
-                Xdotool("windowactivate --sync " & sId.Split(CChar(vbLf))(0) & " key " & sKey)
+                Dim sId As String = Xdotool("search --name ""^" & sButton & "$""").Trim.Split(CChar(vbLf))(0)
+                Xdotool("mousemove --window " & sId & " 5 5 click 1")
+                Threading.Thread.Sleep(500)
                 Return True
             End If
             Threading.Thread.Sleep(300)
