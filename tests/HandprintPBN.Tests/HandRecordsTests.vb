@@ -16,6 +16,9 @@ Public Class HandRecordsTests
             Assert.Contains(s, sPs)
         Next
         Assert.Contains("Voids", sPs)
+        ' the hidden options are off
+        Assert.False(File.Exists(sData & "demo_curtain.pdf"))
+        Assert.False(File.Exists(sData & "demo_facit.pdf"))
         Assert.StartsWith("%PDF", File.ReadAllText(sData & "demo_deal.pdf").Substring(0, 4))
     End Sub
 End Class

@@ -60,12 +60,8 @@ Public Class LogoTests
     <Fact>
     Public Sub LogoIsConvertedFittedAboveTheDealsAndRead()
         UseEvent(True, "Yes")
-        ' fMakePSfromJPG starts My.Application.Info.DirectoryPath & "\HandPrintJPG.exe": the folder
-        ' of the program's assembly, which the test runner may have shadow-copied away from the
-        ' converter, joined with a backslash that only MONO_IOMAP=all makes a separator.
+        ' fMakePSfromJPG joins the program's folder and HandPrintJPG.exe with a backslash
         Assert.True(Environment.GetEnvironmentVariable("MONO_IOMAP") = "all", "run the tests with MONO_IOMAP=all")
-        Dim sConverter As String = Path.Combine(Path.GetDirectoryName(GetType(veltazo_Postscript).Assembly.Location), "HandPrintJPG.exe")
-        If Not File.Exists(sConverter) Then File.Copy(Path.Combine(ProgramFolder, "HandPrintJPG.exe"), sConverter)
         ' The layout of 6 deals per portrait page as fGenerateDealsPrintout sets it: 2 x 3 cells
         ' of 9 x 9 cm, the grid's top line 28 cm above the page's bottom edge.
         bPortrait = True

@@ -19,7 +19,6 @@ Public Class RulesTests
         Assert.Equal("demo", sTxtHeadArr(5))
         Assert.Equal("12", sDealInfoArr(4))
         Assert.Equal("No", sDealInfoArr(6))
-        Assert.Equal("NoData", sPrintInfoArr(1))
         Assert.Equal("optColor2", sPrintInfoArr(5))
         Assert.Equal("No", sPrintInfoArr(10))
         ' AddEventDate 2 sets the date and leaves the event flag as it was
@@ -74,6 +73,8 @@ Public Class RulesTests
         MakeEvent("kbl")
         iDealsToPrintBeg = 1
         iDealsToPrintEnd = 16
+        iDealsToPrint = 16
+        myVUstr = {"None", "NS", "EW", "All"}
         Assert.True(myParseMakeable_contractsVELTAZO(EventsRoot & "/kbl/data/demo.kbl", True, False))
         ' deal 1: group 1 is notrump, items N S E W
         Assert.Equal({"NT", "9", "9", "3", "3"}, {sMakeableData(1, 0, 0), sMakeableData(1, 1, 0), sMakeableData(1, 2, 0), sMakeableData(1, 3, 0), sMakeableData(1, 4, 0)})

@@ -1,4 +1,3 @@
-Imports System.Diagnostics
 Imports System.Text.RegularExpressions
 
 ' The program keeps its state in modules, so the tests run one at a time.
@@ -57,7 +56,7 @@ Public Module TestEvent
     End Function
 
     Private Function SetKey(sIni As String, sKey As String, sValue As String) As String
-        Return Regex.Replace(sIni, "(?m)^" & sKey & "=.*?(\r?)$", sKey & "=" & sValue.Replace("\", "\\") & "$1")
+        Return Regex.Replace(sIni, "(?m)^" & sKey & "=.*?(\r?)$", sKey & "=" & sValue.Replace("$", "$$") & "$1")
     End Function
 
     ''' <summary>Starts the program with mono; the caller waits or answers its boxes.</summary>
