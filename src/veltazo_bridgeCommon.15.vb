@@ -380,7 +380,7 @@ L0:
             ' The cleaned line replaces the stored one, so later readers of mPBNscrT see it
             ' without brackets or trailing breaks.
             mPBNscrT(iIndex) = sLine
-            ArHaI(i) = iDealFacit
+            ArHaI(iIndex) = iDealFacit
             myPBNscoreHeader = mPBNscrH(iIndex)
             If bDebug Then System.Diagnostics.Debug.Print(
                 "before parse scores, deal: " & (1 + iIndex).ToString & vbCrLf & sLine)
