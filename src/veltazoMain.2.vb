@@ -129,10 +129,10 @@ Partial Module veltazoMain
     ''' </summary>
     Public Function putStringsInArray(ByVal bNewTables As Boolean) As Boolean
         If bNewTables Then
-            ReDim lpKeyHandRecordHeader(1 + UBound(sTxtHeadArr)), lpDataHandRecordHeader(1 + UBound(sTxtHeadArr))
-            ReDim lpDataHandRecordHeaderPG(1 + UBound(sTxtHeadArr))
+            ' The header and layout readers size their own value tables; the deals reader does not.
+            ReDim lpKeyHandRecordHeader(1 + UBound(sTxtHeadArr))
             ReDim lpKeyHandRecordDeals(1 + UBound(sDealInfoArr)), lpDataHandRecordDeals(1 + UBound(sDealInfoArr))
-            ReDim lpKeyLayoutRecords(1 + UBound(sPrintInfoArr)), lpDataLayoutRecords(1 + UBound(sPrintInfoArr))
+            ReDim lpKeyLayoutRecords(1 + UBound(sPrintInfoArr))
             ' myGetPrivateProfile's buffers, one for each key of the largest section, [LayoutTags]
             ReDim veltazo_iniFiles.lpReturnedstring(1 + UBound(sPrintInfoArr))
         End If
