@@ -131,7 +131,7 @@ Public Module veltazoOptimizePages
         iMaxPerA4(82) = 28 : iUsedPerA4(82) = 28
         iMaxPerA4(83) = 28 : iUsedPerA4(83) = 28
         iMaxPerA4(84) = 28 : iUsedPerA4(84) = 28
-        iMaxPerA4(85) = 32 : iUsedPerA4(85) = 28
+        iMaxPerA4(85) = 32 : iUsedPerA4(85) = 29
         iMaxPerA4(86) = 32 : iUsedPerA4(86) = 29
         iMaxPerA4(87) = 32 : iUsedPerA4(87) = 29
         iMaxPerA4(88) = 32 : iUsedPerA4(88) = 30
@@ -147,11 +147,11 @@ Public Module veltazoOptimizePages
         iMaxPerA4(98) = 35 : iUsedPerA4(98) = 33
         iMaxPerA4(99) = 35 : iUsedPerA4(99) = 33
         iMaxPerA4(100) = 35 : iUsedPerA4(100) = 34
-        iMaxPerA4(101) = 35 : iUsedPerA4(102) = 34
-        iMaxPerA4(102) = 35 : iUsedPerA4(103) = 34
-        iMaxPerA4(103) = 35 : iUsedPerA4(102) = 35
-        iMaxPerA4(104) = 35 : iUsedPerA4(103) = 35
-        iMaxPerA4(105) = 35 : iUsedPerA4(102) = 35
+        iMaxPerA4(101) = 35 : iUsedPerA4(101) = 34
+        iMaxPerA4(102) = 35 : iUsedPerA4(102) = 34
+        iMaxPerA4(103) = 35 : iUsedPerA4(103) = 35
+        iMaxPerA4(104) = 35 : iUsedPerA4(104) = 35
+        iMaxPerA4(105) = 35 : iUsedPerA4(105) = 35
         ' 106 deals take 4 pages; 27 used slots per page hold 108 on 28-slot layouts.
         iMaxPerA4(106) = 28 : iUsedPerA4(106) = 27
         iMaxPerA4(107) = 28 : iUsedPerA4(107) = 27
@@ -252,8 +252,7 @@ Public Module veltazoOptimizePages
         iDealAmountToPageSizeIndex(38) = 10
         iDealAmountToPageSizeIndex(39) = 10
         iDealAmountToPageSizeIndex(40) = 10
-        ' Each ranged loop gives a block of counts one index. Where ranges meet, a later loop
-        ' overwrites an earlier one, so the order of these loops matters.
+        ' Each ranged loop gives a block of counts one index, that of the block's iMaxPerA4.
         For ii = 41 To 48
             iDealAmountToPageSizeIndex(ii) = 11
         Next ii
@@ -274,7 +273,7 @@ Public Module veltazoOptimizePages
         For ii = 85 To 96
             iDealAmountToPageSizeIndex(ii) = 13
         Next ii
-        For ii = 87 To 105
+        For ii = 97 To 105
             iDealAmountToPageSizeIndex(ii) = 14
         Next ii
         For ii = 106 To 112
@@ -408,7 +407,7 @@ Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(82) = 28 : iUsedPerA4(82) = 28
     iMaxPerA4(83) = 28 : iUsedPerA4(83) = 28
     iMaxPerA4(84) = 28 : iUsedPerA4(84) = 28
-    iMaxPerA4(85) = 32 : iUsedPerA4(85) = 28
+    iMaxPerA4(85) = 32 : iUsedPerA4(85) = 29
     iMaxPerA4(86) = 32 : iUsedPerA4(86) = 29
     iMaxPerA4(87) = 32 : iUsedPerA4(87) = 29
     iMaxPerA4(88) = 32 : iUsedPerA4(88) = 30
@@ -420,14 +419,14 @@ Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(94) = 32 : iUsedPerA4(94) = 32
     iMaxPerA4(95) = 32 : iUsedPerA4(95) = 32
     iMaxPerA4(96) = 32 : iUsedPerA4(96) = 32
-    iMaxPerA4(97) = 28 : iUsedPerA4(97) = 24
-    iMaxPerA4(98) = 28 : iUsedPerA4(98) = 24
-    iMaxPerA4(99) = 28 : iUsedPerA4(99) = 24
+    iMaxPerA4(97) = 28 : iUsedPerA4(97) = 25
+    iMaxPerA4(98) = 28 : iUsedPerA4(98) = 25
+    iMaxPerA4(99) = 28 : iUsedPerA4(99) = 25
     iMaxPerA4(100) = 28 : iUsedPerA4(100) = 28
     iMaxPerA4(101) = 28 : iUsedPerA4(101) = 26
     iMaxPerA4(102) = 28 : iUsedPerA4(102) = 26
     iMaxPerA4(103) = 28 : iUsedPerA4(103) = 26
-    iMaxPerA4(104) = 28 : iUsedPerA4(104) = 32
+    iMaxPerA4(104) = 28 : iUsedPerA4(104) = 26
     iMaxPerA4(105) = 28 : iUsedPerA4(105) = 27
     iMaxPerA4(106) = 28 : iUsedPerA4(106) = 27
     iMaxPerA4(107) = 28 : iUsedPerA4(107) = 27
@@ -437,7 +436,7 @@ Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(111) = 28 : iUsedPerA4(111) = 28
     iMaxPerA4(112) = 28 : iUsedPerA4(112) = 28
     iMaxPerA4(113) = 32 : iUsedPerA4(113) = 29
-    iMaxPerA4(114) = 32 : iUsedPerA4(111) = 29
+    iMaxPerA4(114) = 32 : iUsedPerA4(114) = 29
     iMaxPerA4(115) = 32 : iUsedPerA4(115) = 29
     iMaxPerA4(116) = 32 : iUsedPerA4(116) = 32
     iMaxPerA4(117) = 32 : iUsedPerA4(117) = 30
@@ -458,17 +457,17 @@ Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(131) = 28 : iUsedPerA4(131) = 27
     iMaxPerA4(132) = 28 : iUsedPerA4(132) = 27
     iMaxPerA4(133) = 28 : iUsedPerA4(133) = 27
-    iMaxPerA4(134) = 28 : iUsedPerA4(134) = 32
+    iMaxPerA4(134) = 28 : iUsedPerA4(134) = 27
     iMaxPerA4(135) = 28 : iUsedPerA4(135) = 27
     iMaxPerA4(136) = 28 : iUsedPerA4(136) = 28
     iMaxPerA4(137) = 28 : iUsedPerA4(137) = 28
     iMaxPerA4(138) = 28 : iUsedPerA4(138) = 28
     iMaxPerA4(139) = 28 : iUsedPerA4(139) = 28
-    iMaxPerA4(140) = 28 : iUsedPerA4(130) = 28
-    iMaxPerA4(141) = 32 : iUsedPerA4(131) = 29
-    iMaxPerA4(142) = 32 : iUsedPerA4(132) = 29
+    iMaxPerA4(140) = 28 : iUsedPerA4(140) = 28
+    iMaxPerA4(141) = 32 : iUsedPerA4(141) = 29
+    iMaxPerA4(142) = 32 : iUsedPerA4(142) = 29
     iMaxPerA4(143) = 32 : iUsedPerA4(143) = 29
-    iMaxPerA4(144) = 32 : iUsedPerA4(141) = 32
+    iMaxPerA4(144) = 32 : iUsedPerA4(144) = 32
     iMaxPerA4(145) = 32 : iUsedPerA4(145) = 29
     iMaxPerA4(146) = 32 : iUsedPerA4(146) = 30
     iMaxPerA4(147) = 32 : iUsedPerA4(147) = 30
@@ -526,7 +525,7 @@ Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) A
     For ii = 49 To 56 : iDealAmountToPageSizeIndex(ii) = 12 : Next ii
     For ii = 57 To 64 : iDealAmountToPageSizeIndex(ii) = 13 : Next ii
     
-    For ii = 64 To 72 : iDealAmountToPageSizeIndex(ii) = 11 : Next ii
+    For ii = 65 To 72 : iDealAmountToPageSizeIndex(ii) = 11 : Next ii
     For ii = 73 To 84 : iDealAmountToPageSizeIndex(ii) = 12 : Next ii
     For ii = 85 To 96 : iDealAmountToPageSizeIndex(ii) = 13 : Next ii
     For ii = 97 To 112 : iDealAmountToPageSizeIndex(ii) = 12 : Next ii
@@ -678,7 +677,7 @@ Public Function fSetPageDivision28(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(111) = 28 : iUsedPerA4(111) = 28
     iMaxPerA4(112) = 28 : iUsedPerA4(112) = 28
     iMaxPerA4(113) = 24 : iUsedPerA4(113) = 23
-    iMaxPerA4(114) = 24 : iUsedPerA4(111) = 23
+    iMaxPerA4(114) = 24 : iUsedPerA4(114) = 23
     iMaxPerA4(115) = 24 : iUsedPerA4(115) = 23
     iMaxPerA4(116) = 24 : iUsedPerA4(116) = 24
     iMaxPerA4(117) = 24 : iUsedPerA4(117) = 24
@@ -704,11 +703,11 @@ Public Function fSetPageDivision28(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(137) = 28 : iUsedPerA4(137) = 28
     iMaxPerA4(138) = 28 : iUsedPerA4(138) = 28
     iMaxPerA4(139) = 28 : iUsedPerA4(139) = 28
-    iMaxPerA4(140) = 28 : iUsedPerA4(130) = 28
-    iMaxPerA4(141) = 24 : iUsedPerA4(131) = 24
-    iMaxPerA4(142) = 24 : iUsedPerA4(132) = 24
+    iMaxPerA4(140) = 28 : iUsedPerA4(140) = 28
+    iMaxPerA4(141) = 24 : iUsedPerA4(141) = 24
+    iMaxPerA4(142) = 24 : iUsedPerA4(142) = 24
     iMaxPerA4(143) = 24 : iUsedPerA4(143) = 24
-    iMaxPerA4(144) = 24 : iUsedPerA4(141) = 24
+    iMaxPerA4(144) = 24 : iUsedPerA4(144) = 24
     iMaxPerA4(145) = 28 : iUsedPerA4(145) = 25
     iMaxPerA4(146) = 28 : iUsedPerA4(146) = 25
     iMaxPerA4(147) = 28 : iUsedPerA4(147) = 25
@@ -776,6 +775,7 @@ Public Function fSetPageDivision28(ByRef iPP As Integer, ByRef jPI As Integer) A
     
     For ii = 85 To 96 : iDealAmountToPageSizeIndex(ii) = 11 : Next ii
     For ii = 113 To 120 : iDealAmountToPageSizeIndex(ii) = 11 : Next ii
+    For ii = 141 To 144 : iDealAmountToPageSizeIndex(ii) = 11 : Next ii
     
     End If
     
@@ -963,17 +963,17 @@ Public Function fSetPageDivision24(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(147) = 24 : iUsedPerA4(147) = 21
     iMaxPerA4(148) = 24 : iUsedPerA4(148) = 22
     iMaxPerA4(149) = 24 : iUsedPerA4(149) = 22
-    iMaxPerA4(150) = 24 : iUsedPerA4(140) = 22
-    iMaxPerA4(151) = 24 : iUsedPerA4(141) = 22
-    iMaxPerA4(152) = 24 : iUsedPerA4(142) = 22
-    iMaxPerA4(153) = 24 : iUsedPerA4(143) = 22
-    iMaxPerA4(154) = 24 : iUsedPerA4(144) = 22
-    iMaxPerA4(155) = 24 : iUsedPerA4(145) = 23
-    iMaxPerA4(156) = 24 : iUsedPerA4(146) = 23
-    iMaxPerA4(157) = 24 : iUsedPerA4(147) = 23
-    iMaxPerA4(158) = 24 : iUsedPerA4(148) = 23
-    iMaxPerA4(159) = 24 : iUsedPerA4(149) = 23
-    iMaxPerA4(160) = 24 : iUsedPerA4(140) = 23
+    iMaxPerA4(150) = 24 : iUsedPerA4(150) = 22
+    iMaxPerA4(151) = 24 : iUsedPerA4(151) = 22
+    iMaxPerA4(152) = 24 : iUsedPerA4(152) = 22
+    iMaxPerA4(153) = 24 : iUsedPerA4(153) = 22
+    iMaxPerA4(154) = 24 : iUsedPerA4(154) = 22
+    iMaxPerA4(155) = 24 : iUsedPerA4(155) = 23
+    iMaxPerA4(156) = 24 : iUsedPerA4(156) = 23
+    iMaxPerA4(157) = 24 : iUsedPerA4(157) = 23
+    iMaxPerA4(158) = 24 : iUsedPerA4(158) = 23
+    iMaxPerA4(159) = 24 : iUsedPerA4(159) = 23
+    iMaxPerA4(160) = 24 : iUsedPerA4(160) = 23
     
     iDealAmountToPageSizeIndex(1) = 0
     iDealAmountToPageSizeIndex(2) = 1
@@ -1164,8 +1164,8 @@ Public Function fSetPageDivision16(ByRef iPP As Integer, ByRef jPI As Integer) A
     iMaxPerA4(108) = 16 : iUsedPerA4(108) = 16
     iMaxPerA4(109) = 16 : iUsedPerA4(109) = 16
     iMaxPerA4(110) = 16 : iUsedPerA4(110) = 16
-    iMaxPerA4(111) = 16 : iUsedPerA4(112) = 16
-    iMaxPerA4(112) = 16 : iUsedPerA4(113) = 16
+    iMaxPerA4(111) = 16 : iUsedPerA4(111) = 16
+    iMaxPerA4(112) = 16 : iUsedPerA4(112) = 16
     iMaxPerA4(113) = 15 : iUsedPerA4(113) = 15
     iMaxPerA4(114) = 15 : iUsedPerA4(114) = 15
     iMaxPerA4(115) = 15 : iUsedPerA4(115) = 15
@@ -1254,7 +1254,7 @@ Public Function fSetPageDivision16(ByRef iPP As Integer, ByRef jPI As Integer) A
     For ii = 97 To 105 : iDealAmountToPageSizeIndex(ii) = 7 : Next ii
     For ii = 113 To 120 : iDealAmountToPageSizeIndex(ii) = 7 : Next ii
     For ii = 129 To 135 : iDealAmountToPageSizeIndex(ii) = 7 : Next ii
-    For ii = 145 To 160 : iDealAmountToPageSizeIndex(ii) = 7 : Next ii
+    For ii = 145 To 150 : iDealAmountToPageSizeIndex(ii) = 7 : Next ii
     
     ' These single counts use 16 slots although they fall inside a 15-slot range set above. They
     ' must come last or a range loop would overwrite them.
