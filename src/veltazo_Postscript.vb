@@ -1499,8 +1499,8 @@ L0:
         End Select
     End Function
     ''' <summary>
-    ''' Writes the file header, page setup, optional printer job lines and the font re-encoding
-    ''' code. Call it once before any drawing.
+    ''' Writes the optional printer job lines, the file header, page setup and the font
+    ''' re-encoding code. Call it once before any drawing.
     ''' </summary>
     Function myHeader(ByRef iHdl As Integer, ByVal bdbg As Boolean, Optional ByRef txt_csvX As String = "") As Integer
         Dim wFT As String
@@ -1545,7 +1545,15 @@ L0:
             aTXT(3) = " No data given by starting program"
             aTXT(4) = " No data given by starting program"
         End If
-        wFT = "%!PS-Adobe-3.0" & vbCrLf
+        wFT = ""
+        ' The printer job starts before the PostScript, so the job holds the whole document.
+        If myDirPri = True Then
+            wFT = wFT & Chr(27) & "%-12345X@PJL JOB" & vbCrLf
+            wFT = wFT & "@PJL SET RESOLUTION = 1200" & vbCrLf
+            wFT = wFT & "@PJL RDYMSG DISPLAY = ""Selsatra G Welbenix is printing!!!""" & vbCrLf
+            wFT = wFT & "@PJL ENTER LANGUAGE = Postscript" & vbCrLf
+        End If
+        wFT = wFT & "%!PS-Adobe-3.0" & vbCrLf
 
         If bFromCalledProgram Then
             wFT = wFT & "%%Title: Guidecard document" & vbCrLf
@@ -1591,12 +1599,6 @@ L0:
             wFT = wFT & "<</PageSize [" & pWidthPortrait & " " & pHightPortrait & "] /Orientation 0>>setpagedevice" & vbCrLf
         Else
             wFT = wFT & "<</PageSize [" & pWidthLandscape & " " & pHightlandscape & "] /Orientation 1>>setpagedevice" & vbCrLf
-        End If
-        If myDirPri = True Then
-            wFT = wFT & Chr(27) & "%-12345X@PJL JOB" & vbCrLf
-            wFT = wFT & "@PJL SET RESOLUTION = 1200" & vbCrLf
-            wFT = wFT & "@PJL RDYMSG DISPLAY = ""Selsatra G Welbenix is printing!!!""" & vbCrLf
-            wFT = wFT & "@PJL ENTER LANGUAGE = Postscript" & vbCrLf
         End If
         PrintLine(myHdl, wFT)
         If Len(myPrgInfo) > 0 Then
@@ -1953,8 +1955,8 @@ L0:
             Dim p1 As System.Diagnostics.ProcessStartInfo = New System.Diagnostics.ProcessStartInfo()
             p1.FileName = sTmp
             p1.Arguments = sSourceFileWithPath
-            ' Process.Start does not wait, so the .ps may not exist yet when this returns True.
-            System.Diagnostics.Process.Start(p1)
+            ' Waits for the converter to end, so the .ps is written whole before fScaleLogo reads it.
+            System.Diagnostics.Process.Start(p1).WaitForExit()
         Else
             MsgBox("No extension in source file", MsgBoxStyle.Critical, "Exiting")
             Exit Function
