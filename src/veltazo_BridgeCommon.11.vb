@@ -167,7 +167,7 @@ L0:
         End If
         fCalcMinscore = False
         ReDim iResultAmount(1)
-        iResultAmount(LBound(iResultAmount)) = iCountOfResults(LBound(iCountOfResults))
+        iResultAmount(UBound(iResultAmount)) = iCountOfResults(LBound(iCountOfResults))
         For j = 1 + LBound(iCountOfResults) To UBound(iCountOfResults)
             bFound = False
             For i = LBound(iResultAmount) To UBound(iResultAmount)
@@ -198,7 +198,7 @@ L0:
             sRoutineInfo = "Only one amount of results"
         ElseIf UBound(iResultAmount) = 2 Then
             sRoutineInfo = "Two different amount of results"
-            iCheckSum = Math.Abs(iResultCount(1) - iResultCount(2))
+            iCheckSum = Math.Abs(iResultAmount(1) - iResultAmount(2))
             If iResultCount(1) > iResultCount(2) Then
                 iResultAmountI = iResultAmount(1)
                 If iResultAmount(1) > iResultAmount(2) Then
@@ -247,7 +247,10 @@ L0:
             Dim iResultAmountI3 As Integer
             If iResultAmount(2) > iResultAmount(3) Then
                 iResultAmountI3 = iResultAmount(3)
+            Else
+                iResultAmountI3 = iResultAmount(2)
             End If
+            iCheckSum = 1
 
             For i = LBound(iStartingScore) To UBound(iStartingScore)
                 If iCountOfResults(i) <> iResultAmountI Then
@@ -320,9 +323,9 @@ L0:
             Next
         Next i
         ReDim ar(1) : ReDim arc(1)
-        ar(1) = iSumSC(1)
+        ar(1) = iSumSC(0)
         arc(1) = 1
-        For i = 1 To iResults.GetUpperBound(0)
+        For i = 1 To iResults.GetUpperBound(1)
             bNew = True
             For j = LBound(ar) To UBound(ar)
                 If iSumSC(i) = ar(j) Then
@@ -345,7 +348,7 @@ L0:
             ' overwrites iMaxScoreAmount.
             If iMax = arc(j) Then iMaxScoreAmount = ar(j)
         Next j
-        For i = 0 To iResults.GetUpperBound(0)
+        For i = 0 To iResults.GetUpperBound(1)
             ' Every deal's sum is replaced by the most frequent one, so after this loop iSumSC no
             ' longer holds per-deal totals.
             iSumSC(i) = iMaxScoreAmount

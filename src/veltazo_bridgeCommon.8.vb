@@ -305,7 +305,7 @@ Partial Public Module veltazo_bridgeCommon
                         s4 = "7nt NS opt isacroptNS: " & isacrOPTNS & vbCrLf
                     ElseIf h2 = 13 Then
                         s4 = " seven NS opt" & vbCrLf
-                        For ii = h3 + 1 To 5
+                        For ii = 1 To 5 - h3
                             s3 = Mid(myContract, ii, 1)
                             etc = CalcScore(s3, bEWvul, 7, ynb(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrOPTNS & vbCrLf
@@ -333,7 +333,7 @@ Partial Public Module veltazo_bridgeCommon
                         s4 = "7nt NS high isacrhighNS: " & isacrHighNS & vbCrLf
                     ElseIf myvns = 13 Then
                         s4 = " seven NS high" & vbCrLf
-                        For ii = myVulNSxx + 1 To 5
+                        For ii = 1 To 5 - myVulNSxx
                             s3 = Mid(myContract, ii, 1)
                             etc = CalcScore(s3, bEWvul, 7, ynb(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrHighNS & vbCrLf
@@ -370,7 +370,7 @@ Partial Public Module veltazo_bridgeCommon
                         isacrOptEW = -9999
                     Else
                         If h6 = 13 Then
-                            For ii = h7 + 1 To 5
+                            For ii = 1 To 5 - h7
                                 s3 = Mid(myContract, ii, 1)
                                 etc = CalcScore(s3, bNSvul, 7, yna(ii), True, False)
                                 If etc > isacrOptEW Then
@@ -394,7 +394,7 @@ Partial Public Module veltazo_bridgeCommon
                         s4 = "7nt ew high isacrhighew: " & isacrHIGHew & vbCrLf
                     ElseIf myvew = 13 Then
                         s4 = " seven ew high" & vbCrLf
-                        For ii = myVulEWxx + 1 To 5
+                        For ii = 1 To 5 - myVulEWxx
                             s3 = Mid(myContract, ii, 1)
                             etc = CalcScore(s3, bNSvul, 7, yna(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrHIGHew & vbCrLf

@@ -58,6 +58,7 @@ Partial Public Module veltazo_bridgeCommon
             If ii < iDealsToPrintBeg - 1 Or ii > iDealsToPrintBeg + iDealsToPrint - 2 Then
                 sOptimumVer2011Temp(ii) = sNotCalculated
                 failStep = "första if " & iDealsToPrintBeg - 1 & "   " & iDealsToPrintBeg + iDealsToPrint - 2
+                Continue For
             Else
                 failStep = "rätt if"
                 failtest = "CalcoptimumNewidea just begin"
@@ -260,7 +261,6 @@ Partial Public Module veltazo_bridgeCommon
                 If Math.Abs(iScoreEWTemp(i)) = iFirstSacrificeByEW Then
                     iIndexToFirstSacrificeByEW = i
                     sacrificeFound = True
-                    Exit For
                 End If
                 If sacrificeFound Then
                     iFirstSacrificeByEW = -iScoreEWTemp(iIndexToFirstSacrificeByEW)

@@ -781,12 +781,12 @@ LocalError:
                 n = k - 1
                 k = 0
                 For i = m To n
-                    iArrIJ = CShort(arr(i))
-                    ' Values are compared as Short, so every element in the range must convert to
-                    ' -32768..32767. Anything else raises an error and ends in LocalError with
+                    iArrIJ = CInt(arr(i))
+                    ' Values are compared as Integer, so every element in the range must convert
+                    ' to one. Anything else raises an error and ends in LocalError with
                     ' sBubbleInfo set to "BS error".
-                    If (iArrIJ > CShort(arr(i + 1))) Xor deScending Then
-                        iArrIJ = CShort(arr(i))
+                    If (iArrIJ > CInt(arr(i + 1))) Xor deScending Then
+                        iArrIJ = CInt(arr(i))
                         arr(i) = arr(i + 1)
                         ' The value goes back through CStr. In a typed array, such as the Integer
                         ' array passed by myMinPositiveButNotZero, late binding converts it back
