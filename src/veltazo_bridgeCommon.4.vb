@@ -37,13 +37,13 @@ Partial Public Module veltazo_bridgeCommon
         FileGet(myFnr, mySourceStr)
         FileClose(myFnr)
 
-        mySourceStr.Replace("" + vbCrLf, "zwxcyqhq")
-        mySourceStr.Replace("" + vbCr, "" + vbCrLf)
-        mySourceStr.Replace("" + vbCrLf, "zwxcyqhq")
-        mySourceStr.Replace("" + vbLf, "" + vbCrLf)
-        mySourceStr.Replace("zwxcyqhq", "" + vbCrLf)
-        mySourceStr.Replace("" + " " + vbCrLf, "" + vbCrLf)
-        mySourceStr.Replace("" + vbCrLf + " ", "" + vbCrLf)
+        mySourceStr = mySourceStr.Replace("" + vbCrLf, "zwxcyqhq")
+        mySourceStr = mySourceStr.Replace("" + vbCr, "" + vbCrLf)
+        mySourceStr = mySourceStr.Replace("" + vbCrLf, "zwxcyqhq")
+        mySourceStr = mySourceStr.Replace("" + vbLf, "" + vbCrLf)
+        mySourceStr = mySourceStr.Replace("zwxcyqhq", "" + vbCrLf)
+        mySourceStr = mySourceStr.Replace("" + " " + vbCrLf, "" + vbCrLf)
+        mySourceStr = mySourceStr.Replace("" + vbCrLf + " ", "" + vbCrLf)
         myDealStartPos = InStr(mySourceStr, SPevent)
         If myDealStartPos <> 0 Then
             myStart1 = -1 + InStr(myDealStartPos, mySourceStr, vbCrLf)
@@ -56,7 +56,7 @@ Partial Public Module veltazo_bridgeCommon
                 myDealStartPos = InStr(myStart2 + 2, mySourceStr, vbCrLf)
                 If myDealStartPos > 0 Then
                     myCmtStart = Mid(mySourceStr, myStart2, myDealStartPos - myStart2)
-                    mySourceStr.Replace(myCmtStart, "")
+                    mySourceStr = mySourceStr.Replace(myCmtStart, "")
                 End If
                 myStart2 = InStr(myStart2 + 2, mySourceStr, vbCrLf + ";")
             Loop
@@ -64,13 +64,13 @@ Partial Public Module veltazo_bridgeCommon
             Do Until myStartCurl = 0
                 myStartCurlEnd = InStr(myStartCurl, mySourceStr, "}")
                 If myStartCurlEnd > 0 Then
-                    myCmtStart = Mid(mySourceStr, myStartCurl, myStartCurlEnd - myStartCurl)
-                    mySourceStr.Replace(myCmtStart, "")
+                    myCmtStart = Mid(mySourceStr, myStartCurl, 1 + myStartCurlEnd - myStartCurl)
+                    mySourceStr = mySourceStr.Replace(myCmtStart, "")
                 End If
                 myStartCurl = InStr(myStartCurl + 1, mySourceStr, "{")
             Loop
-            mySourceStr.Replace(" " + vbCrLf, vbCrLf)
-            mySourceStr.Replace(vbCrLf + " ", vbCrLf)
+            mySourceStr = mySourceStr.Replace(" " + vbCrLf, vbCrLf)
+            mySourceStr = mySourceStr.Replace(vbCrLf + " ", vbCrLf)
 
             ' When MyStarted is False, the function exits here, nothing is written and it returns
             ' -1.

@@ -238,8 +238,9 @@ Partial Module veltazo_bridgeCommon
             uu3 = zz1(jj).Length
             For kk = 0 To iMaxScoreTag
                 If Not (wrkmx(kk) < uu3) Then
-                    wrkmx(kk) = uu3
+                    wrkmx(kk) = uu3 - 1
                 End If
+                If wrkmn(kk) > wrkmx(kk) Then wrkmn(kk) = wrkmx(kk)
             Next
             System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "Split positions zerobound:" & vbCrLf & sScoreData)
             System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "this is going to split1: " & vbCrLf & zz1(jj) & "<<--")

@@ -28,7 +28,7 @@ Partial Public Module veltazo_bridgeCommon
 
         ' Any ctl of 1 or more returns here, before the flags are reset. Only ctl 0 or below runs
         ' the checks.
-        If ctl >= 1 Then Return 0
+        If ctl >= 1 Then Exit Function
 
         v = 0
         u = 0
@@ -140,7 +140,7 @@ IsErr:
             chSingleDEAL = af
         End If
 
-        If ctl >= 1 Then Return ctl
+        If ctl >= 1 Then Exit Function
 
 
         jj = 1
@@ -317,7 +317,7 @@ IsErr:
             sP = nPBNty.PBNplay
         End If
 
-        s = sP.Split(vbCr)
+        s = Split(sP, vbCrLf)
         Dim s0 As String
 
         For jj = 0 To UBound(s)
@@ -331,7 +331,7 @@ IsErr:
             Next ii
             Dim sFoundOne As Boolean = False
             iSp = 0
-            iSruit = 0
+            iSruit = -1
             sj = ""
 
             For ii = 0 To UBound(s1)

@@ -275,7 +275,7 @@ Partial Public Module veltazo_bridgeCommon
     Public Const TAGroun As String = "Round"
 
     Public Const SPscoreIMP As String = "[ScoreIMP """
-    Public Const SPscoreMP As String = "{ScoreMP """
+    Public Const SPscoreMP As String = "[ScoreMP """
     Public Const SPhomeT As String = "[HomeTeam """
     Public Const SPvisitT As String = "[VisitTeam """
     Public Const SPOptimumNS As String = "[OptimumScore ""NS "

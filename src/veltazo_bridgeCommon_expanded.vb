@@ -268,8 +268,8 @@ Partial Public Module veltazo_bridgeCommon
 
             sLocation = "6"
 
-            ' Zero-based position of the dealer letter in myHands. The letter must occur there,
-            ' because -1 would give a negative index in the rotation below.
+            ' Zero-based position of the dealer letter in myHands. An unknown dealer ("?" or "#")
+            ' gives -1, and the deal is then written as it was read, without the rotation below.
             iDealer_OK = InStr(myHands, Strings.Left(nPBNty.PBNdealer, 1)) - 1
             zD = 1
             d = InStr(zD, myInput, " ")
@@ -287,7 +287,7 @@ Partial Public Module veltazo_bridgeCommon
             ' Rotates the hands so the list starts at the dealer. With iDealer_OK = 2 the order is
             ' hands 2, 3, 0, 1. This overwrites PBNdeal, and the rotated form is what mkPBN2CRDn
             ' receives below.
-            nPBNty.PBNdeal = _
+            If iDealer_OK >= 0 Then nPBNty.PBNdeal = _
                 nPBNty.PBNdealer & ":" &
                 Vmydeal((0 + iDealer_OK) Mod 4) & " " & Vmydeal((1 + iDealer_OK) Mod 4) & " " &
                 Vmydeal((2 + iDealer_OK) Mod 4) & " " & Vmydeal((3 + iDealer_OK) Mod 4)
@@ -346,7 +346,7 @@ Partial Public Module veltazo_bridgeCommon
                 PrintLine(outfileN, SPscore & nPBNty.PBNscore & Chr(34) & "]")
             End If
             If Not (nPBNty.PBNscoreMP = "?") Then
-                PrintLine(outfileN, SPscoreMP & nPBNty.PBNscoreMP & Chr(34) & "}")
+                PrintLine(outfileN, SPscoreMP & nPBNty.PBNscoreMP & Chr(34) & "]")
             End If
 
             If Not (nPBNty.PBNscoreIMP = "?") Then
