@@ -893,6 +893,8 @@ Partial Public Module veltazo_bridgeCommon
         End If
         Debug.WriteLineIf(myShow, "before real conversion, bPDFconversion: " & True.ToString)
         bOK = fRunGS64(ps_FileDeals, pdfFileDeals)
+        ' Kept for the result, since bOK is reused below.
+        mBOk = bOK
         Debug.WriteLineIf(myShow, "after call to fRunGS64 '" & ps_FileDeals & "' " & bOK.ToString)
         Debug.WriteLineIf(myShow, "after call to fRunGS64 '" & pdfFileDeals & "' ")
         ' Intermediate files are removed only after a successful conversion, so a failed one
@@ -934,7 +936,7 @@ Partial Public Module veltazo_bridgeCommon
         bPrintOptimum = bMakeable
         myRoutine = "successfully out of fGenerateDealsPrintout"
         Debug.WriteLineIf(myShow, myRoutine)
-        fGenerateDealsPrintout = True
+        fGenerateDealsPrintout = mBOk
         Exit Function
 
 ErrHandler:

@@ -34,6 +34,9 @@ Partial Public Module veltazo_bridgeCommon
                 yLO(i) = mUpperM - usedPrintData.SizeY
             Next
             iCopyRightPlace = 1
+            ' As in portrait, there is no grid pair, so the grid arithmetic below is skipped.
+            veltazo_error.myRoutine = "successfully out of " & veltazo_error.myRoutine
+            Exit Function
         ElseIf iMaxPerPage = 4 Then
             ' iXMAX and iYMAX count grid lines, which is one more than the columns and rows. So 4
             ' per page is 3 x 3 lines around 2 x 2 cards, and 18 per page is 7 x 4 lines around 6
