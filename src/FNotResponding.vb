@@ -139,6 +139,7 @@ Public Class FNotResponding
 
     Private Sub _Command1_0_Click(sender As Object, e As EventArgs) Handles _Command1_0.Click
         m_Cancelled = False
+        Me.Hide()
     End Sub
 
     Private Sub _Command1_1_Click(sender As Object, e As EventArgs) Handles _Command1_1.Click
