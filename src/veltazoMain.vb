@@ -417,15 +417,15 @@ myErrorHandler:
                     bExitprogram = False
                     bIniMissing = True
                     myRoutine = "fLoad no frontend"
-                    ' The loop ends only when sInifileWithfolder names an existing file; it has no
-                    ' other exit.
+                    ' The loop ends when sInifileWithfolder names an existing file, or is empty
+                    ' because the user chose no file.
                     Do
                         frmForIniSelection.Show()
                         ff = sInifileWithfolder
-                    Loop Until File.Exists(ff)
+                    Loop Until File.Exists(ff) Or ff = ""
                     frmForIniSelection.Close()
 
-                    bExistsInifile = fIsThisOK(ff, True)
+                    If ff <> "" Then bExistsInifile = fIsThisOK(ff, True)
 
                 End If
                 If bExistsInifile Then

@@ -24,4 +24,18 @@ Public Class StartWithoutIniTests
             Assert.True(p.WaitForExit(30000))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub CancelAtTheIniSelection()
+        Using p As Process = StartProgram("")
+            Try
+                Assert.True(AnswerBox("Do as suggested!", "OK"))
+                Assert.True(AnswerBox("Select the INI-file to be used for information", "Cancel"))
+                Assert.True(AnswerBox("Cannot continue"))
+                Assert.True(p.WaitForExit(30000))
+            Finally
+                If Not p.HasExited Then p.Kill()
+            End Try
+        End Using
+    End Sub
 End Class
