@@ -62,9 +62,9 @@ Module veltazo_OSinfo
         Public dwBuildNumber As Integer
         Public dwPlatformId As Integer
         <VBFixedString(128), System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=128)> Public szCSDVersion() As Char
-        Public wServicePackMajor As Integer
-        Public wServicePackMinor As Integer
-        Public wSuiteMask As Integer
+        Public wServicePackMajor As Short
+        Public wServicePackMinor As Short
+        Public wSuiteMask As Short
         Public wProductType As Byte
         Public wReserved As Byte
     End Structure
@@ -196,10 +196,10 @@ errGestione:
                 sSystemInfo = sSystemInfo & IIf(OSVI.dwBuildNumber = 0, "Windows 98", "Windows 95") & vbCrLf
                 bIsWIN = True
             Case VER_PLATFORM_WIN32_NT
-                ' A major version below 5 maps to "Windows NT"; 5 and above, for example 10, maps
-                ' to "Windows 2000".
-                OStype = IIf(OSVI.dwMajorVersion < 5, "Windows NT", "Windows 2000")
-                sSystemInfo = sSystemInfo & IIf(OSVI.dwMajorVersion < 5, "Windows NT", "Windows 2000") & vbCrLf
+                ' A major version below 5 maps to "Windows NT", 5.0 to "Windows 2000", and a later
+                ' one to "Windows NT" with its version, for example "Windows NT 10.0".
+                OStype = IIf(OSVI.dwMajorVersion < 5, "Windows NT", IIf(OSVI.dwMajorVersion = 5 And OSVI.dwMinorVersion = 0, "Windows 2000", "Windows NT " & OSVI.dwMajorVersion & "." & OSVI.dwMinorVersion))
+                sSystemInfo = sSystemInfo & OStype & vbCrLf
                 bIsNT = True
             ' For an unlisted platform, OStype keeps whatever an earlier call left in it.
             Case Else
@@ -259,8 +259,8 @@ errGestione:
                 sSystemInfo = sSystemInfo & IIf(OSVIEX.dwBuildNumber = 0, "Windows 98", "Windows 95") & vbCrLf
                 bIsWIN = True
             Case VER_PLATFORM_WIN32_NT
-                OStype = IIf(OSVIEX.dwMajorVersion < 5, "Windows NT", "Windows 2000")
-                sSystemInfo = sSystemInfo & IIf(OSVIEX.dwMajorVersion < 5, "Windows NT", "Windows 2000") & vbCrLf
+                OStype = IIf(OSVIEX.dwMajorVersion < 5, "Windows NT", IIf(OSVIEX.dwMajorVersion = 5 And OSVIEX.dwMinorVersion = 0, "Windows 2000", "Windows NT " & OSVIEX.dwMajorVersion & "." & OSVIEX.dwMinorVersion))
+                sSystemInfo = sSystemInfo & OStype & vbCrLf
                 bIsNT = True
         End Select
         sSystemInfo = sSystemInfo & "IDplatform: " & OSVIEX.dwPlatformId & vbCrLf & "IDbuildnumber: " & OSVIEX.dwBuildNumber & vbCrLf

@@ -65,24 +65,24 @@ int GetPrivateProfileStringA(const char *section, const char *key, const char *d
     return n;
 }
 
-/* The OSVERSIONINFO / OSVERSIONINFOEX layouts as the program declares them (veltazo_OSinfo.vb:
- * the service pack and suite fields are 4-byte Integers there); dwOSVersionInfoSize tells which. */
+/* The OSVERSIONINFOA / OSVERSIONINFOEXA layouts; dwOSVersionInfoSize tells which. */
 typedef struct {
     int dwOSVersionInfoSize, dwMajorVersion, dwMinorVersion, dwBuildNumber, dwPlatformId;
     char szCSDVersion[128];
-    int wServicePackMajor, wServicePackMinor, wSuiteMask;
+    unsigned short wServicePackMajor, wServicePackMinor, wSuiteMask;
     unsigned char wProductType, wReserved;
 } OSVERSIONINFOEX;
 
 /* Version numbers are this machine's kernel release (major.minor.build); the platform is NT's
- * (2), no service pack, suite or product type. */
+ * (2), no service pack, suite or product type. As on Windows, a size that is neither layout's
+ * fails. */
 int GetVersionExA(OSVERSIONINFOEX *v)
 {
     struct utsname u;
     int size = v->dwOSVersionInfoSize;
 
-    if (size < (int)offsetof(OSVERSIONINFOEX, wServicePackMajor) || uname(&u) != 0) return 0;
-    memset((char *)v + sizeof(int), 0, (size < (int)sizeof *v ? size : (int)sizeof *v) - sizeof(int));
+    if ((size != (int)offsetof(OSVERSIONINFOEX, wServicePackMajor) && size != (int)sizeof *v) || uname(&u) != 0) return 0;
+    memset((char *)v + sizeof(int), 0, size - sizeof(int));
     sscanf(u.release, "%d.%d.%d", &v->dwMajorVersion, &v->dwMinorVersion, &v->dwBuildNumber);
     v->dwPlatformId = 2;
     return 1;
