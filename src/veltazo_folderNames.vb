@@ -72,6 +72,7 @@ Public Module veltazo_folderNames
 
     'for registry values
     Public Const ERROR_SUCCESS = 0  ' Registry function successful return.
+    Public Const ERROR_MORE_DATA = 234 ' The data buffer is too small; the size is returned.
     Public Const REG_SZ = 1         ' Unicode nul terminated string
     Public Const gintMAX_SIZE = 255
     Public Const MAX_path1 As Integer = 260
@@ -90,17 +91,17 @@ Public Module veltazo_folderNames
                     Lib "advapi32" Alias "RegQueryValueExA" _
                     (ByVal hKey As Integer, ByVal lpszValueName As String, _
                      ByVal lpszReserved As Integer, _
-                     ByVal lpszType As Integer, _
-                     ByVal lpszData As Integer, ByVal lpcbdata As Integer) As Integer
+                     ByRef lpszType As Integer, _
+                     ByVal lpszData As String, ByRef lpcbdata As Integer) As Integer
     Public Declare Function SHGetSpecialFolderLocation Lib "shell32" _
         (ByVal hwndOwner As Integer, ByVal nFolder As Integer, _
-        ByRef pidl As Integer) As Integer
+        ByRef pidl As IntPtr) As Integer
 
     Public Declare Function SHGetPathFromIDList Lib "shell32.dll" _
-        (ByRef pidl As Integer, ByVal pszPath As String) As Integer
+        (ByVal pidl As IntPtr, ByVal pszPath As String) As Integer
 
-    Public Declare Function GlobalFree Lib "kernel32" _
-                                       (ByVal hMem As Integer) As Integer
+    Public Declare Sub CoTaskMemFree Lib "ole32" _
+                                       (ByVal pv As IntPtr)
     'for special folders
     Public Const MAX_PATH = 260
     ' Special Folder Constants
@@ -261,23 +262,21 @@ errHandler:
         Dim lngDwType As Integer
         Dim lngDwData As Integer
         Dim strBuffer As String
-        Dim lngBuffer As Integer
         Dim blnRet As Boolean
 
         blnRet = False
         On Error GoTo 0
 
-        ' Retrieve the key's content.
+        ' Retrieve the key's type and size: the one-character buffer of size 0 is too small.
         lngStatus = OSRegQueryValueEx(hKey, strValueName, _
                                       0, lngDwType, 0, lngDwData)
-        If lngStatus = ERROR_SUCCESS Then
+        If lngStatus = ERROR_SUCCESS Or lngStatus = ERROR_MORE_DATA Then
             If lngDwType = REG_SZ Then
                 ' Create a buffer
                 strBuffer = New String(" "c, lngDwData)
-                lngBuffer = strBuffer
                 ' Retrieve the key's value.
                 lngStatus = OSRegQueryValueEx(hKey, strValueName, _
-                                              0, 0, lngBuffer, lngDwData)
+                                              0, 0, strBuffer, lngDwData)
                 If lngStatus = ERROR_SUCCESS Then
                     blnRet = True
                     strData = StripTerminator(strBuffer)
@@ -325,7 +324,7 @@ errHandler:
     ''' </summary>
     Public Function GetShellFolderPath(CSIDL As Integer) As String
         Dim strPath As String
-        Dim lngPidl As Integer
+        Dim lngPidl As IntPtr
         Dim lngRes As Integer
         myRoutine = "GetShellFolderPath start"
         lngRes = SHGetSpecialFolderLocation(0, CSIDL, lngPidl)
@@ -341,8 +340,9 @@ errHandler:
         End If
 
         myRoutine = "GetShellFolderPath end"
-        ' The item list is freed on every path where SHGetSpecialFolderLocation set it.
-        If lngPidl <> 0 Then Call GlobalFree(lngPidl)
+        ' The item list is freed, with the shell's allocator, on every path where
+        ' SHGetSpecialFolderLocation set it.
+        If lngPidl <> IntPtr.Zero Then Call CoTaskMemFree(lngPidl)
     End Function
 
     ''' <summary>
