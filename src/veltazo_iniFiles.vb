@@ -138,9 +138,9 @@ myErr:
     Public Function myWritePrivateProfile(ByRef mCount As Integer) As Boolean
         Dim selIndex As Integer
 
-        ' Unlike the read, this loop includes element 0, and the API results are never checked, so
-        ' the function always returns True.
-        For selIndex = 0 To mCount Step 1
+        ' Like the read, this loop starts at element 1, since lpKey(0) is empty. The API results are
+        ' never checked, so the function always returns True.
+        For selIndex = 1 To mCount Step 1
             myOK = WritePrivateProfileString(seStr, lpKey(selIndex), lpStr(selIndex), lpFile)
         Next selIndex
         Return True
