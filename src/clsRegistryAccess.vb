@@ -113,7 +113,7 @@ Class clsRegistryAccess
                       Alias "RegEnumValueA" _
                (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, _
                 ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, _
-                ByRef lpData As String, ByRef lpcbData As Integer) As Integer
+                ByVal lpData As String, ByRef lpcbData As Integer) As Integer
 
     Private Declare Function RegQueryValueEx Lib "advapi32.dll" _
                       Alias "RegQueryValueExA" _
@@ -356,6 +356,8 @@ Class clsRegistryAccess
 
         hKey = GetKeys(sPath, sKey)
 
+        ' @ stands for the default (unnamed) value, as in WriteString.
+        If sName = "@" Then sName = ""
         If RegOpenKeyEx(hKey, sKey, 0, KEY_READ, mainKey) = ERROR_SUCCESS Then
 
             Dim bufLen As Integer
@@ -532,7 +534,9 @@ Class clsRegistryAccess
 
         If RegOpenKeyEx(hKey, sKey, 0, KEY_READ, mainKey) = ERROR_SUCCESS Then
 
-            If RegQueryValueEx(mainKey, sName, 0, 0, _Value, 1) = ERROR_SUCCESS Then
+            ' A value longer than the one-byte buffer exists too; the API then reports more data.
+            lRet = RegQueryValueEx(mainKey, sName, 0, 0, _Value, 1)
+            If lRet = ERROR_SUCCESS Or lRet = ERROR_MORE_DATA Then
                 lRet = RegCloseKey(mainKey)
                 ValueExists = True
             Else
@@ -683,13 +687,14 @@ Out:
 
         ' The vbNullChar default separates a missing or empty default value, which is skipped,
         ' from one with text.
-        If ReadString(sPath, "", vbNullChar) <> vbNullChar Then PrintLine(FN, ("@=" + Chr(34) + ReadString(sPath, "", "") + Chr(34)))
+        ' Backslashes and quotes in string data are escaped with a backslash, as .reg files need.
+        If ReadString(sPath, "", vbNullChar) <> vbNullChar Then PrintLine(FN, ("@=" + Chr(34) + Replace(Replace(ReadString(sPath, "", ""), "\", "\\"), Chr(34), "\" & Chr(34)) + Chr(34)))
 
         'string values
         iCount = EnumValues(sPath, sNames, sValues, rcRegType.REG_SZ) - 1
         For i = 0 To iCount
             ' Unnamed entries are skipped because the default value was already written as @.
-            If Len(sNames(i)) > 0 Then PrintLine(FN, Chr(34) & sNames(i) & Chr(34) & "=" & Chr(34) & sValues(i) & Chr(34))
+            If Len(sNames(i)) > 0 Then PrintLine(FN, Chr(34) & sNames(i) & Chr(34) & "=" & Chr(34) & Replace(Replace(sValues(i), "\", "\\"), Chr(34), "\" & Chr(34)) & Chr(34))
         Next
 
         'binary values
@@ -795,10 +800,11 @@ Out:
                         Left(sString, 1) = ";" Then GoTo NoI
 
                         ' For the line "Name"="abc" the = is at 7, so Mid(..., 2, 4) gives Name
-                        ' and sValue starts at 4 + 4 = 8, giving "abc" with its quotes. Names are
-                        ' expected in quotes with no space before =.
-                        sName = Mid(sString, 2, InStr(1, sString, "=") - 3)
-                        sValue = Mid(sString, Len(sName) + 4)
+                        ' and sValue starts after the =, giving "abc" with its quotes. Names are
+                        ' expected in quotes with no space before =; the default value's line
+                        ' @="abc" gives the name @.
+                        sName = If(Left(sString, 2) = "@=", "@", Mid(sString, 2, InStr(1, sString, "=") - 3))
+                        sValue = Mid(sString, InStr(1, sString, "=") + 1)
 
                         If Trim(sValue) = "-" Then
 
@@ -819,8 +825,8 @@ Out:
 
                                 Else
 
-                                    ' Drop the surrounding quotes.
-                                    lRet = WriteString(sL, sName, Mid(sValue, 2, Len(sValue) - 2))
+                                    ' Drop the surrounding quotes and undo the escapes \" and \\.
+                                    lRet = WriteString(sL, sName, Replace(Replace(Mid(sValue, 2, Len(sValue) - 2), "\" & Chr(34), Chr(34)), "\\", "\"))
 
                                     If sName = "@" And sValue = "" Then
 

@@ -232,13 +232,13 @@ Module veltazo_registry
         CheckForPrograms = False
         Dim aint As Integer
 
+        ' Only the file name after the last backslash is compared, so "C:\BOS\BigDeal.exe" is
+        ' recognised as bigdeal.exe.
         For aint = LBound(sPRGok) To UBound(sPRGok)
-            If Trim(LCase(sPR)) = Trim(LCase(sPRGok(aint))) Then
+            If Trim(LCase(Mid(sPR, InStrRev(sPR, "\") + 1))) = Trim(LCase(sPRGok(aint))) Then
                 CheckForPrograms = True
             End If
         Next
-
-        CheckForPrograms = True
 
     End Function
 End Module

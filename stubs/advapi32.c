@@ -205,26 +205,54 @@ int RegEnumKeyExA(int hKey, int dwIndex, char *lpName, int *lpcbName, int lpRese
     return 0;
 }
 
-int RegQueryValueExA(int hKey, const char *lpValueName, int lpReserved, int *lpType,
-                     unsigned char *lpData, int *lpcbData)
+/* Type and data of a value from its line's "type|data" part at p. */
+static int readValue(const char *p, int *lpType, unsigned char *lpData, int *lpcbData)
 {
-    char path[4096], *p;
-    int r = keyPath(hKey, NULL, path), i, type, size;
+    int r = 0, i, type = atoi(p), size;
     unsigned int byte;
 
-    if (r) return r;
-    if ((i = findValue(path, lpValueName)) < 0) return ERROR_FILE_NOT_FOUND;
-    p = line[i] + strlen(path) + 1;
-    p = strchr(p, '|') + 1;
-    type = atoi(p);
     p = strchr(p, '|') + 1;
     size = type == 1 || type == 2 ? (int)strlen(p) + 1 : (int)strlen(p) / 2;
     if (lpType) *lpType = type;
     if (lpData && *lpcbData < size) r = ERROR_MORE_DATA;
     else if (lpData && (type == 1 || type == 2)) memcpy(lpData, p, size);
     else if (lpData) for (i = 0; i < size && sscanf(p + 2 * i, "%2x", &byte) == 1; i++) lpData[i] = byte;
-    *lpcbData = size;
+    if (lpcbData) *lpcbData = size;
     return r;
+}
+
+int RegQueryValueExA(int hKey, const char *lpValueName, int lpReserved, int *lpType,
+                     unsigned char *lpData, int *lpcbData)
+{
+    char path[4096], *p;
+    int r = keyPath(hKey, NULL, path), i;
+
+    if (r) return r;
+    if ((i = findValue(path, lpValueName)) < 0) return ERROR_FILE_NOT_FOUND;
+    p = line[i] + strlen(path) + 1;
+    return readValue(strchr(p, '|') + 1, lpType, lpData, lpcbData);
+}
+
+/* The dwIndex-th value of the key, in the order the file holds them: its name (the size in and
+ * the length out without the NUL, as on Windows), type and data. */
+int RegEnumValueA(int hKey, int dwIndex, char *lpValueName, int *lpcchValueName, int lpReserved,
+                  int *lpType, unsigned char *lpData, int *lpcbData)
+{
+    char path[4096], *p;
+    int r = keyPath(hKey, NULL, path), i, k = -1;
+    size_t n = strlen(path), len;
+
+    if (r) return r;
+    for (i = 0; i < nLine; i++)
+        if (under(i, path) == 1 && line[i][n] == '|' && ++k == dwIndex) break;
+    if (i == nLine) return ERROR_NO_MORE_ITEMS;
+    p = line[i] + n + 1;
+    len = strcspn(p, "|");
+    if ((int)len + 1 > *lpcchValueName) return ERROR_MORE_DATA;
+    memcpy(lpValueName, p, len);
+    lpValueName[len] = 0;
+    *lpcchValueName = len;
+    return readValue(p + len + 1, lpType, lpData, lpcbData);
 }
 
 int RegSetValueExA(int hKey, const char *lpValueName, int Reserved, int dwType,
