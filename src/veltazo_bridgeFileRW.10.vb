@@ -37,9 +37,10 @@ Partial Public Module veltazo_bridgeFileRW
         Dim myWrite2user As Boolean
         myWrite2user = (myFileTypeOut = 0 Or myFileTypeOut = 1)
 
+        ' rdPBN fills PBNdealNumbers from index 1; index 0 stays empty.
         Dim dealAmount As Integer
-        dealAmount = 1 - PBNdealNumbers.GetLowerBound(0) + PBNdealNumbers.GetUpperBound(0)
-        For iCheck = PBNdealNumbers.GetLowerBound(0) To PBNdealNumbers.GetUpperBound(0)
+        dealAmount = PBNdealNumbers.GetUpperBound(0)
+        For iCheck = 1 To PBNdealNumbers.GetUpperBound(0)
             If PBNdealNumbers(iCheck) > boardNumberMax Then boardNumberMax = PBNdealNumbers(iCheck)
             If PBNdealNumbers(iCheck) < boardNumbermin Then boardNumbermin = PBNdealNumbers(iCheck)
         Next
@@ -55,11 +56,11 @@ Partial Public Module veltazo_bridgeFileRW
         Else
             ' iArr is indexed by board number, so every number must be 0 or more.
             Dim iArr(boardNumberMax) As Integer
-            For iCheck = PBNdealNumbers.GetLowerBound(0) To PBNdealNumbers.GetUpperBound(0)
+            For iCheck = 1 To PBNdealNumbers.GetUpperBound(0)
                 iArr(PBNdealNumbers(iCheck)) = 1 + iArr(PBNdealNumbers(iCheck))
 
             Next
-            For iCheck = LBound(iArr) To UBound(iArr)
+            For iCheck = boardNumbermin To UBound(iArr)
                 If iArr(iCheck) = 0 Then
                     myOK = False
                 End If
@@ -77,10 +78,10 @@ Partial Public Module veltazo_bridgeFileRW
                 Dim myErrorA = False
                 If 1 + boardNumberMax - boardNumbermin = dealAmount And myOK Then
                     'Check consecutively, ascending order
-                    For iCheck = PBNdealNumbers.GetLowerBound(0) To PBNdealNumbers.GetUpperBound(0)
-                        ' Entry iCheck must hold boardNumbermin + iCheck. With lower bound 0 and
-                        ' minimum 5, entry 2 must be 7.
-                        If PBNdealNumbers(iCheck) - boardNumbermin <> iCheck Then
+                    For iCheck = 1 To PBNdealNumbers.GetUpperBound(0)
+                        ' Entry iCheck must hold boardNumbermin + iCheck - 1. With minimum 5,
+                        ' entry 2 must be 6.
+                        If PBNdealNumbers(iCheck) - boardNumbermin <> iCheck - 1 Then
                             myErrorA = True
                             Debug.WriteLine("deal in  PBN:" & iCheck.ToString & " deal numbers in PBN:" & PBNdealNumbers(iCheck).ToString _
                                             & " dealamount:" & dealAmount.ToString & " First:" & boardNumbermin.ToString _
@@ -427,9 +428,10 @@ Partial Public Module veltazo_bridgeFileRW
                 If InStr(myLine, "X") = 0 Then
                     nPBNty.PBNcontract = myLine
                     myLine = Mid(myLine, 2)
-                    ' iBid steps through every second call until one names the same denomination
-                    ' as the contract, and that call's seat becomes declarer.
-                    iFirst = 1 + myDlr1 Mod 4
+                    ' iBid steps through every second call of the side that made the last bid,
+                    ' from its first call, until one names the same denomination as the
+                    ' contract, and that call's seat becomes declarer.
+                    iFirst = 1 + myDlr1 Mod 2
                     For iBid = iFirst To myDlr1 Step 2
                         i = InStr(mybStrAc(2 + myCn(iBid)), myLine)
                         If i > 0 Then
@@ -458,7 +460,7 @@ Partial Public Module veltazo_bridgeFileRW
 
                     nPBNty.PBNcontract = myContract & myDouble
                     myLine = Mid(myContract, 2)
-                    iFirst = 1 + (i + 1) Mod 4
+                    iFirst = 1 + (i + 1) Mod 2
                     For iBid = iFirst To myDlr1 Step 2
                         i = InStr(mybStrAc(2 + myCn(iBid)), myLine)
                         If i > 0 Then
@@ -492,11 +494,11 @@ Partial Public Module veltazo_bridgeFileRW
                 End If
             Else
                 nPBNty.PBNplay = ""
-                For i = 0 To (myAc1 \ 4) - 1
-                    'Fill a complete trick
+                For i = 0 To (myAc1 - 1) \ 4
+                    'Fill a trick; an incomplete last one shows its unplayed cards (-1) as "-"
                     For j = 1 To 4
                         myDlr = 2 + (myAc(4 * i + j) - 1) Mod 13
-                        myCr(j) = mySuit((myAc(4 * i + j) - 1) \ 13) & Mid("x23456789TJQKA", myDlr, 1)
+                        myCr(j) = If(myAc(4 * i + j) = -1, "-", mySuit((myAc(4 * i + j) - 1) \ 13) & Mid("x23456789TJQKA", myDlr, 1))
                         ' Cards are stored by seat relative to the leader MyBDplr, not in play
                         ' order. With MyBDplr 0, card j lands in slot j; with MyBDplr 1, card 1
                         ' lands in slot 2.
@@ -508,7 +510,7 @@ Partial Public Module veltazo_bridgeFileRW
                     For j = 2 To 4
                         myLine = myLine & " " & myTrick(j)
                         If j = 4 Then
-                            If Not (i = (myAc1 \ 4) - 1) Then myLine = myLine & vbNewLine
+                            If Not (i = (myAc1 - 1) \ 4) Then myLine = myLine & vbNewLine
                         End If
 
                     Next

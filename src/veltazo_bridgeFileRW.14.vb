@@ -274,7 +274,8 @@ Partial Public Module veltazo_bridgeFileRW
 
 			For pnt = tlt + 2 To mrc
 				lint = InStr(line(pnt), t)
-				If lint Then
+				' Every place in the row that holds the denomination is tried, left to right.
+				Do While lint
 					' Columns 1 and 19 belong to one partnership, 10 and 28 to the other. Declarer
 					' is the first player on the contract side to name the contract's
 					' denomination. The letter is read from the header row at that column.
@@ -283,7 +284,8 @@ Partial Public Module veltazo_bridgeFileRW
 						If svalid = True Then nPBNty.PBNdeclarer = Mid(line(tlt), lint - 1, 1)
 						Exit For
 					End If
-				End If
+					lint = InStr(lint + 1, line(pnt), t)
+				Loop
 			Next pnt
 
 			If svalid Then

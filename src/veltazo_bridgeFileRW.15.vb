@@ -81,11 +81,11 @@ Partial Public Module veltazo_bridgeFileRW
                 alsoRed = False
             End If
             sRoom = Trim(Mid(sDeal, y + x, t - x - y))
-            ' Only 0, B, N and E set a vulnerability. Any other letter leaves PBNvulnerable as it
-            ' was.
+            ' Only 0 or O, B, N and E set a vulnerability. Any other letter leaves PBNvulnerable as
+            ' it was.
             s = UCase(Right(sRoom, 1))
 
-            If s = "0" Then
+            If s = "0" Or s = "O" Then
                 nPBNty.PBNvulnerable = "None"
             Else
                 If s = "B" Then
@@ -317,11 +317,13 @@ Partial Public Module veltazo_bridgeFileRW
         temp1 = mySeparator & "pg" & mySeparator
         s2 = mySeparator & "mc" & mySeparator
         y = Len(temp)
-        ' Each trick is the text from "||pc|" up to the nearer "|pg|" or "|mc|".
+        ' Each trick is the text from "||pc|" up to the nearer "|pg|" or "|mc|". With neither
+        ' after it, the trick runs to the record's last "|".
         Do While InStr(i, sDeal, temp) > 0
             x = InStr(i, sDeal, temp)
             aQx(1) = InStr(x, sDeal, temp1)
             aQx(2) = InStr(x, sDeal, s2)
+            If aQx(1) + aQx(2) = 0 Then aQx(1) = InStrRev(sDeal, mySeparator)
             t = myMinPositiveButNotZero(aQx)
             If t > x Then
                 aSplit(UBound(aSplit)) = Trim(Mid(sDeal, x + y, t - y - x))
@@ -374,8 +376,9 @@ Partial Public Module veltazo_bridgeFileRW
             For t = 0 To 3
                 aMove(t) = aCARD((t + iShift + 4) Mod 4)
             Next t
+            ' Only unplayed slots at the end are cut.
             For t = 3 To 1 Step -1
-                If aMove(t) = " -" Then
+                If aMove(t) = " -" And t = UBound(aMove) Then
                     ReDim Preserve aMove(0 To t - 1)
                 End If
             Next t
@@ -395,9 +398,10 @@ Partial Public Module veltazo_bridgeFileRW
             End If
         End If
 
-        s = Join(aSplit, vbNewLine)
+        ' The tricks start at index 1; index 0 is left out.
+        s = Mid(Join(aSplit, vbNewLine), 1 + Len(vbNewLine))
         ' A record with no cards played leaves the play empty.
-        If s = " - *" Then
+        If InStr(sDeal, mySeparator & mySeparator & "pc" & mySeparator) = 0 Then
             nPBNty.PBNplay = ""
         Else
             nPBNty.PBNplay = s
@@ -420,7 +424,7 @@ L0:
 
     ''' <summary>
     ''' For the simple format, the deal has no dealer digit. Vulnerability falls back to
-    ''' dealNo2Vuln(dnu) for any code other than 0, B, N or E.
+    ''' dealNo2Vuln(dnu) for any code other than 0, O, B, N or E.
     ''' </summary>
     Public Function myParseLINDeal(ByRef theDealx As String, ByRef iDealerNU As Integer, ByRef sVulnInfo As String, ByRef dnu As Integer) As Boolean
         On Error GoTo L0
@@ -428,7 +432,7 @@ L0:
         Dim temp, temp2 As String
         Dim x As Integer
 
-        If sVulnInfo = "0" Then
+        If sVulnInfo = "0" Or sVulnInfo = "O" Then
             nPBNty.PBNvulnerable = "None"
         Else
             If sVulnInfo = "B" Then
