@@ -199,7 +199,7 @@ Partial Public Module veltazo_bridgeFileRW
 
         se = 0
         sp = InStr(nStmp, "vg")
-        If sp > 0 Then se = InStr(sp, nStmp, myUse & Chr(13))
+        If sp > 0 Then se = InStr(sp, nStmp, myUse & STmp)
         st = Mid(nStmp, sp + 3, se - sp - 3)
         If sp > 0 Then se = InStr(sp, nStmp, ",")
         If se > 0 Then nPBNty.PBNevent = Mid(nStmp, sp + 3, se - sp - 3)
@@ -219,15 +219,15 @@ Partial Public Module veltazo_bridgeFileRW
         Next
 
         se = 0
-        sKey = "rs" & myUse : sEnd = myUse & Chr(13) : sl = Len(sKey) : sp = InStr(nStmp, sKey)
+        sKey = "rs" & myUse : sEnd = myUse & STmp : sl = Len(sKey) : sp = InStr(nStmp, sKey)
         If sp > 0 Then myEnd = InStr(sp, nStmp, sEnd)
         If myEnd > 0 Then nLINvg = Mid(nStmp, sp + sl, myEnd - sp - sl)
         ' Split of an empty string yields one empty element, so a count of 1 means the field is
         ' missing or empty.
         Sx = Split(nLINvg, ",") : nCountRs = 1 + UBound(Sx)
 
-        se = 0
-        sKey = "bn" & myUse : sEnd = myUse & Chr(13) : sl = Len(sKey) : sp = InStr(nStmp, sKey)
+        se = 0 : myEnd = 0 : nLINvg = ""
+        sKey = "bn" & myUse : sEnd = myUse & STmp : sl = Len(sKey) : sp = InStr(nStmp, sKey)
         If sp > 0 Then myEnd = InStr(sp, nStmp, sEnd)
         If myEnd > 0 Then nLINvg = Mid(nStmp, sp + sl, myEnd - sp - sl)
         Sa = Split(nLINvg, ",") : nCountBn = 1 + UBound(Sa)
@@ -250,10 +250,11 @@ Partial Public Module veltazo_bridgeFileRW
             se = 1
         End If
 
-        ' These tables are indexed from 1; element 0 is not filled.
+        ' These tables are indexed from 1; element 0 is not filled, nor is a board past the
+        ' results that rs holds.
         ReDim aContract(se), aResult(se), aDeclarer(se)
 
-        For i = 1 To se
+        For i = 1 To Math.Min(se, nCountRs)
             sWork = Sx(i - 1)
             If Len(sWork) = 0 Then Continue For
             If Len(sWork) = 1 Then
@@ -320,9 +321,9 @@ Partial Public Module veltazo_bridgeFileRW
 
         ' extract the boards
         sKey = myUse & "qx" & myUse : sl = Len(binString)
-        If Right(binString, 2) = vbCrLf Then sWork = Left(binString, sl - 2) Else sWork = binString
-        sWork = Replace(sWork, vbCrLf & vbCrLf, myUse)
-        sWork = Replace(sWork, vbCrLf, myUse)
+        If Right(binString, Len(STmp)) = STmp Then sWork = Left(binString, sl - Len(STmp)) Else sWork = binString
+        sWork = Replace(sWork, STmp & STmp, myUse)
+        sWork = Replace(sWork, STmp, myUse)
         ' The leading "qx|" is removed so the first chunk splits like the rest. Each chunk then
         ' gets "|qx|" back, so every entry has the same shape. Index 0 of myLINoneDeal stays
         ' unused.
