@@ -399,17 +399,17 @@ Partial Public Module veltazo_bridgeFileRW
 
             ' PBN deal string starting at North, in order N E S W.
             nPBNty.PBNdeal = "N:" & nString & " " & eString & " " & sString & " " & wString
-            ' Every board without a number gets k, the board count.
+            ' Every board without a number gets its place in the file.
             If nPBNty.PBNboard = "" Then
-                nPBNty.PBNboard = CStr(k)
+                nPBNty.PBNboard = CStr(myLine)
             End If
             bOK = mySetPBNclsData(0)
             myOK = myZeroPBNty()
             myCommas = myCommas + 4 + MB8loop
         Next
-        ' The results file name is everything up to the first "." plus "prs", so "deals.txt" gives
+        ' The results file name is everything up to the last "." plus "prs", so "deals.txt" gives
         ' "deals.prs". A name without a dot leaves it empty.
-        MyDF = InStr(myFileIn, ".")
+        MyDF = InStrRev(myFileIn, ".")
         If MyDF > 0 Then
             myPRSfile = Left(myFileIn, MyDF) & "prs"
         End If
