@@ -27,7 +27,6 @@ Partial Public Module veltazo_bridgeFileRW
         sumLow = 0
 
         On Error GoTo L0
-        On Error GoTo 0
         sumHigh = 0
         sumLow = 0
         FirstBoard = 1
