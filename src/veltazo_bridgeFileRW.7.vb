@@ -179,8 +179,8 @@ Partial Public Module veltazo_bridgeFileRW
         Do While nE > 0
 
             ' pbn(0) stays unused, so deals start at index 1. Each chunk still begins with the
-            ' CRLF of its marker.
-            pbn(UBound(pbn)) = Trim(Mid(binString, numFirst, nE - numFirst))
+            ' CRLF of its marker, and it keeps the next marker's CRLF, which ends its last line.
+            pbn(UBound(pbn)) = Trim(Mid(binString, numFirst, nE - numFirst + 2))
 
             myIndex = nE + i
 
