@@ -176,10 +176,9 @@ Partial Public Module veltazo_bridgeFileRW
           ElseIf myStringU3 = "W:" Then
             nPBNty.PBNwest = Trim(Mid$(dummyStuff, 3))
           Else
-            ' A line without a seat tag ends the player block. It is kept in myString2 and newLine
-            ' skips the next read, so the main loop parses this line instead of losing it.
-            newLine = True
-            myString2 = UCase(dummy)
+            ' A header without a seat tag has its names on the lines below, which the reads that
+            ' follow take in; queued again, the header itself would be parsed over and over.
+            newLine = False
           End If
           If Not newLine Then
             dummy = LineInput(myHDLin)
@@ -195,6 +194,8 @@ Partial Public Module veltazo_bridgeFileRW
             ElseIf myStringU3 = "W:" Then
               nPBNty.PBNwest = Trim(Mid$(dummyStuff, 3))
             Else
+              ' A line without a seat tag ends the player block. It is kept in myString2 and
+              ' newLine skips the next read, so the main loop parses this line instead of losing it.
               newLine = True
               myString2 = UCase(dummy)
             End If
@@ -561,8 +562,7 @@ Partial Public Module veltazo_bridgeFileRW
           ElseIf myStringU3 = "W:" Then
             nPBNty.PBNwest = Trim(Mid$(dummyStuff, 3))
           Else
-            newLine = True
-            myString2 = UCase(dummy)
+            newLine = False
           End If
           If Not newLine Then
             dummy = LineInput(myHDLin)
@@ -654,7 +654,7 @@ Partial Public Module veltazo_bridgeFileRW
         ElseIf InStr(myString2, "TEILER") > 0 Then
           myReadSomeBDL = True
           i = InStr(1, dummy, ":")
-          dummyStuff = Trim(Mid$(dummy, i + 1))
+          dummyStuff = UCase(Trim(Mid$(dummy, i + 1)))
           ' Each word is turned into its English form before the first letter is taken, so OST
           ' gives E and not O.
           If dummyStuff = "SÜD" Then
