@@ -201,10 +201,11 @@ myErr:
 				Next i
 			End If
 			myDealS = myLine
-			' Rows that do not start a new deal reach here with myDealInfo already cleared to "",
-			' and a Mid statement with an empty replacement writes nothing, so only the row that
-			' started deal k fills record k; its deal bytes sit 46 characters into the record.
-			Mid(myBaronLine, ((k - 1) * 772) + 49, 34) = myDealInfo : myDealInfo = ""
+			' Rows before the first deal write nothing. Later rows that do not start a new deal
+			' reach here with myDealInfo already cleared to "", and a Mid statement with an empty
+			' replacement writes nothing, so only the row that started deal k fills record k; its
+			' deal bytes sit 46 characters into the record.
+			If k > 0 Then Mid(myBaronLine, ((k - 1) * 772) + 49, 34) = myDealInfo : myDealInfo = ""
 		Next
 
 		' Binary mode overwrites without truncating, so the old file is removed to keep no stale
@@ -215,7 +216,7 @@ myErr:
 
 		myHdl = FreeFile()
 		FileOpen(myHdl, myFileOut, OpenMode.Binary, OpenAccess.Write, OpenShare.Shared) : FilePut(myHdl, myBaronLine)
-		FileClose(iFileHand)
+		FileClose(myHdl)
 
 		svBridgeBaronPPL = myLines
 		myRoutine = "successfully out of svBridgeBaronPPL" : Exit Function
@@ -232,7 +233,8 @@ myErr: theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "Output file:" & myF
 		End Select
 	End Function
 	''' <summary>
-	''' Writes a 12-byte "CATS" header, then one 150-byte record per new deal, and returns -1.
+	''' Writes a 12-byte "CATS" header, then one 150-byte record per new deal, and returns the
+	''' number of records.
 	''' </summary>
 	Public Function svMeadow() As Integer
 		Dim iFileHand As String
@@ -315,6 +317,6 @@ myErr: theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "Output file:" & myF
 			End If
 		Next
 		FileClose(CInt(iFileHand))
-		Return (-1)
+		Return (myLines)
 	End Function
 End Module

@@ -551,11 +551,10 @@ E007: MsgBox("Error: " & Err.Number & " " & Err.Description & ", during registra
         'get last dealnno in file
         lastDealNo = CType(nPBNty.PBNboard, Int16)
 
-        ' Field counts assume consecutive boards from Dealno to lastDealNo. Example: boards 1 to 4
-        ' give 7 commas in s1 and 12 in s2. A last board below the first makes the count negative
-        ' and fails.
-        Dim s1 As String = New String(","c, 2 * (lastDealNo - Dealno) + 1)
-        Dim s2 As String = New String(","c, 4 * (lastDealNo - Dealno))
+        ' Field counts follow the number of records, whatever their board numbers. Example: four
+        ' records give 7 commas in s1 and 12 in s2.
+        Dim s1 As String = New String(","c, 2 * (nPBNco.Count - 1) + 1)
+        Dim s2 As String = New String(","c, 4 * (nPBNco.Count - 1))
 
         'Generate Player info
         LINstr = "vg|?,?,P," &
@@ -567,9 +566,9 @@ E007: MsgBox("Error: " & Err.Number & " " & Err.Description & ", during registra
         LINstr = LINstr & "mp|" & s1 & "|" & vbCrLf
         LINstr = LINstr & "bn|"
 
-        ' Board numbers are listed as a range, not read from the records.
-        For inI = Dealno To lastDealNo - 1
-            LINstr = LINstr & CType(inI, Int16) & ","
+        ' Board numbers are read from the records, in their order.
+        For inI = 1 To nPBNco.Count - 1
+            LINstr = LINstr & CType(nPBNco.Item(inI).PBNboard, Int16) & ","
         Next
         LINstr = LINstr & CType(lastDealNo, Int16) & "|" & vbCrLf
 
@@ -587,7 +586,7 @@ E007: MsgBox("Error: " & Err.Number & " " & Err.Description & ", during registra
             ' A value not in the list leaves myScoring from the previous board, or empty before
             ' the first.
             Select Case myvuln
-                Case "--"
+                Case "None"
                     myScoring = "o"
                 Case "NS"
                     myScoring = "n"

@@ -171,14 +171,14 @@ Partial Public Module veltazo_bridgeFileRW
                     Mid(nPBNty.PBNauction, ii, ii3 - ii) = New String(" "c, ii3 - ii)
                     ii = InStr(nPBNty.PBNauction, findbased, CompareMethod.Binary)
                 End While
-                ' "=" marks must come in pairs. Each pair becomes parentheses, e.g. "=1=" gives
-                ' "(1)".
+                ' Each pair of "=" marks becomes parentheses, e.g. "=1=" gives "(1)". A last "="
+                ' without a partner only opens one.
                 findbased = "="
                 ii = InStr(nPBNty.PBNauction, findbased, CompareMethod.Binary)
                 While (ii > 0)
                     Mid(nPBNty.PBNauction, ii, 1) = "("
                     ii1 = InStr(nPBNty.PBNauction, findbased, CompareMethod.Binary)
-                    Mid(nPBNty.PBNauction, ii1, 1) = ")"
+                    If ii1 > 0 Then Mid(nPBNty.PBNauction, ii1, 1) = ")"
                     ii = InStr(nPBNty.PBNauction, findbased, CompareMethod.Binary)
                 End While
                 findbased = Char.ConvertFromUtf32(34) + "]"
@@ -296,19 +296,19 @@ Partial Public Module veltazo_bridgeFileRW
                     zz1(1) = Trim(mystaa)
                     cards_law = 1
                 Else
-                    ' A line is collected only when it ends in CRLF, so text after the last CRLF
-                    ' is not kept.
+                    ' A line ends in CRLF; the text after the last CRLF, if any, is the last line.
                     While ii2 > 0
                         cards_law = cards_law + 1
                         ReDim Preserve zz1(cards_law)
                         zz1(cards_law) = Trim(Mid(mystaa, ii1, ii2 - ii1)) + " "
                         ii1 = ii2 + 2
-                        ' re_zz ends one below the last line that contains "[". Lines up to re_zz
+                        ' re_zz ends one below the first line that contains "[". Lines up to re_zz
                         ' are treated as card rows and the rest as notes.
-                        If InStr(zz1(cards_law), "[", CompareMethod.Binary) >= 1 Then
+                        If re_zz = 0 And InStr(zz1(cards_law), "[", CompareMethod.Binary) >= 1 Then
                             re_zz = cards_law - 1
                         End If
                         ii2 = InStr(ii1, mystaa, mystab, CompareMethod.Binary)
+                        If ii2 = 0 And ii1 <= Len(mystaa) Then ii2 = Len(mystaa) + 1
                     End While
                 End If
 
@@ -381,7 +381,7 @@ Partial Public Module veltazo_bridgeFileRW
                         fb2 = Mid(zz1(ii), jj + 1, 1)
                         If fb2 = "=" Then ' We need to skip all the cards that were played as a matter of follows suit from that on.
                             kk = InStr((jj + 2), zz1(ii), "=", CompareMethod.Binary)
-                            jj = kk + 1
+                            If kk > 0 Then jj = kk + 1
                         End If
                         If (jj + 2) <= mm Then
                             fb2 = Mid(zz1(ii), jj + 1, 1)
@@ -404,7 +404,7 @@ Partial Public Module veltazo_bridgeFileRW
                     While (jj > 0)
                         Mid(zz1(ii), jj, 1) = "("
                         kk = InStr(zz1(ii), findbased, CompareMethod.Binary)
-                        Mid(zz1(ii), kk, 1) = ")"
+                        If kk > 0 Then Mid(zz1(ii), kk, 1) = ")"
                         jj = InStr(zz1(ii), findbased, CompareMethod.Binary)
                     End While
                     ' Card rows are indented six spaces to sit under the PLAY header.

@@ -296,9 +296,11 @@ Partial Public Module veltazo_bridgeFileRW
 
                 id = InStr(nPBNty.PBNauction, myAZ)
 
-                ' The text from one "=" to the next, both included, is blanked.
+                ' The text from one "=" to the next, both included, is blanked; a last "=" without
+                ' a partner is blanked alone.
                 While id > 0
                     ia = InStr(id + 1, nPBNty.PBNauction, myAZ)
+                    If ia = 0 Then ia = id
                     Mid(nPBNty.PBNauction, id, 1 + ia - id) = New String(" "c, 1 + ia - id)
 
                     id = InStr(nPBNty.PBNauction, myAZ)
@@ -392,6 +394,7 @@ Partial Public Module veltazo_bridgeFileRW
                     ib = 1
                     k = 0
                     myDiv = 0
+                    serr = False
                     ReDim myUfTr(0)
                     myAT = nPBNty.PBNplay
                     ib = 1
@@ -423,7 +426,9 @@ Partial Public Module veltazo_bridgeFileRW
 
                     End If
 
-                    If Not serr Then
+                    ' The text after the last CRLF is a trick too, unless a note came before
+                    ' it or it is one.
+                    If Not serr And myDiv = 0 And InStr(Mid(myAT, ib), "[") = 0 Then
                         k = k + 1
                         ReDim Preserve myUfTr(k)
                         myUfTr(k) = Trim(Mid(myAT, ib))
@@ -499,7 +504,8 @@ Partial Public Module veltazo_bridgeFileRW
                         id = InStr(myS1, myAZ)
 
                         While id > 0
-                            ia = InStr(id, myS1, "=")
+                            ia = InStr(id + 1, myS1, "=")
+                            If ia = 0 Then ia = id
 
                             Mid(myS1, id, 1 + ia - id) = New String(" "c, 1 + ia - id)
 
@@ -567,9 +573,9 @@ Partial Public Module veltazo_bridgeFileRW
 
                         myBT = Mid("NESW", ic, 1)
                         ' The leader letter was taken from ic before this update, so the first
-                        ' trick shows the seat after the declarer. For example, j=1 gives ic=4, W,
-                        ' for the next trick.
-                        ic = 1 + (j + 2) Mod 4
+                        ' trick shows the seat after the declarer. Slot j is j seats after that
+                        ' opening leader: with declarer E, j=1 gives ic=4, W, for the next trick.
+                        ic = 1 + (InStr("NESW", nPBNty.PBNdeclarer) + j) Mod 4
 
                         ' The winner's card is suffixed "+" when the new j is 1 or 3, and "-" when
                         ' it is 0 or 2.
