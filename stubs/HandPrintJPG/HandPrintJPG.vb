@@ -52,8 +52,7 @@ Module HandPrintJPG
         sb.Append("grestore" & vbLf)
         sb.Append("showpage" & vbLf)
         sb.Append("%%EOF" & vbLf)
-        ' fScaleLogo reads the file as soon as it is there and not empty, so it is written whole
-        ' under another name first.
+        ' It is written whole under another name first, so no reader finds it half written.
         File.WriteAllText(sPs & ".tmp", sb.ToString, Encoding.ASCII)
         File.Move(sPs & ".tmp", sPs)
         Return 0
