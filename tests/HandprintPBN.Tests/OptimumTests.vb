@@ -53,8 +53,11 @@ Public Class OptimumTests
         iResults(0, 0) = 13 : iResults(0, 1) = 12 : iResults(0, 2) = 12 : iResults(0, 3) = 13 : iResults(0, 4) = 13
         ArSc(4, 1) = ""
         Assert.True(fForTopscore(True, False))
+        Dim sTopCells() As String = {ArRe(4, 1), ArSc(4, 1)}
+        ' every deal's cells were written: clear them for the tests that read the facit rows
+        Array.Clear(ArRe, 0, ArRe.Length) : Array.Clear(ArSc, 0, ArSc.Length)
         Assert.Equal(13, iMaxScoreAmount)
-        Assert.Equal({" TopS", "core 24"}, {ArRe(4, 1), ArSc(4, 1)})
+        Assert.Equal({" TopS", "core 24"}, sTopCells)
     End Sub
 
     <Fact>

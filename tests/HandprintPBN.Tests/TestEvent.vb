@@ -79,14 +79,15 @@ Public Module TestEvent
 
     ''' <summary>
     ''' Waits for a message box titled sTitle and clicks its button sButton; False when none
-    ''' showed within the time.
+    ''' showed within the time. Only shown windows count: a closed box of the test process can
+    ''' leave its windows behind, unmapped.
     ''' </summary>
     Public Function AnswerBox(sTitle As String, Optional sButton As String = "OK", Optional iSeconds As Integer = 60) As Boolean
         Dim dEnd As DateTime = Now.AddSeconds(iSeconds)
         Do While Now < dEnd
-            If Xdotool("search --name ""^" & sTitle & "$""").Trim <> "" Then
+            If Xdotool("search --onlyvisible --name ""^" & sTitle & "$""").Trim <> "" Then
                 Threading.Thread.Sleep(500)
-                Dim sId As String = Xdotool("search --name ""^" & sButton & "$""").Trim.Split(CChar(vbLf))(0)
+                Dim sId As String = Xdotool("search --onlyvisible --name ""^" & sButton & "$""").Trim.Split(CChar(vbLf))(0)
                 Xdotool("mousemove --window " & sId & " 5 5 click 1")
                 Threading.Thread.Sleep(500)
                 Return True
