@@ -12,14 +12,10 @@ Imports Xunit
 Public Class AuctionPlayReaderTests
     Implements IDisposable
 
-    Private ReadOnly sDir As String = Path.Combine(Path.GetTempPath(), "AuctionPlayReaderTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly sDir As String = NewTempFolder("AuctionPlayReaderTests")
 
     Public Sub New()
-        Directory.CreateDirectory(sDir)
-        myVUstr(0) = "None" : myVUstr(1) = "NS" : myVUstr(2) = "EW" : myVUstr(3) = "All"
-        myChkDelimiter()
-        fDestroyPBNcollections()
-        fMakeNewPBNCollections()
+        ResetConverterState()
         myZeroPBNty()
     End Sub
 

@@ -11,25 +11,16 @@ Imports Xunit
 Public Class ConverterTests
     Implements IDisposable
 
-    Private Shared ReadOnly sDeals() As String = {
-        "N:A643.KJT8.92.AK3 2.653.QJT7.T9842 KQ97.Q9.AK54.J75 JT85.A742.863.Q6",
-        "N:AK862.T652.T7.KQ Q7.K3.AQ2.965432 9543.QJ984.83.J7 JT.A7.KJ9654.AT8",
-        "N:A3.J76.K7.AKT654 Q62.AKQ42.A865.3 K8754.53.J932.87 JT9.T98.QT4.QJ92",
-        "N:T7.AT65.KQ.T7654 KQ984.K83..QJ983 J62.Q72.JT8752.K A53.J94.A9643.A2"}
-    Private ReadOnly sDir As String = Path.Combine(Path.GetTempPath(), "ConverterTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly sDir As String = NewTempFolder("ConverterTests")
 
     Public Sub New()
-        Directory.CreateDirectory(sDir)
-        ' fInitialize, which fills these at start, is private to Main.
-        myVUstr(0) = "None" : myVUstr(1) = "NS" : myVUstr(2) = "EW" : myVUstr(3) = "All"
-        myChkDelimiter()
-        NewCollection()
-        For i As Integer = 1 To sDeals.Length
+        ResetConverterState()
+        For i As Integer = 1 To ConverterDeals.Length
             myZeroPBNty()
             nPBNty.PBNboard = CStr(i)
             nPBNty.PBNdealer = dealNo2Dealer(i)
             nPBNty.PBNvulnerable = dealNo2Vuln(i)
-            nPBNty.PBNdeal = sDeals(i - 1)
+            nPBNty.PBNdeal = ConverterDeals(i - 1)
             mySetPBNclsData(0)
         Next
     End Sub
@@ -38,21 +29,16 @@ Public Class ConverterTests
         Directory.Delete(sDir, True)
     End Sub
 
-    Private Shared Sub NewCollection()
-        fDestroyPBNcollections()
-        fMakeNewPBNCollections()
-    End Sub
-
     <Fact>
     Public Sub OxfordWriterIsReadBackToTheSameDeals()
         myFileOut = Path.Combine(sDir, "test.han")
         Assert.Equal(4, svOxf_bridge())
-        NewCollection()
+        ResetConverterState()
         myFileIn = myFileOut
         Assert.Equal(1, rdOxf_bridge())
         Assert.Equal(4, nPBNco.Count)
         For i As Integer = 1 To 4
-            Assert.Equal(sDeals(i - 1), nPBNco.Item(i).PBNdeal)
+            Assert.Equal(ConverterDeals(i - 1), nPBNco.Item(i).PBNdeal)
             Assert.Equal(dealNo2Dealer(i), nPBNco.Item(i).PBNdealer)
             Assert.Equal(dealNo2Vuln(i), nPBNco.Item(i).PBNvulnerable)
         Next
@@ -90,12 +76,12 @@ Public Class ConverterTests
                 For h As Integer = 0 To 3
                     sDeal &= sHand(h, 0) & "." & sHand(h, 1) & "." & sHand(h, 2) & "." & sHand(h, 3) & IIf(h < 3, " ", "")
                 Next
-                Assert.Equal(sDeals(i - 1), sDeal)
+                Assert.Equal(ConverterDeals(i - 1), sDeal)
                 sText = sRec.Substring(78)
             End If
             If iDupType <> 1 Then
                 ' The deal in 68 characters, then board, dealer and vulnerability in 10.
-                Assert.Equal(LSet(Mid(sDeals(i - 1), 3), 68), sText.Substring(0, 68))
+                Assert.Equal(LSet(Mid(ConverterDeals(i - 1), 3), 68), sText.Substring(0, 68))
                 Assert.Equal(LSet(Right("   " & i, 3) & " " & dealNo2Dealer(i) & " " & dealNo2Vuln(i), 10), sText.Substring(68, 10))
             End If
             If iDupType = -1 Then Assert.Equal(vbCrLf, sRec.Substring(156))

@@ -2,19 +2,6 @@
 Public Class DealChecksTests
     Private Const sDeal As String = "N:A643.KJT8.92.AK3 2.653.QJT7.T9842 KQ97.Q9.AK54.J75 JT85.A742.863.Q6"
 
-    ''' <summary>Clicks OK on a box titled sTitle, should one show within 30 seconds.</summary>
-    Private Shared Sub AnswerInBackground(sTitle As String)
-        Dim t As New Threading.Thread(Sub() AnswerBox(sTitle, "OK", 30))
-        t.IsBackground = True
-        t.Start()
-    End Sub
-
-    Private Shared Function NewFolder() As String
-        Dim sDir As String = Path.Combine(Path.GetTempPath(), "h15b_" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(sDir)
-        Return sDir
-    End Function
-
     <Fact>
     Public Sub CheckFlagsAreKeptForTheCaller()
         ' boards 1 and 1: a duplicate (2), not ascending (5); deals of the wrong length (4)
@@ -41,7 +28,7 @@ Public Class DealChecksTests
         mUpperM = 20
         iFirstDealOnPage(0) = 1
         iLastDealOnPage(0) = 1
-        AnswerInBackground("HandprintPBN")
+        AnswerLater("HandprintPBN", 30)
         fEndPointsLandscape(0)
         Assert.Equal({11.0, 11.0}, {xRI(1), xRI(2)})
         Assert.Equal({8.0, 8.0}, {yLO(1), yLO(2)})
@@ -49,14 +36,14 @@ Public Class DealChecksTests
 
     <Fact>
     Public Sub BracesAndCommentLinesLeaveTheFile()
-        Dim sDir As String = NewFolder()
+        Dim sDir As String = NewTempFolder("DealChecksTests")
         myFileIn = sDir & "\in.pbn"
         File.WriteAllText(myFileIn, "% PBN" & vbLf & "[Event ""Club""]" & vbLf & "; a comment line" & vbLf &
                           "[Board ""1""] {a note}" & vbCr & "[Dealer ""N""]" & vbLf)
         FileInputPath = sDir
         myFileFPin = "in"
         MyStarted = True
-        AnswerInBackground("INFO delcurly")
+        AnswerLater("INFO delcurly", 30)
         Assert.Equal(1, myDelCurly())
         Assert.Equal("% PBN" & vbCrLf & "[Event ""Club""]" & vbCrLf & "[Board ""1""]" & vbCrLf & "[Dealer ""N""]" & vbCrLf,
                      File.ReadAllText(sDir & "\in_nobrace.pbn"))
@@ -81,7 +68,7 @@ Public Class DealChecksTests
             " 3  8 S 10  430    -  4  4 3NT",
             " 4  9 N 11    -   50  0  8",
             " 5 10 N 11  450    -  7  1 4S  "}
-        Dim sDir As String = NewFolder()
+        Dim sDir As String = NewTempFolder("DealChecksTests")
         File.WriteAllText(sDir & "\rows.pbn", String.Join(vbCrLf, sLines) & vbCrLf)
         FileInputPath = sDir
         myFileFPin = "rows"
@@ -89,7 +76,7 @@ Public Class DealChecksTests
         iDealsToPrintBeg = 1
         iDealsToPrintEnd = 1
         Assert.True(initSP_StandardScoreHeaderTag())
-        AnswerInBackground("VELTAZO informs of error , this is shown only once")
+        AnswerLater("VELTAZO informs of error , this is shown only once", 30)
         Assert.True(fToResultArray(True, False))
         Assert.Equal({"  450    7 2", "  430    4 1", "  420    2 1", "  -50    0 1"},
                      {ArRe(0, 3) & ArSc(0, 3), ArRe(0, 4) & ArSc(0, 4), ArRe(0, 5) & ArSc(0, 5), ArRe(0, 6) & ArSc(0, 6)})
@@ -100,7 +87,7 @@ Public Class DealChecksTests
     Public Sub PbnWriterKeepsTagsDealAndPlay()
         ' read and written again: an unknown dealer, a matchpoint score, play lines with a comment line
         Dim sPlay As String = "CT C5 CQ CA" & vbCrLf & "; trick 9" & vbCrLf & "S2 S7 S5 SA"
-        Dim sDir As String = NewFolder()
+        Dim sDir As String = NewTempFolder("DealChecksTests")
         File.WriteAllText(sDir & "\in.pbn", "% PBN 2.1" & vbCrLf & "[Event ""Club""]" & vbCrLf & "[Board ""1""]" & vbCrLf &
                           "[Dealer ""?""]" & vbCrLf & "[Deal """ & sDeal & """]" & vbCrLf & "[Declarer ""N""]" & vbCrLf &
                           "[ScoreMP ""52""]" & vbCrLf & "[Play ""E""]" & vbCrLf & sPlay & vbCrLf)
@@ -113,7 +100,7 @@ Public Class DealChecksTests
         sDealInfoArr(4) = "1"
         MyStarted = True
         myFileOut = sDir & "\out.pbn"
-        AnswerInBackground("VELTAZO informs error in svpbn")
+        AnswerLater("VELTAZO informs error in svpbn", 30)
         Assert.Equal(1, svPBN(0))
         Dim sOut As String = File.ReadAllText(sDir & "\out.pbn")
         Assert.Contains("[Deal """ & sDeal & """]" & vbCrLf, sOut)

@@ -10,14 +10,10 @@ Imports Xunit
 Public Class DealFileReaderTests
     Implements IDisposable
 
-    Private ReadOnly sDir As String = Path.Combine(Path.GetTempPath(), "DealFileReaderTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly sDir As String = NewTempFolder("DealFileReaderTests")
 
     Public Sub New()
-        Directory.CreateDirectory(sDir)
-        myVUstr(0) = "None" : myVUstr(1) = "NS" : myVUstr(2) = "EW" : myVUstr(3) = "All"
-        myChkDelimiter()
-        fDestroyPBNcollections()
-        fMakeNewPBNCollections()
+        ResetConverterState()
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

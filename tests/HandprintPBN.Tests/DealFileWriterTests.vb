@@ -1,5 +1,4 @@
 Imports System.IO
-Imports System.Threading.Tasks
 Imports HandprintPBN
 Imports Xunit
 
@@ -10,19 +9,10 @@ Imports Xunit
 Public Class DealFileWriterTests
     Implements IDisposable
 
-    Private Shared ReadOnly sDeals() As String = {
-        "N:A643.KJT8.92.AK3 2.653.QJT7.T9842 KQ97.Q9.AK54.J75 JT85.A742.863.Q6",
-        "N:AK862.T652.T7.KQ Q7.K3.AQ2.965432 9543.QJ984.83.J7 JT.A7.KJ9654.AT8",
-        "N:A3.J76.K7.AKT654 Q62.AKQ42.A865.3 K8754.53.J932.87 JT9.T98.QT4.QJ92",
-        "N:T7.AT65.KQ.T7654 KQ984.K83..QJ983 J62.Q72.JT8752.K A53.J94.A9643.A2"}
-    Private ReadOnly sDir As String = Path.Combine(Path.GetTempPath(), "DealFileWriterTests_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly sDir As String = NewTempFolder("DealFileWriterTests")
 
     Public Sub New()
-        Directory.CreateDirectory(sDir)
-        myVUstr(0) = "None" : myVUstr(1) = "NS" : myVUstr(2) = "EW" : myVUstr(3) = "All"
-        myChkDelimiter()
-        fDestroyPBNcollections()
-        fMakeNewPBNCollections()
+        ResetConverterState()
         MyStarted = True
     End Sub
 
@@ -30,14 +20,14 @@ Public Class DealFileWriterTests
         Directory.Delete(sDir, True)
     End Sub
 
-    ''' <summary>Adds board iBoard with its deal from sDeals (a "?" deal for 0).</summary>
+    ''' <summary>Adds board iBoard with its deal from ConverterDeals (a "?" deal for 0).</summary>
     Private Shared Sub AddBoard(iBoard As Integer, iDeal As Integer, Optional sDeclarer As String = "?", Optional sContract As String = "?",
                                 Optional sAuction As String = "?", Optional sPlay As String = "?")
         myZeroPBNty()
         nPBNty.PBNboard = CStr(iBoard)
         nPBNty.PBNdealer = dealNo2Dealer(iBoard)
         nPBNty.PBNvulnerable = dealNo2Vuln(iBoard)
-        nPBNty.PBNdeal = If(iDeal = 0, "?", sDeals(iDeal - 1))
+        nPBNty.PBNdeal = If(iDeal = 0, "?", ConverterDeals(iDeal - 1))
         nPBNty.PBNdeclarer = sDeclarer
         nPBNty.PBNcontract = sContract
         nPBNty.PBNauction = sAuction
@@ -70,7 +60,7 @@ Public Class DealFileWriterTests
         Next
         myFileOut = Path.Combine(sDir, "test.ppl")
         ' Without the mends an error box shows; answer it so the test fails instead of waiting.
-        Task.Run(Function() AnswerBox("VELTAZO informs error in: start of svBridgeBaronPPL", "OK", 5))
+        AnswerLater("VELTAZO informs error in: start of svBridgeBaronPPL", 5)
         ' The program's log is open during the save and stays open.
         chkPrintLog_myValue = 1
         myMenuPath = sDir

@@ -10,13 +10,6 @@ Public Class OptimumTests
         Next
     End Sub
 
-    ''' <summary>Clicks OK on the box titled sTitle when it shows, while the test goes on.</summary>
-    Private Shared Sub AnswerLater(sTitle As String)
-        Dim t As New Threading.Thread(Sub() AnswerBox(sTitle, "OK", 20))
-        t.IsBackground = True
-        t.Start()
-    End Sub
-
     <Fact>
     Public Sub Ver2010SacrificesAgainstAGrandSlamInHigherStrains()
         myVUstr = {"None", "NS", "EW", "All"}
@@ -70,7 +63,7 @@ Public Class OptimumTests
         ' 12 most often, 13 gets -1 and 11 gets +1, as the box says
         iCountOfResults = {12, 12, 12, 13, 11, 11}
         ReDim iStartingScore(5)
-        AnswerLater("check this")
+        AnswerLater("check this", 20)
         Assert.True(fCalcMinscore(1))
         Assert.Equal({0, 0, 0, -1, 1, 1}, iStartingScore)
     End Sub
@@ -78,7 +71,7 @@ Public Class OptimumTests
     <Fact>
     Public Sub MinPositiveOfValuesAboveShortRange()
         Dim ar() As Integer = {0, 40000, 35000}
-        AnswerLater("VELTAZO informs")
+        AnswerLater("VELTAZO informs", 20)
         Assert.Equal(35000, myMinPositiveButNotZero(ar))
         Assert.Equal({0, 35000, 40000}, ar)
     End Sub

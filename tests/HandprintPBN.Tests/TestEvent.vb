@@ -59,6 +59,31 @@ Public Module TestEvent
         Return Regex.Replace(sIni, "(?m)^" & sKey & "=.*?(\r?)$", sKey & "=" & sValue.Replace("$", "$$") & "$1")
     End Function
 
+    ''' <summary>Four deals, boards 1 to 4, for the converters to write and read.</summary>
+    Public ReadOnly ConverterDeals() As String = {
+        "N:A643.KJT8.92.AK3 2.653.QJT7.T9842 KQ97.Q9.AK54.J75 JT85.A742.863.Q6",
+        "N:AK862.T652.T7.KQ Q7.K3.AQ2.965432 9543.QJ984.83.J7 JT.A7.KJ9654.AT8",
+        "N:A3.J76.K7.AKT654 Q62.AKQ42.A865.3 K8754.53.J932.87 JT9.T98.QT4.QJ92",
+        "N:T7.AT65.KQ.T7654 KQ984.K83..QJ983 J62.Q72.JT8752.K A53.J94.A9643.A2"}
+
+    ''' <summary>A new empty folder under the temp folder, its name starting with sName.</summary>
+    Public Function NewTempFolder(sName As String) As String
+        Dim sDir As String = Path.Combine(Path.GetTempPath(), sName & "_" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(sDir)
+        Return sDir
+    End Function
+
+    ''' <summary>
+    ''' The state the converters start from: the vulnerability names and delimiters that
+    ''' fInitialize, private to Main, fills at start, and an empty PBN collection.
+    ''' </summary>
+    Public Sub ResetConverterState()
+        myVUstr(0) = "None" : myVUstr(1) = "NS" : myVUstr(2) = "EW" : myVUstr(3) = "All"
+        myChkDelimiter()
+        fDestroyPBNcollections()
+        fMakeNewPBNCollections()
+    End Sub
+
     ''' <summary>Starts the program with mono; the caller waits or answers its boxes.</summary>
     Public Function StartProgram(sArgs As String, Optional sFolder As String = Nothing) As Process
         Dim psi As New ProcessStartInfo("mono", "HandprintPBN.exe " & sArgs)
@@ -96,6 +121,13 @@ Public Module TestEvent
         Loop
         Return False
     End Function
+
+    ''' <summary>Clicks OK on a box titled sTitle, should one show within iSeconds, while the test goes on.</summary>
+    Public Sub AnswerLater(sTitle As String, iSeconds As Integer)
+        Dim t As New Threading.Thread(Sub() AnswerBox(sTitle, "OK", iSeconds))
+        t.IsBackground = True
+        t.Start()
+    End Sub
 
     Private Function Xdotool(sArgs As String) As String
         Dim psi As New ProcessStartInfo("xdotool", sArgs)
