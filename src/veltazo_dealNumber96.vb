@@ -1,4 +1,4 @@
-Module Module1
+Module veltazo_dealNumber96
     Const iCardsDeck As Integer = 54
     Const iCardsHand As Integer = 13
 
