@@ -80,7 +80,7 @@ Partial Module veltazoMain
         bDeletePostscript = False
         Dim bdbg As Boolean = False
 
-        getcompiling.b64bit = IsSystem64Bit()
+        veltazo_startup.b64bit = IsSystem64Bit()
 
 
         bOK = fFillXchange()

@@ -1,4 +1,4 @@
-Module getcompiling
+Module veltazo_startup
     Public sInifileWithfolder As String
     Public b64bit As Boolean
     Public bGhostFound As Boolean
