@@ -312,14 +312,14 @@ myErrorHandler:
         Dim sExePath As String = My.Application.Info.DirectoryPath
 
         Dim myFilePath As String
-        Dim myNiceFileName As String
-        Dim myIrfanFile As String
+        Dim sGhostDllInSystem As String
+        Dim sGhostDllBesideExe As String
         ' The 64-bit Ghostscript DLL must be in System32 or beside the exe. Otherwise fInitialize
         ' returns False and Main exits.
-        myNiceFileName = myDelDouble(sSystem32path & "\gsdll64.dll")
-        myIrfanFile = myDelDouble(sExePath & "\gsdll64.dll")
+        sGhostDllInSystem = myDelDouble(sSystem32path & "\gsdll64.dll")
+        sGhostDllBesideExe = myDelDouble(sExePath & "\gsdll64.dll")
         bGhostFound = False
-        If File.Exists(myNiceFileName) Or File.Exists(myIrfanFile) Then
+        If File.Exists(sGhostDllInSystem) Or File.Exists(sGhostDllBesideExe) Then
             bGhostFound = True
         Else
             bGhostFound = False
@@ -349,7 +349,7 @@ myErrorHandler:
     End Function
     Private Function fLoad(ByVal bdbg As Boolean) As Int32
         '
-        Dim ff As String
+        Dim sIniFile As String
         Dim ffAll As String
         Dim ix As Int32
         Dim ch As Char
@@ -421,20 +421,20 @@ myErrorHandler:
                     ' because the user chose no file.
                     Do
                         frmForIniSelection.Show()
-                        ff = sInifileWithfolder
-                    Loop Until File.Exists(ff) Or ff = ""
+                        sIniFile = sInifileWithfolder
+                    Loop Until File.Exists(sIniFile) Or sIniFile = ""
                     frmForIniSelection.Close()
 
-                    If ff <> "" Then bExistsInifile = fIsThisOK(ff, True)
+                    If sIniFile <> "" Then bExistsInifile = fIsThisOK(sIniFile, True)
 
                 End If
                 If bExistsInifile Then
-                    iFind = InStrRev(ff, "\")
+                    iFind = InStrRev(sIniFile, "\")
                     If iFind > 0 Then
                         ' InStrRev gives the 1-based position of the last backslash, so taking
                         ' iFind - 1 characters drops the file name and that backslash:
                         ' "C:\ev\x.ini" gives "C:\ev".
-                        FileInputPath = ff.Substring(0, iFind - 1)
+                        FileInputPath = sIniFile.Substring(0, iFind - 1)
                         sTxtHeadArr(4) = FileInputPath
                     End If
 
@@ -1106,12 +1106,12 @@ eN_all_Error:
     ''' for the range to print.
     ''' </summary>
     Public Function fDealsPerA4Common(ByVal bALL) As Boolean
-        Dim iDealsFrom As String
+        Dim sStep As String
         Dim mShowMSG As String
         Dim imtp As Int32
 
         On Error GoTo myErrorHandler
-        iDealsFrom = "1"
+        sStep = "1"
         If bALL Then
             iDealAmount = 1 + CShort(sDealInfoArr(2)) - CShort(sDealInfoArr(1))
         Else
@@ -1126,7 +1126,7 @@ eN_all_Error:
             iPagesNeeded(imtp) = 1 + (iDealAmount - 1) \ iMaxDealCountOnA4(imtp)
         Next imtp
         bManualSelection = False
-        iDealsFrom = "fDealsPerA4Common  " & bHandPrintDefault & "   " & bFrontKGBhandPrint
+        sStep = "fDealsPerA4Common  " & bHandPrintDefault & "   " & bFrontKGBhandPrint
         ' iDealAmount indexes 160-slot tables and must lie in 1..160. A larger value raises an
         ' error into the handler below, which shows a message and returns False.
         pIndexToPageSize = iDealAmountToPageSizeIndex(iDealAmount)
@@ -1142,12 +1142,12 @@ eN_all_Error:
         mShowMSG = mShowMSG & "iMaxPerA4(iDealAmount): " & iMaxPerA4(iDealAmount) & vbCrLf
         mShowMSG = mShowMSG & "iDealAmount: " & iDealAmount & vbCrLf
         mShowMSG = mShowMSG & "iMaxDealsOnOneA4Paper: " & iMaxDealsOnOneA4Paper
-        iDealsFrom = "3a"
+        sStep = "3a"
 
         myRoutine = "fdealsperA4common succesfull exit from the routine"
         Return True
 myErrorHandler:
-        MsgBox("some error occured in fDealsperA4Common:" & vbCrLf & iDealsFrom, MsgBoxStyle.OkOnly, "error")
+        MsgBox("some error occured in fDealsperA4Common:" & vbCrLf & sStep, MsgBoxStyle.OkOnly, "error")
     End Function
     Public Function fSetSizes() As Boolean
         ' The arrays are indexed 0..17 by size index. Each entry gives one deal's X and Y size and
@@ -1250,7 +1250,6 @@ myErrorHandler:
     End Function
     Public Function fReadMakeable(ByVal bdbg As Boolean) As Boolean
         Dim ir As Int32
-        Dim str As String
         Dim sMemo As String
         Dim iHandle As Int32
 
@@ -1258,10 +1257,8 @@ myErrorHandler:
         Dim lpFile As String = myDelDouble(lpFileName)
 
 
-        Dim bDo As Boolean
         '
         lpFile = lpFile.Replace("#1#1", "#1")
-        bDo = bdbg
 
         If File.Exists(lpFile) Then
             ' A missing .kbl file stops the whole run: False goes back to Main, which exits.
@@ -1271,7 +1268,7 @@ myErrorHandler:
             MsgBox("Cannot continue without existing makeable file " & vbCrLf & lpFile, MsgBoxStyle.Critical, "exiting Handprint")
             GoTo mmExitFucn
         End If
-        If bDo Then
+        If bdbg Then
             Debug.Print("makeable file: " & lpFile)
         End If
         bOK = myParseMakeable_contractsVELTAZO(lpFile, True, False)
@@ -1284,13 +1281,12 @@ myErrorHandler:
             sMemo = sMemo & "deal ver2010   ver2011temp    ver2011" & vbCrLf
             For ir = 0 To 98
                 If Not sOptimum(ir) = "not calc." Then
-                    str = ""
                     ' Deal numbers 1..99 print as two digits ("05"). Each result is right-aligned
                     ' and cut to its last 6, 12 or 12 characters.
                     sMemo = sMemo & Right("00" & (ir + 1), 2) & _
                                     "  " & Right("          " & sOptimumVer2010(ir), 6) & _
                                     Right("                " & sOptimumVer2011Temp(ir), 12) & _
-                                    Right("                " & sOptimum(ir), 12) & str & vbCrLf
+                                    Right("                " & sOptimum(ir), 12) & vbCrLf
                 End If
             Next ir
             Dim lpFileNameCompare As String = sFileEventDumpPath & "\OptimumCompare.txt"
@@ -1821,8 +1817,8 @@ myErrorHandler:
 
         If bAsk Then
             iTest = MsgBox(s, MsgBoxStyle.Critical + MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Is this ok?")
-            ' 6 is the Yes button (vbYes). Any other answer leaves False.
-            If iTest = 6 Then fIsThisOK = True
+            ' Any answer other than Yes leaves False.
+            If iTest = vbYes Then fIsThisOK = True
         Else
             MsgBox(s, MsgBoxStyle.Information, "Just info about inifile")
         End If
