@@ -7,7 +7,7 @@ Public Module veltazo_error
     Public myRoutine, myRoutinePrev As String
     Public BugPlace As String
 
-    Public xxxxx As Object
+    Public resourceOwner As Object
     Public myroutine2 As String
 
     Public Function initError(ByRef aa As String) As Boolean
@@ -43,7 +43,7 @@ L0:
         On Error GoTo Error_Handler
 
         GetErrorTextFromResource =
-        xxxxx.Resources.ResourceManager.GetString("str" & ErrorNum)
+        resourceOwner.Resources.ResourceManager.GetString("str" & ErrorNum)
 
 ' Also reached on success by falling through, hence the check of Err.Number.
 Error_Handler:
