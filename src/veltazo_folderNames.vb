@@ -172,15 +172,14 @@ Public Module veltazo_folderNames
 
         Exit Function
 errHandler:
-        ' MsgBox results 3, 4 and 5 are Abort, Retry and Ignore. Retry runs the failing line
-        ' again, Ignore goes on at the next line, and Abort leaves the function with whatever
-        ' return value is already set.
+        ' Retry runs the failing line again, Ignore goes on at the next line, and Abort leaves
+        ' the function with whatever return value is already set.
         theAns = MsgBox(Err.Description & myErrPr, myBTN, "VELTAZO informs error in: " & myRoutine)
         Select Case theAns
-            Case 3 'exit
-            Case 4 'retry(resume)
+            Case vbAbort
+            Case vbRetry
                 Resume
-            Case 5 'ignore
+            Case vbIgnore
                 Resume Next
         End Select
     End Function
@@ -390,9 +389,8 @@ errHandler:
         getEnvironments = ""
         strMsg = ""
 
-        ' Lists at most 30 entries, because CSIDL_COMMON_ALTSTARTUP is &H1E. It stops earlier at
-        ' the first empty entry.
-        For intCount = 1 To CSIDL_COMMON_ALTSTARTUP
+        ' Lists at most 30 entries. It stops earlier at the first empty entry.
+        For intCount = 1 To 30
             strTemp = Environ(intCount)
             strMsg = strMsg & strTemp & vbCrLf
             If strTemp = "" Then Exit For
