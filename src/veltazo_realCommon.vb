@@ -1047,7 +1047,7 @@ LocalError:
 
         retval = GetDesktopWindow
         If bdbg Then Debug.WriteLine("desktopwindowshandle " & retval.ToString)
-        retval = ShellExecute(retval, "Open", fName, "", sDirectory, 1)
+        retval = ShellExecute(retval, "Open", fName, "", sDirectory, SW_SHOWNORMAL)
         If bdbg Then Debug.WriteLine("fLaunchAssociatedFilex " & retval & "  " & fName)
         ' Return values below 32 are passed to fLaunchErrorCodes for a message, and the function
         ' returns False.
@@ -1062,7 +1062,7 @@ LocalError:
 
     Public Function fLaunchWeb(ByRef fName As String) As Boolean
         Dim retval As Integer
-        retval = ShellExecute(GetDesktopWindow, "Open", fName, "", "http://", 1)
+        retval = ShellExecute(GetDesktopWindow, "Open", fName, "", "http://", SW_SHOWNORMAL)
         If retval < 32 Then
             fLaunchWeb = False
             bOK = fLaunchErrorCodes(retval, fName)
@@ -1145,27 +1145,26 @@ LocalError:
         Return lResult
     End Function
     Public Function fCheckConnectionWithPing() As Boolean
-        Dim Ret As Integer
         Dim hINet As Integer, hContext As Integer
         Dim sBlank As String
         Dim iFlag As Integer
 
         ' Lets pending UI messages run before the blocking WinINet calls.
         Application.DoEvents()
-        Ret = InternetOpen(My.Application.Info.Title, INTERNET_OPEN_TYPE_PRECONFIG, vbNullString, vbNullString, 0)
+        hINet = InternetOpen(My.Application.Info.Title, INTERNET_OPEN_TYPE_PRECONFIG, vbNullString, vbNullString, 0)
 
-        If Ret Then
+        If hINet Then
             sBlank = vbNullString
             ' No cache write plus reload forces a real request, so a cached page cannot make the
             ' machine look online.
             iFlag = INTERNET_FLAG_NO_CACHE_WRITE Or _
             INTERNET_FLAG_RELOAD Or _
             INTERNET_FLAG_KEEP_CONNECTION
-            hContext = InternetOpenUrl(Ret, "http://www.funet.fi", sBlank, 0, _
+            hContext = InternetOpenUrl(hINet, "http://www.funet.fi", sBlank, 0, _
                        iFlag, 0)
             If hContext Then Call InternetCloseHandle(hContext)
         End If
-        Call InternetCloseHandle(Ret)
+        Call InternetCloseHandle(hINet)
         ' True only if the URL handle could be opened; both handles are already closed.
         Return hContext <> 0
 
