@@ -449,7 +449,7 @@ Class clsRegistryAccess
         End If
 
         hKey = GetKeys(sPath, sKey)
-        Dim sTemp As Integer
+        Dim iByte As Integer
 
         sValue = StrToBin(sValue)
 
@@ -460,8 +460,8 @@ Class clsRegistryAccess
             iLen = Len(sValue)
             ' ReDim ARR_DATI(iLen) gives indexes 0 to iLen, and the bytes go into 1 to iLen.
             ReDim ARR_DATI(iLen)
-            For sTemp = 1 To iLen
-                ARR_DATI(sTemp) = CByte(Asc(Mid(sValue, sTemp, 1)))
+            For iByte = 1 To iLen
+                ARR_DATI(iByte) = CByte(Asc(Mid(sValue, iByte, 1)))
             Next
 
             ' With no data the array is regrown so ARR_DATI(1) exists to be passed. cbData stays
