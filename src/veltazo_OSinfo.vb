@@ -146,13 +146,13 @@ Module veltazo_OSinfo
         ' Only a return of exactly 1 counts as success; any other value sends the work to the
         ' fallback path.
         TestNtOK = IIf(retVal = 1, True, False)
-        Dim Quit As Boolean = False
+        Dim bGotInfo As Boolean = False
         If TestNtOK Then
-            Quit = fGetSystemInfoNT()
+            bGotInfo = fGetSystemInfoNT()
         Else
-            Quit = fGetSystemInfo98()
+            bGotInfo = fGetSystemInfo98()
         End If
-        Return Quit
+        Return bGotInfo
 ' Abort falls through to End Function and returns the current result, Retry reruns the failing
 ' line, and Ignore continues with the next line.
 errGestione:
