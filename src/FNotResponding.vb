@@ -113,7 +113,7 @@ Public Class FNotResponding
         eventArgs.Cancel = Cancel
     End Sub
 
-    Private Sub Timer1_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer.Tick
+    Private Sub Timer_Tick(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Timer.Tick
         On Error Resume Next
         '
         If Not (veltazo_BOSprocesses.bFNot_isShown) Then

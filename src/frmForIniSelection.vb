@@ -1,6 +1,6 @@
 Public Class frmForIniSelection
 
-    Private Sub Form1_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmForIniSelection_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim sAppPath As String
         sAppPath = Application.StartupPath
         '
