@@ -32,17 +32,17 @@ Module veltazo_registry
         Dim second As Boolean
         Dim third As Boolean
 
-        Dim iKVer As Integer
-        Dim iKKey As Integer
+        Dim iExtDefault As Integer
+        Dim iExtKey As Integer
 
-        Dim iSVer As Integer
-        Dim iSKey As Integer
+        Dim iWriteHKCR As Integer
+        Dim iWriteHKLM As Integer
 
-        Dim iCUVer As Integer
-        Dim iCUKey As Integer
+        Dim iIconValue As Integer
+        Dim iIconKey As Integer
 
-        Dim iCSVer As Integer
-        Dim iCSKey As Integer
+        Dim iIconDefault As Integer
+        Dim iExtValue As Integer
 
         'HKEY_LOCAL_MACHINE\SOFTWARE\Classes\.pbn
         'HKEY_LOCAL_MACHINE\SOFTWARE\Classes\.pbn\Defaulticon
@@ -59,35 +59,35 @@ Module veltazo_registry
         ' HKLM\SOFTWARE\Classes\.pbn\DefaultIcon
         ' HKLM\SOFTWARE\Classes\.pbn (Default) "Vugraph.Document"
         ' HKLM\SOFTWARE\Classes\.pbn
-        iKVer = 0
-        iKKey = 0
+        iExtDefault = 0
+        iExtKey = 0
 
-        iSVer = 0
-        iSKey = 0
+        iWriteHKCR = 0
+        iWriteHKLM = 0
 
-        iCUVer = 0
-        iCSVer = 0
-        iCUKey = 0
-        iCSKey = 0
+        iIconValue = 0
+        iIconDefault = 0
+        iIconKey = 0
+        iExtValue = 0
 
         ' The unnamed value is removed both as "" and as "(Default)", so whichever name KillValue
         ' accepts is covered.
-        iCUVer = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn\Defaulticon", "")
-        iCSVer = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn\Defaulticon", "(Default)")
-        iCUKey = veltazoREG.KillKey("HKLM\SOFTWARE\Classes\.pbn\DefaultIcon")
+        iIconValue = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn\Defaulticon", "")
+        iIconDefault = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn\Defaulticon", "(Default)")
+        iIconKey = veltazoREG.KillKey("HKLM\SOFTWARE\Classes\.pbn\DefaultIcon")
 
-        iCSKey = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn", "")  ' is (Default) for key, but "" for value...
-        iKVer = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn", "(Default)")
-        iKKey = veltazoREG.KillKey("HKLM\SOFTWARE\Classes\.pbn\")
+        iExtValue = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn", "")  ' is (Default) for key, but "" for value...
+        iExtDefault = veltazoREG.KillValue("HKLM\SOFTWARE\Classes\.pbn", "(Default)")
+        iExtKey = veltazoREG.KillKey("HKLM\SOFTWARE\Classes\.pbn\")
 
         ' A zero from any of the six calls makes first False. The second block below follows the
         ' same rule.
-        first = IIf((iCUVer = 0 Or
-                    iCSVer = 0 Or
-                    iCUKey = 0 Or
-                    iCSKey = 0 Or
-                    iKVer = 0 Or
-                    iKKey = 0), False, True)
+        first = IIf((iIconValue = 0 Or
+                    iIconDefault = 0 Or
+                    iIconKey = 0 Or
+                    iExtValue = 0 Or
+                    iExtDefault = 0 Or
+                    iExtKey = 0), False, True)
 
         ''''''''''''''''''''''''''''''''''''
         'HKCR\.pbn\Defaulticon DefaultIcon (Value Not Set)
@@ -95,39 +95,39 @@ Module veltazo_registry
         'HKCR\.pbn\DefaultIcon
         'HKCR\.pbn (Default) "Vugraph.Document"
         'HKCR\.pbn
-        iKVer = 0
-        iKKey = 0
+        iExtDefault = 0
+        iExtKey = 0
 
-        iSVer = 0
-        iSKey = 0
+        iWriteHKCR = 0
+        iWriteHKLM = 0
 
-        iCUVer = 0
-        iCSVer = 0
-        iCUKey = 0
-        iCSKey = 0
+        iIconValue = 0
+        iIconDefault = 0
+        iIconKey = 0
+        iExtValue = 0
 
-        iCUVer = veltazoREG.KillValue("HKCR\.pbn\Defaulticon", "")
-        iCSVer = veltazoREG.KillValue("HKCR\.pbn\Defaulticon", "(Default)")
-        iCUKey = veltazoREG.KillKey("HKCR\.pbn\DefaultIcon")
+        iIconValue = veltazoREG.KillValue("HKCR\.pbn\Defaulticon", "")
+        iIconDefault = veltazoREG.KillValue("HKCR\.pbn\Defaulticon", "(Default)")
+        iIconKey = veltazoREG.KillKey("HKCR\.pbn\DefaultIcon")
 
-        iCSKey = veltazoREG.KillValue("HKCR\.pbn", "")  ' is (Default) for key, but "" for value...
-        iKVer = veltazoREG.KillValue("HKCR\.pbn", "(Default)")
-        iKKey = veltazoREG.KillKey("HKCR\.pbn")
+        iExtValue = veltazoREG.KillValue("HKCR\.pbn", "")  ' is (Default) for key, but "" for value...
+        iExtDefault = veltazoREG.KillValue("HKCR\.pbn", "(Default)")
+        iExtKey = veltazoREG.KillKey("HKCR\.pbn")
 
-        second = IIf((iCUVer = 0 Or
-                    iCSVer = 0 Or
-                    iCUKey = 0 Or
-                    iCSKey = 0 Or
-                    iKVer = 0 Or
-                    iKKey = 0), False, True)
+        second = IIf((iIconValue = 0 Or
+                    iIconDefault = 0 Or
+                    iIconKey = 0 Or
+                    iExtValue = 0 Or
+                    iExtDefault = 0 Or
+                    iExtKey = 0), False, True)
 
         ''''''''''''''''''''''''''''''''''''
 
-        iSKey = veltazoREG.WriteString("HKLM\SOFTWARE\Classes\.pbn", "@", "WordPad.exe")
-        iSVer = veltazoREG.WriteString("HKCR\.pbn", "@", "WordPad.exe")
+        iWriteHKLM = veltazoREG.WriteString("HKLM\SOFTWARE\Classes\.pbn", "@", "WordPad.exe")
+        iWriteHKCR = veltazoREG.WriteString("HKCR\.pbn", "@", "WordPad.exe")
 
-        third = IIf((iSKey = 0 Or
-                    iSVer = 0), False, True)
+        third = IIf((iWriteHKLM = 0 Or
+                    iWriteHKCR = 0), False, True)
 
         ''''''''''''''''''''''''''''''''''''
         Return first And second And third
