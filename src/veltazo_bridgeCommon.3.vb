@@ -16,13 +16,13 @@ Partial Public Module veltazo_bridgeCommon
         Dim dbgl As Integer
 
         dbgl = dnu
-        j = True
-        k = True
-        l = True
+        bNoScoreTableBoxes = True
+        bNoTotalScoreBoxes = True
+        bNoOptimumBoxes = True
 #If DEBUG Then
         ' The error handler is active only in DEBUG builds; in other builds runtime errors go to
         ' the caller. On a handled error the function returns False, and the message box appears
-        ' only for the first failure, since m stays True afterwards.
+        ' only for the first failure, since bParseErrorShown stays True afterwards.
         On Error GoTo L0
 #End If
         Dim index As Integer, c As Integer, notNumber2 As Boolean, a0 As String, tagValue As String, a1 As String
@@ -565,10 +565,10 @@ Partial Public Module veltazo_bridgeCommon
                 Debug.WriteLineIf(flagShow2, "scoretable in parsepbn " & dbgl.ToString & vbCrLf & mPBNscrT(dbgl - 1))
             End If
 
-            If Not j Then
+            If Not bNoScoreTableBoxes Then
                 MsgBox("--->" & myPBNscoreHeader & "<----", Microsoft.VisualBasic.MsgBoxStyle.OkOnly, "scoreheader info")
                 index = MsgBox("--->" & myPBNscoreTable & "<----", myBTN, "scoretable info")
-                If index = MsgBoxResult.Abort Then j = True
+                If index = MsgBoxResult.Abort Then bNoScoreTableBoxes = True
             End If
 
             Debug.WriteLineIf(flagShow, "end of parse scoretable")
@@ -595,10 +595,10 @@ Partial Public Module veltazo_bridgeCommon
 
             End If
             nPBNty.PBNtotalScoreTable = myPBNtotalScoreTable
-            If Not k Then
+            If Not bNoTotalScoreBoxes Then
                 MsgBox("--->" & myPBNtotalScoreHeader & "<----", Microsoft.VisualBasic.MsgBoxStyle.OkOnly, "totalscoreheader info")
                 index = MsgBox("--->" & Microsoft.VisualBasic.Left(myPBNtotalScoreTable, 200) & vbCrLf & vbCrLf & Microsoft.VisualBasic.Right(myPBNtotalScoreTable, 200) & "<---", myBTN, "totalscoretable info")
-                If index = MsgBoxResult.Abort Then k = True
+                If index = MsgBoxResult.Abort Then bNoTotalScoreBoxes = True
             End If
         End If
 
@@ -655,11 +655,11 @@ Partial Public Module veltazo_bridgeCommon
             mPBNopti(dbgl - 1) = tagValue
         End If
 
-        If Not l Then
+        If Not bNoOptimumBoxes Then
             MsgBox(myPBNoptimumScore, Microsoft.VisualBasic.MsgBoxStyle.OkOnly, "myPBNoptimumScore info")
             MsgBox(myPBNoptimumResultHeader, Microsoft.VisualBasic.MsgBoxStyle.OkOnly, "myPBNoptimumResultHeader info")
             index = MsgBox(myPBNoptimumResultTable, myBTN, "myPBNoptimumResultTable info")
-            If index = MsgBoxResult.Abort Then l = True
+            If index = MsgBoxResult.Abort Then bNoOptimumBoxes = True
         End If
 
         ' With no score table header in this record, the header becomes the placeholder "###""]"
@@ -687,9 +687,9 @@ Partial Public Module veltazo_bridgeCommon
 
 L0:
 
-        If Not m Then
+        If Not bParseErrorShown Then
             MsgBox("error in function fParsePBN" & vbCrLf & "error place: " & a0 & vbCrLf & "deal number: " & CStr(dbgl) & vbCrLf & a1, MsgBoxStyle.Critical, "This error message is shown only once, informs VELTAZO ")
-            m = True
+            bParseErrorShown = True
         End If
         Exit Function
 

@@ -5,8 +5,8 @@ Partial Public Module veltazo_bridgeCommon
 
 #Region " data "
     Private n As Integer 'number of deals in pbn file/board set
-    ' flags of fParsePBN: its debug boxes are shown while j, k and l are False, its error box once while m is False
-    Private j, k, l, m As Boolean
+    ' flags of fParsePBN: each kind of its debug boxes shows only while its flag is False, its error box only once
+    Private bNoScoreTableBoxes, bNoTotalScoreBoxes, bNoOptimumBoxes, bParseErrorShown As Boolean
 
 #End Region
 
