@@ -4,7 +4,7 @@ Imports System.IO
 Partial Public Module veltazo_bridgeCommon
 
 #Region " data "
-    Private n As Integer 'number of deals in pbn file/board set
+    Private iNoSvPBNBoxes As Integer ' -1 (True) stops svPBN's debug boxes
     ' flags of fParsePBN: each kind of its debug boxes shows only while its flag is False, its error box only once
     Private bNoScoreTableBoxes, bNoTotalScoreBoxes, bNoOptimumBoxes, bParseErrorShown As Boolean
 

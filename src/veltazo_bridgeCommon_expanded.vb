@@ -31,7 +31,7 @@ Partial Public Module veltazo_bridgeCommon
             Exit Function
         End If
 
-        n = -1
+        iNoSvPBNBoxes = -1
 
         bOK = fSetPBNmessages()
 
@@ -162,15 +162,15 @@ Partial Public Module veltazo_bridgeCommon
             Else
                 nPBNty.PBNevent = Params(5)
             End If
-            ' Not n is bitwise, so it is zero only when n is -1. These diagnostic boxes show
-            ' whenever n holds anything else, and choosing Abort sets n back to -1 so later boards
-            ' skip them.
-            If Not ((Not n) = 0) Then
+            ' Not iNoSvPBNBoxes is bitwise, so it is zero only when iNoSvPBNBoxes is -1. These
+            ' diagnostic boxes show whenever it holds anything else, and choosing Abort sets it back
+            ' to -1 so later boards skip them.
+            If Not ((Not iNoSvPBNBoxes) = 0) Then
                 MsgBox(myPBNtotalScoreHeader, , "svpbn totalscoreheader info")
                 MsgBox(Strings.Left(myPBNtotalScoreTable, 200) & vbCrLf & vbCrLf & Strings.Right(myPBNtotalScoreTable, 200) & "<---", , "svpbn totalscoretable info")
                 MsgBox(nPBNty.PBNscoreHeader, , "svpbn scoreheader info")
                 myAnsB = MsgBox(nPBNty.PBNscoreTable, myBTN, "svpbn scoretable info")
-                If myAnsB = vbAbort Then n = -1
+                If myAnsB = vbAbort Then iNoSvPBNBoxes = -1
             End If
 
             ' Boards outside the range from sDealInfoArr(3) to sDealInfoArr(4) are not written but
