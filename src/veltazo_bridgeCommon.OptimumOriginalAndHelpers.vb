@@ -3,9 +3,9 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Partial Public Module veltazo_bridgeCommon
     
-    'global parameters for hands, vul data, etc....
-    Private ag As Boolean 'for error msg.
-    Private ah As Integer
+    ' fGetIndexToiScoreFortricks' error box, shown once, and its result
+    Private bIndexErrorShown As Boolean
+    Private iScoreTabIndex As Integer
 
     ''' <summary>
     ''' Fills sOptimumOriginal for all mXDeX slots from sMakeableData. Returns True when the loop
@@ -580,30 +580,30 @@ ErrorHandler:
             ' Index = 5*(level-1) + suit offset (C 0, D 1, H 2, S 3, N 4), range 0 to 34. 3H gives
             ' 5*2+2 = 12.
             Case "N"
-                ah = 5 * (iLevel - 1) + 4
+                iScoreTabIndex = 5 * (iLevel - 1) + 4
             Case "S"
-                ah = 5 * (iLevel - 1) + 3
+                iScoreTabIndex = 5 * (iLevel - 1) + 3
             Case "H"
-                ah = 5 * (iLevel - 1) + 2
+                iScoreTabIndex = 5 * (iLevel - 1) + 2
             Case "D"
-                ah = 5 * (iLevel - 1) + 1
+                iScoreTabIndex = 5 * (iLevel - 1) + 1
             Case "C"
-                ah = 5 * (iLevel - 1) + 0
+                iScoreTabIndex = 5 * (iLevel - 1) + 0
             ' An unknown strain letter gives -1.
             Case Else
-                ah = -1
+                iScoreTabIndex = -1
         End Select
 
-        fGetIndexToiScoreFortricks = ah
+        fGetIndexToiScoreFortricks = iScoreTabIndex
         Exit Function
 ErrorHandler:
-        ' ag is set only below and never cleared here, so after the first error later ones return
-        ' without a message.
-        If ag = True Then
+        ' bIndexErrorShown is set only below and never cleared here, so after the first error later
+        ' ones return without a message.
+        If bIndexErrorShown = True Then
             Exit Function
         End If
         MsgBox("error in " & vbCrLf & "fGetIndexToiScoreFortricks" & "iLevel " & iLevel & " " & sSuitx & vbCrLf & Len(sSuitx), MsgBoxStyle.OkOnly, "veltazo info")
-        ag = True
+        bIndexErrorShown = True
     End Function
 
     Private Function fGetContractFromIndex(ByRef iIndex As Object) As Integer
