@@ -50,8 +50,7 @@ Partial Public Module veltazo_bridgeCommon
 
         veltazo_error.myRoutine = "CalcOptimumResult"
         On Error GoTo ErrorHandler
-        ' 159 matches mXDeX - 1 and must change with it.
-        For k = 0 To 159
+        For k = 0 To mXDeX - 1
             iscores(k) = False
         Next k
         ThedealNo = 0
@@ -628,7 +627,7 @@ ErrorHandler:
             If iCMK = 11 And (sSuity = "C" Or sSuity = "D") Then
                 fCanBid = iCMK
             Else
-                If iCMK >= NTaddT And (sSuity = "H" Or sSuity = "S") Then
+                If iCMK >= 10 And (sSuity = "H" Or sSuity = "S") Then
                     fCanBid = iCMK
                 ElseIf iCMK >= 9 And sSuity = "N" Then
                     fCanBid = iCMK

@@ -460,14 +460,14 @@ myErrLbl3:
         theAns = MsgBox(Err.Description & myErrPr & _
             vbCrLf & "at deal" & i & vbCrLf & "ii:" & ii & myErrLoc & vbCrLf & s4, myBTN, _
             "VELTAZO informs error in: " & myErrLoc)
-        ' MsgBox returns 3 for Abort, which falls through and returns False; Retry reruns the
-        ' failing statement and Ignore carries on after it.
+        ' Abort falls through and returns False; Retry reruns the failing statement and Ignore
+        ' carries on after it.
         Select Case theAns
 
-            Case 3 'MsgBoxResult.Abort
-            Case 4 'MsgBoxResult.Retry
+            Case vbAbort
+            Case vbRetry
                 Resume
-            Case 5 'MsgBoxResult.Ignore
+            Case vbIgnore
                 Resume Next
         End Select
 

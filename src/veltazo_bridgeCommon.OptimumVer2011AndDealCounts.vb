@@ -507,11 +507,11 @@ Pro_Error:
         theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "at deal" & ii & vbCrLf & "ii:" & i5 & vbCrLf & myfunc & vbCrLf & vbCrLf & s,
                         myBTN, "VELTAZO informs error")
         Select Case theAns
-            Case 3
+            Case vbAbort
                 Exit Function
-            Case 4
+            Case vbRetry
                 Resume
-            Case 5
+            Case vbIgnore
                 Resume Next
             Case Else
                 Exit Function
@@ -620,11 +620,11 @@ Pro_Error:
         theAns = MsgBox(Err.Description & myErrPr & vbCrLf & ss, myBTN,
                         "VELTAZO informs error in: " & myRoutine)
         Select Case theAns
-            Case 3
+            Case vbAbort
                 Exit Function
-            Case 4
+            Case vbRetry
                 Resume
-            Case 5
+            Case vbIgnore
                 Resume Next
             Case Else
                 Exit Function

@@ -46,9 +46,7 @@ Partial Public Module veltazo_bridgeCommon
         teststr = ""
         failStep = "start"
         failStep = "before for " & iDealsToPrintBeg - 1 & "   " & iDealsToPrintBeg + iDealsToPrint - 2
-        ' The bound matches mXDeX; sOptimumVer2011Temp and the third dimension of sMakeableData
-        ' need at least 160 slots.
-        For ii = 0 To 159
+        For ii = 0 To mXDeX - 1
             failtest = "CalcoptimumNewIdeatemp for"
 
             undertricks(ii) = False
