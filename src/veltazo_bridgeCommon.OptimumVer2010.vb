@@ -91,14 +91,14 @@ Partial Public Module veltazo_bridgeCommon
         Dim D0, N0, E, W As Integer
         Dim bNSvul As Boolean
         Dim bEWvul As Boolean
-        Dim myVulNSxx As Integer
-        Dim myVulEWxx As Integer
-        Dim yna(5) As Integer
+        Dim iStrainRankNS As Integer
+        Dim iStrainRankEW As Integer
+        Dim iTricksNS(5) As Integer
         Dim myosNS As String
         Dim h0 As Integer
         Dim myosEW As String
         Dim h1 As Integer
-        Dim ynb(5) As Integer
+        Dim iTricksEW(5) As Integer
         Dim myos000 As String
         Dim myos001 As String
         Dim h2, h3, h4, h5, h6, h7 As Integer
@@ -181,7 +181,7 @@ Partial Public Module veltazo_bridgeCommon
 
                     End If
                     If E >= D0 Then veltazoSwap(D0, E)
-                    yna(ii) = D0
+                    iTricksNS(ii) = D0
 
                     If sMakeableData(ii, 3, i) <> "-" _
                                And sMakeableData(ii, 3, i) <> "?" Then
@@ -200,19 +200,19 @@ Partial Public Module veltazo_bridgeCommon
 
                     End If
                     If W >= N0 Then veltazoSwap(N0, W)
-                    ynb(ii) = N0
+                    iTricksEW(ii) = N0
 
                 Next 'strains in contract loop via ii
                 For ii = 1 To 5
-                    If yna(ii) >= 7 Then bPassedOut = False
-                    If ynb(ii) >= 7 Then bPassedOut = False
+                    If iTricksNS(ii) >= 7 Then bPassedOut = False
+                    If iTricksEW(ii) >= 7 Then bPassedOut = False
                 Next
                 h4 = -9999
                 h5 = -9999
 
                 For ii = 5 To 1 Step -1
                     s3 = Mid(myContract, ii, 1)
-                    D0 = yna(ii)
+                    D0 = iTricksNS(ii)
                     If D0 >= 7 Then
                         h0 = CalcScore(s3, bNSvul, D0 - 6, D0, False, False)
                     Else
@@ -227,12 +227,12 @@ Partial Public Module veltazo_bridgeCommon
                     ' 5.
                     If h0 >= h4 Then
                         h4 = h0
-                        h2 = yna(ii)
+                        h2 = iTricksNS(ii)
                         h3 = 6 - ii
                         myos000 = s3
                     End If
 
-                    W = ynb(ii)
+                    W = iTricksEW(ii)
                     If W >= 7 Then
                         h1 = CalcScore(s3, bEWvul, W - 6, W, False, False)
                     Else
@@ -241,7 +241,7 @@ Partial Public Module veltazo_bridgeCommon
                     End If
                     If h1 >= h5 Then
                         h5 = h1
-                        h6 = ynb(ii)
+                        h6 = iTricksEW(ii)
                         h7 = 6 - ii
                         myos001 = s3
                     End If
@@ -254,15 +254,15 @@ Partial Public Module veltazo_bridgeCommon
                     s3 = Mid(myContract, ii, 1)
                     ' Again >= lets the higher strain win a tie, e.g. 10 tricks in both H and NT
                     ' picks NT with rank 5.
-                    If yna(ii) >= myvns Then
-                        myvns = yna(ii)
+                    If iTricksNS(ii) >= myvns Then
+                        myvns = iTricksNS(ii)
                         myosNS = s3
-                        myVulNSxx = 6 - ii
+                        iStrainRankNS = 6 - ii
                     End If
-                    If ynb(ii) >= myvew Then
-                        myvew = ynb(ii)
+                    If iTricksEW(ii) >= myvew Then
+                        myvew = iTricksEW(ii)
                         myosEW = s3
-                        myVulEWxx = 6 - ii
+                        iStrainRankEW = 6 - ii
                     End If
 
                 Next
@@ -286,9 +286,9 @@ Partial Public Module veltazo_bridgeCommon
                 If myvns > myvew Then 'NS have higher card count of NS EW
                     bNShasBest = True
                 ElseIf myvns = myvew Then 'High NS holding is bid first
-                    If myVulNSxx > myVulEWxx Then
+                    If iStrainRankNS > iStrainRankEW Then
                         bNShasBest = True
-                    ElseIf myVulNSxx = myVulEWxx Then
+                    ElseIf iStrainRankNS = iStrainRankEW Then
                         s = UCase(dealNo2Dealer(i - 1))
                         If s = "N" Or s = "S" Then bNShasBest = True
                     End If
@@ -307,7 +307,7 @@ Partial Public Module veltazo_bridgeCommon
                         s4 = " seven NS opt" & vbCrLf
                         For ii = 1 To 5 - h3
                             s3 = Mid(myContract, ii, 1)
-                            etc = CalcScore(s3, bEWvul, 7, ynb(ii), True, False)
+                            etc = CalcScore(s3, bEWvul, 7, iTricksEW(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrOPTNS & vbCrLf
                             If etc > isacrOPTNS Then
                                 isacrOPTNS = etc
@@ -317,7 +317,7 @@ Partial Public Module veltazo_bridgeCommon
                         ' A competing strain that ranks above the NS contract can be bid at the
                         ' same level (h2); an equal or lower strain must go one level higher,
                         ' hence 1 + h2.
-                        If myVulEWxx > h3 Then
+                        If iStrainRankEW > h3 Then
                             s4 = "greater NS opt" & vbCrLf
                             isacrOPTNS = fOptimumWrapper(myosEW, bEWvul, h2, myvew)
                             s4 = s4 & "isacr: " & isacrOPTNS & vbCrLf
@@ -328,21 +328,21 @@ Partial Public Module veltazo_bridgeCommon
                         End If
                     End If
                     isacrHighNS = -9999
-                    If myvns = 13 And myVulNSxx = 5 Then
+                    If myvns = 13 And iStrainRankNS = 5 Then
                         isacrHighNS = -9999
                         s4 = "7nt NS high isacrhighNS: " & isacrHighNS & vbCrLf
                     ElseIf myvns = 13 Then
                         s4 = " seven NS high" & vbCrLf
-                        For ii = 1 To 5 - myVulNSxx
+                        For ii = 1 To 5 - iStrainRankNS
                             s3 = Mid(myContract, ii, 1)
-                            etc = CalcScore(s3, bEWvul, 7, ynb(ii), True, False)
+                            etc = CalcScore(s3, bEWvul, 7, iTricksEW(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrHighNS & vbCrLf
                             If etc > isacrHighNS Then
                                 isacrHighNS = etc
                             End If
                         Next
                     Else
-                        If myVulEWxx > myVulNSxx Then
+                        If iStrainRankEW > iStrainRankNS Then
                             s4 = "greater NS high" & vbCrLf
                             isacrHighNS = fOptimumWrapper(myosEW, bEWvul, myvns, myvew)
                             s4 = s4 & "high ns " & isacrHighNS & vbCrLf
@@ -372,13 +372,13 @@ Partial Public Module veltazo_bridgeCommon
                         If h6 = 13 Then
                             For ii = 1 To 5 - h7
                                 s3 = Mid(myContract, ii, 1)
-                                etc = CalcScore(s3, bNSvul, 7, yna(ii), True, False)
+                                etc = CalcScore(s3, bNSvul, 7, iTricksNS(ii), True, False)
                                 If etc > isacrOptEW Then
                                     isacrOptEW = etc
                                 End If
                             Next
                         Else
-                            If myVulNSxx > h7 Then
+                            If iStrainRankNS > h7 Then
                                 isacrOptEW = fOptimumWrapper(myosNS, bNSvul, h6, myvns)
                                 s4 = s4 & "isacr: " & isacrOptEW & vbCrLf
                             Else
@@ -389,21 +389,21 @@ Partial Public Module veltazo_bridgeCommon
                         End If
                     End If
                     isacrHIGHew = -9999
-                    If myvew = 13 And myVulEWxx = 5 Then
+                    If myvew = 13 And iStrainRankEW = 5 Then
                         isacrHIGHew = -9999
                         s4 = "7nt ew high isacrhighew: " & isacrHIGHew & vbCrLf
                     ElseIf myvew = 13 Then
                         s4 = " seven ew high" & vbCrLf
-                        For ii = 1 To 5 - myVulEWxx
+                        For ii = 1 To 5 - iStrainRankEW
                             s3 = Mid(myContract, ii, 1)
-                            etc = CalcScore(s3, bNSvul, 7, yna(ii), True, False)
+                            etc = CalcScore(s3, bNSvul, 7, iTricksNS(ii), True, False)
                             s4 = s4 & ii & " " & etc & " " & isacrHIGHew & vbCrLf
                             If etc > isacrHIGHew Then
                                 isacrHIGHew = etc
                             End If
                         Next
                     Else
-                        If myVulNSxx > myVulEWxx Then
+                        If iStrainRankNS > iStrainRankEW Then
                             s4 = "greater ew high" & vbCrLf
                             isacrHIGHew = fOptimumWrapper(myosNS, bNSvul, myvew, myvns)
                             s4 = s4 & "high ew " & isacrHIGHew & vbCrLf
