@@ -13,22 +13,22 @@ Partial Public Module veltazo_bridgeCommon
         Dim bIsVulNS, bIsVulEW As Boolean
         Dim iOptimumScore As Integer
 
-        Dim ii, iScoreRaw, iScoreRaw2 As Integer
+        Dim ii, iTricksA, iTricksB As Integer
         Dim undertricks(mXDeX - 1) As Boolean
         Dim iForIndex, i, iii As Integer
         Dim teststr, sReturnResult, sOptimumTemp, optVuln As String
         Dim iScoreNSTemp(34) As Integer
         Dim iScoreEWTemp(34) As Integer
-        Dim iMakeBarCheck, iIndexToMakeable, iSlamLevel As Integer
-        Dim iPointToTopNS(5) As Integer
-        Dim iPointToTopEW(5) As Integer
-        Dim iStrainIndex As String
+        Dim iSideTricks, iIndexToMakeable, iSlamLevel As Integer
+        Dim iTricksNS(5) As Integer
+        Dim iTricksEW(5) As Integer
+        Dim sStrain As String
         Dim iScore As Integer
 
         Dim myHand As String = ""
         Dim failStep, failtest As String
 
-        Dim lowestMakeable(mXDeX - 1) As Boolean
+        Dim bDealPassedOut(mXDeX - 1) As Boolean
 
         Dim iHighestScoreNS, iHighestScoreEW, iHighestMakeableNS, iHighestMakeableEW As Integer
         Dim iIndexToHighestScoreNS, iIndexToHighestScoreEW, iIndexToHighestMakeableNS, iIndexToHighestMakeableEW As Integer
@@ -79,54 +79,54 @@ Partial Public Module veltazo_bridgeCommon
                     ' "-" and "?" count as zero tricks; any other text must convert to a Short or
                     ' the error handler is reached.
                     If sMakeableData(i, 1, ii) <> "-" And sMakeableData(i, 1, ii) <> "?" Then
-                        iScoreRaw = CShort(sMakeableData(i, 1, ii))
+                        iTricksA = CShort(sMakeableData(i, 1, ii))
                         undertricks(ii) = True
                     Else
-                        iScoreRaw = 0
+                        iTricksA = 0
                     End If
                     If sMakeableData(i, 2, ii) <> "-" And sMakeableData(i, 2, ii) <> "?" Then
-                        iScoreRaw2 = CShort(sMakeableData(i, 2, ii))
+                        iTricksB = CShort(sMakeableData(i, 2, ii))
                         undertricks(ii) = True
                     Else
-                        iScoreRaw2 = 0
+                        iTricksB = 0
                     End If
-                    ' Only iScoreRaw is stored, so the side's count for this strain relies on
+                    ' Only iTricksA is stored, so the side's count for this strain relies on
                     ' veltazoSwap leaving the larger of the two seats there when the second is
                     ' not below the first.
-                    If iScoreRaw2 < iScoreRaw Then
+                    If iTricksB < iTricksA Then
                         'a<b
                     Else
-                        veltazoSwap(iScoreRaw, iScoreRaw2)
+                        veltazoSwap(iTricksA, iTricksB)
                     End If
-                    iPointToTopNS(i) = iScoreRaw
+                    iTricksNS(i) = iTricksA
                     If sMakeableData(i, 3, ii) <> "-" And sMakeableData(i, 3, ii) <> "?" Then
-                        iScoreRaw = CShort(sMakeableData(i, 3, ii))
+                        iTricksA = CShort(sMakeableData(i, 3, ii))
                         undertricks(ii) = True
                     Else
-                        iScoreRaw = 0
+                        iTricksA = 0
                     End If
                     If sMakeableData(i, 4, ii) <> "-" And sMakeableData(i, 4, ii) <> "?" Then
-                        iScoreRaw2 = CShort(sMakeableData(i, 4, ii))
+                        iTricksB = CShort(sMakeableData(i, 4, ii))
                         undertricks(ii) = True
                     Else
-                        iScoreRaw2 = 0
+                        iTricksB = 0
                     End If
-                    If iScoreRaw2 < iScoreRaw Then
+                    If iTricksB < iTricksA Then
                         'a<b
                     Else
-                        veltazoSwap(iScoreRaw, iScoreRaw2)
+                        veltazoSwap(iTricksA, iTricksB)
                     End If
-                    iPointToTopEW(i) = iScoreRaw
+                    iTricksEW(i) = iTricksA
                 Next i
 
                 ' Seven tricks is the least a one-level contract needs.
-                lowestMakeable(ii) = True
+                bDealPassedOut(ii) = True
                 For i = 1 To 5
-                    If iPointToTopNS(i) >= 7 Then
-                        lowestMakeable(ii) = False
+                    If iTricksNS(i) >= 7 Then
+                        bDealPassedOut(ii) = False
                     End If
-                    If iPointToTopEW(i) >= 7 Then
-                        lowestMakeable(ii) = False
+                    If iTricksEW(i) >= 7 Then
+                        bDealPassedOut(ii) = False
                     End If
                 Next i
 
@@ -139,40 +139,40 @@ Partial Public Module veltazo_bridgeCommon
                     ' Counting down through "NSHDC" visits C, D, H, S, N, so together with the
                     ' level loop the tables are filled in auction order.
                     For i = 5 To 1 Step -1
-                        iStrainIndex = Mid(myContract, i, 1)
-                        failStep = "selected suit " & iStrainIndex
+                        sStrain = Mid(myContract, i, 1)
+                        failStep = "selected suit " & sStrain
                         ' The scans below treat a higher index as a higher-ranking contract. They
                         ' need iii within 0 to 34, one slot for each of the 35 contracts from 1C
                         ' to 7N; an index outside that range raises an error.
-                        iii = fGetIndexToiScoreFortricks(iForIndex, iStrainIndex)
+                        iii = fGetIndexToiScoreFortricks(iForIndex, sStrain)
 
                         ' The index is padded to two digits, so 7 prints as "07".
                         sOptimumTemp = sOptimumTemp & "            " & VB.Right("00" & iii, 2) & "  "
                         failStep = "index= " & iii
 
-                        iMakeBarCheck = iPointToTopNS(i)
-                        iSlamLevel = fCanBid(iStrainIndex, iMakeBarCheck)
+                        iSideTricks = iTricksNS(i)
+                        iSlamLevel = fCanBid(sStrain, iSideTricks)
                         ' fCanBid's result is used as a trick count, so iSlamLevel - 6 is the
                         ' level it reaches. For example, 10 gives level 4: levels 1 to 4 in this
                         ' strain all take the 4-level score, while higher levels are scored with
                         ' the real trick count.
                         If iForIndex <= (iSlamLevel - 6) Then
-                            iScore = CalcScore(iStrainIndex, bIsVulNS, iSlamLevel - 6, iSlamLevel, False, False)
+                            iScore = CalcScore(sStrain, bIsVulNS, iSlamLevel - 6, iSlamLevel, False, False)
                         Else
-                            iScore = CalcScore(iStrainIndex, bIsVulNS, iForIndex, iMakeBarCheck, True, False)
+                            iScore = CalcScore(sStrain, bIsVulNS, iForIndex, iSideTricks, True, False)
                         End If
                         iScoreNSTemp(iii) = iScore
-                        sOptimumTemp = sOptimumTemp & iForIndex & iStrainIndex & " " & VB.Right("  " & iMakeBarCheck, 3) & VB.Right("       " & iScore, 7) & "  |  "
-                        iMakeBarCheck = iPointToTopEW(i)
-                        iSlamLevel = fCanBid(iStrainIndex, iMakeBarCheck)
+                        sOptimumTemp = sOptimumTemp & iForIndex & sStrain & " " & VB.Right("  " & iSideTricks, 3) & VB.Right("       " & iScore, 7) & "  |  "
+                        iSideTricks = iTricksEW(i)
+                        iSlamLevel = fCanBid(sStrain, iSideTricks)
                         If iForIndex <= (iSlamLevel - 6) Then
-                            iScore = CalcScore(iStrainIndex, bIsVulEW, iSlamLevel - 6, iSlamLevel, False, False)
+                            iScore = CalcScore(sStrain, bIsVulEW, iSlamLevel - 6, iSlamLevel, False, False)
                         Else
-                            iScore = CalcScore(iStrainIndex, bIsVulEW, iForIndex, iMakeBarCheck, True, False)
+                            iScore = CalcScore(sStrain, bIsVulEW, iForIndex, iSideTricks, True, False)
                         End If
 
                         iScoreEWTemp(iii) = iScore
-                        sOptimumTemp = sOptimumTemp & iForIndex & iStrainIndex & " " & VB.Right("  " & iMakeBarCheck, 3) & VB.Right("       " & iScore, 7) & vbCrLf
+                        sOptimumTemp = sOptimumTemp & iForIndex & sStrain & " " & VB.Right("  " & iSideTricks, 3) & VB.Right("       " & iScore, 7) & vbCrLf
                     Next i
                 Next iForIndex
                 sOptimumTemp = sOptimumTemp & "***********************************************" & vbCrLf
@@ -393,7 +393,7 @@ Partial Public Module veltazo_bridgeCommon
 
             ' When no side reaches seven tricks in any strain, the deal is passed out and par is
             ' 0.
-            If lowestMakeable(ii) Then
+            If bDealPassedOut(ii) Then
                 iOptimumScore = 0
                 iIndexToMakeable = iNotCorrect
             Else
