@@ -27,10 +27,10 @@ Partial Public Module veltazo_bridgeCommon
         ' last try not complete
 
         'declaration
-        Dim myErrStr As String
+        Dim sOptimumCheck As String
         Dim myCalcOptimum As String
         Dim ii As Integer, jj As Integer, i5 As Integer, kk As Integer
-        Dim LL As Integer, MM As Integer, il As Integer, jm As Integer
+        Dim iTricksN As Integer, iTricksS As Integer, iTricksE As Integer, iTricksW As Integer
         Dim iSideToHand As Integer
         Dim bAllArePassed(mXDeX - 1) As Boolean
         Dim tLow As Integer, tHigh As Integer
@@ -43,17 +43,17 @@ Partial Public Module veltazo_bridgeCommon
         Dim aTrickTab(3, 5) As Integer
         Dim mySuit As String
         Dim iTricks As Integer
-        Dim iTricksLenWest As Integer
+        Dim iHandTricks As Integer
         Dim iDealer As Integer
         Dim myVuln As String, myDealer As String
-        Dim bNSV(mXDeX - 1) As Boolean
+        Dim bDealPassedOut(mXDeX - 1) As Boolean
         Dim myHighestScore(3) As Integer
         Dim myHighestMakeable(3) As Integer
         Dim iIndexToHighestScore(3) As Integer
         Dim iIndexToHighestMakeable(3) As Integer
         Dim bHighestMakeable(3) As Boolean
         Dim bcontinue(3) As Boolean
-        Dim bScoreTakeHighest(3) As Boolean
+        Dim bHandVul(3) As Boolean
         Dim iHighestPresentBid As Integer
         Dim iPresentScoreLevelBidder As Integer, iPresentMakeableLevelBidder As Integer
         Dim iHighestPresentMakeableLevel As Integer
@@ -68,7 +68,7 @@ Partial Public Module veltazo_bridgeCommon
         On Error GoTo Pro_Error
 #End If
         myCalcOptimum = ""
-        myErrStr = ""
+        sOptimumCheck = ""
         ' s and myfunc only feed the error message and change no result.
         s = "start"
         s = "before for " & iDealsToPrintBeg - 1 & "   " & iDealsToPrintBeg + iDealsToPrint - 2
@@ -90,18 +90,18 @@ Partial Public Module veltazo_bridgeCommon
                 ' Hands 0 and 2 share one vulnerability test and hands 1 and 3 the other. The flag
                 ' is passed to CalcScore for each hand.
                 If myVuln = myVUstr(3) Or myVuln = myVUstr(1) Then
-                    bScoreTakeHighest(0) = True
-                    bScoreTakeHighest(2) = True
+                    bHandVul(0) = True
+                    bHandVul(2) = True
                 Else
-                    bScoreTakeHighest(0) = False
-                    bScoreTakeHighest(2) = False
+                    bHandVul(0) = False
+                    bHandVul(2) = False
                 End If
                 If myVuln = myVUstr(3) Or myVuln = myVUstr(2) Then
-                    bScoreTakeHighest(1) = True
-                    bScoreTakeHighest(3) = True
+                    bHandVul(1) = True
+                    bHandVul(3) = True
                 Else
-                    bScoreTakeHighest(1) = False
-                    bScoreTakeHighest(3) = False
+                    bHandVul(1) = False
+                    bHandVul(3) = False
                 End If
                 myDealer = dealNo2Dealer(ii + 1)
                 ' The dealer rotates with the deal number, e.g. deal 6 (ii = 5) gives hand 1.
@@ -111,56 +111,56 @@ Partial Public Module veltazo_bridgeCommon
                     ' "-" and "?" mean no trick count and count as 0 tricks. Any other non-numeric
                     ' text makes CShort throw.
                     If sMakeableData(i5, 1, ii) <> "-" And sMakeableData(i5, 1, ii) <> "?" Then
-                        LL = CShort(sMakeableData(i5, 1, ii))
+                        iTricksN = CShort(sMakeableData(i5, 1, ii))
                         bAllArePassed(ii) = True
                     Else
-                        LL = 0
+                        iTricksN = 0
                     End If
                     If sMakeableData(i5, 2, ii) <> "-" And sMakeableData(i5, 2, ii) <> "?" Then
-                        MM = CShort(sMakeableData(i5, 2, ii))
+                        iTricksS = CShort(sMakeableData(i5, 2, ii))
                         bAllArePassed(ii) = True
                     Else
-                        MM = 0
+                        iTricksS = 0
                     End If
                     If sMakeableData(i5, 3, ii) <> "-" And sMakeableData(i5, 3, ii) <> "?" Then
-                        il = CShort(sMakeableData(i5, 3, ii))
+                        iTricksE = CShort(sMakeableData(i5, 3, ii))
                         bAllArePassed(ii) = True
                     Else
-                        il = 0
+                        iTricksE = 0
                     End If
                     If sMakeableData(i5, 4, ii) <> "-" And sMakeableData(i5, 4, ii) <> "?" Then
-                        jm = CShort(sMakeableData(i5, 4, ii))
+                        iTricksW = CShort(sMakeableData(i5, 4, ii))
                         bAllArePassed(ii) = True
                     Else
-                        jm = 0
+                        iTricksW = 0
                     End If
                     myfunc = "setting data "
-                    aTrickTab(0, i5) = LL
+                    aTrickTab(0, i5) = iTricksN
                     ' sMakeableData columns 2 and 3 go to rows 2 and 1. The rows then follow the
-                    ' N, E, S, W order used by bScoreTakeHighest and the dump header.
-                    aTrickTab(1, i5) = il
-                    aTrickTab(2, i5) = MM
-                    aTrickTab(3, i5) = jm
+                    ' N, E, S, W order used by bHandVul and the dump header.
+                    aTrickTab(1, i5) = iTricksE
+                    aTrickTab(2, i5) = iTricksS
+                    aTrickTab(3, i5) = iTricksW
                     i5 = i5 - 1
                 Loop
-                bNSV(ii) = True
+                bDealPassedOut(ii) = True
                 myfunc = "checking data "
                 For i5 = 1 To 5
-                    ' bNSV stays True only if no hand takes seven or more tricks in any of the
-                    ' five strains.
-                    If aTrickTab(0, i5) >= 7 Then bNSV(ii) = False
-                    If aTrickTab(1, i5) >= 7 Then bNSV(ii) = False
-                    If aTrickTab(2, i5) >= 7 Then bNSV(ii) = False
-                    If aTrickTab(3, i5) >= 7 Then bNSV(ii) = False
+                    ' bDealPassedOut stays True only if no hand takes seven or more tricks in any
+                    ' of the five strains.
+                    If aTrickTab(0, i5) >= 7 Then bDealPassedOut(ii) = False
+                    If aTrickTab(1, i5) >= 7 Then bDealPassedOut(ii) = False
+                    If aTrickTab(2, i5) >= 7 Then bDealPassedOut(ii) = False
+                    If aTrickTab(3, i5) >= 7 Then bDealPassedOut(ii) = False
                 Next
                 s = "before fill tables with scores"
                 tabScore = "deal " _
                 & Right(" " & CStr(ii + 1), 2) & " " _
                 & myDealer _
-                & "   ID  ---N--" & Right("-" & CStr(bScoreTakeHighest(0)), 5) & "--  |" _
-                & "  ---E--" & Right("-" & CStr(bScoreTakeHighest(1)), 5) & "--  |" _
-                & "  ---S--" & Right("-" & CStr(bScoreTakeHighest(2)), 5) & "--  |" _
-                & "  ---W--" & Right("-" & CStr(bScoreTakeHighest(3)), 5) & "--  |" & vbCrLf
+                & "   ID  ---N--" & Right("-" & CStr(bHandVul(0)), 5) & "--  |" _
+                & "  ---E--" & Right("-" & CStr(bHandVul(1)), 5) & "--  |" _
+                & "  ---S--" & Right("-" & CStr(bHandVul(2)), 5) & "--  |" _
+                & "  ---W--" & Right("-" & CStr(bHandVul(3)), 5) & "--  |" & vbCrLf
                 tabScore = tabScore & "NT S H D C     "
                 For i5 = 0 To 3
                     For kk = 1 To 5
@@ -185,26 +185,24 @@ Partial Public Module veltazo_bridgeCommon
                         s = "index= " & iIndexToScore
                         ' next column
                         For jj = 0 To 3
-                            ' iTricksLenWest holds the tricks of hand jj in strain i5, for any
-                            ' hand.
-                            iTricksLenWest = aTrickTab(jj, i5)
-                            iTricks = fCanBid(mySuit, iTricksLenWest)
+                            iHandTricks = aTrickTab(jj, i5)
+                            iTricks = fCanBid(mySuit, iHandTricks)
                             myfunc = "calc scores "
                             ' If level kk is within reach, the entry holds the score of the
                             ' highest makeable level (iTricks - 6), not of kk. For example, when
                             ' fCanBid gives 10, levels 1 to 4 all store the level 4 score. Higher
                             ' levels are scored at kk with the tricks actually taken.
                             If kk <= iTricks - 6 Then '6 if no tricks to bid
-                                iScore = CalcScore(mySuit, bScoreTakeHighest(jj), iTricks - 6, iTricks, False, False)
+                                iScore = CalcScore(mySuit, bHandVul(jj), iTricks - 6, iTricks, False, False)
                             Else
-                                iScore = CalcScore(mySuit, bScoreTakeHighest(jj), kk, iTricksLenWest, True, False)
+                                iScore = CalcScore(mySuit, bHandVul(jj), kk, iHandTricks, True, False)
                             End If
                             myfunc = "before scorer for tricks "
                             aScoreTab(jj, iIndexToScore) = iScore
                             tabScore = _
                             tabScore _
                             & CStr(kk) & mySuit & " " _
-                            & Right("  " & CStr(iTricksLenWest), 3) _
+                            & Right("  " & CStr(iHandTricks), 3) _
                             & Right("       " & CStr(iScore), 7) _
                             & "  |  "
                             myfunc = "before scorer for tricks "
@@ -342,7 +340,7 @@ Partial Public Module veltazo_bridgeCommon
                     Or (myHighestScore(iOtherSide) >= iHighestPresentBid And iIndexToHighestScore(iOtherSide) > iHighestPresentMakeableLevel) Then   ' checking for higher score
                         ' Acts as an If. When the partner's score is higher, nothing changes on
                         ' this turn.
-                        Select Case CInt(myHighestScore(iHand))
+                        Select Case myHighestScore(iHand)
                             Case Is >= myHighestScore(iOtherSide)
                                 iHighestPresentBid = myHighestScore(iHand)
                                 iHighestPresentMakeableLevel = iIndexToHighestScore(iHand)
@@ -354,7 +352,7 @@ Partial Public Module veltazo_bridgeCommon
                         End Select
                     ElseIf (myHighestMakeable(iHand) >= iHighestPresentBid And iIndexToHighestMakeable(iHand) > iHighestPresentMakeableLevel) _
                         Or (myHighestMakeable(iOtherSide) >= iHighestPresentBid And iIndexToHighestMakeable(iOtherSide) > iHighestPresentMakeableLevel) Then
-                        Select Case CInt(myHighestMakeable(iHand))
+                        Select Case myHighestMakeable(iHand)
                             Case Is >= myHighestMakeable(iOtherSide)
                                 iHighestPresentBid = myHighestMakeable(iHand)
                                 iHighestPresentMakeableLevel = iIndexToHighestMakeable(iHand)
@@ -408,43 +406,43 @@ Partial Public Module veltazo_bridgeCommon
                 tabScore = tabScore _
                         & "*************************************************************************************|" & vbCrLf
                 myCalcOptimum = myCalcOptimum & tabScore
-                myErrStr = _
-                myErrStr _
+                sOptimumCheck = _
+                sOptimumCheck _
                     & "deal " & Right(" " & CStr(ii + 1), 2) & " " & myDealer _
-                    & "  NS:" & Left(CStr(bScoreTakeHighest(0)) & " ", 5) _
-                    & " EW:" & Left(CStr(bScoreTakeHighest(1)) & " ", 5) _
+                    & "  NS:" & Left(CStr(bHandVul(0)) & " ", 5) _
+                    & " EW:" & Left(CStr(bHandVul(1)) & " ", 5) _
                     & "  ID  SCORE" & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestScore(N)       " _
                 & Right("00" & CStr(iIndexToHighestScore(0)), 2) _
                 & "  " & Right("      " & CStr(myHighestScore(0)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestScore(S)       " _
                 & Right("00" & CStr(iIndexToHighestScore(2)), 2) _
                 & "  " & Right("      " & CStr(myHighestScore(2)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestMakeable(N)    " _
                 & Right("00" & CStr(iIndexToHighestMakeable(0)), 2) _
                 & "  " & Right("      " & CStr(myHighestMakeable(0)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestMakeable(S)    " _
                 & Right("00" & CStr(iIndexToHighestMakeable(2)), 2) _
                 & "  " & Right("      " & CStr(myHighestMakeable(2)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                     & "---------------------------------------" & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestScore(E)       " _
                 & Right("00" & CStr(iIndexToHighestScore(1)), 2) _
                 & "  " & Right("      " & CStr(myHighestScore(1)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestScore(W)       " _
                 & Right("00" & CStr(iIndexToHighestScore(3)), 2) _
                 & "  " & Right("      " & CStr(myHighestScore(3)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestMakeable(E)    " _
                 & Right("00" & CStr(iIndexToHighestMakeable(1)), 2) _
                 & "  " & Right("      " & CStr(myHighestMakeable(1)), 5) & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                 & "iIndexToHighestMakeable(W)    " _
                 & Right("00" & CStr(iIndexToHighestMakeable(3)), 2) _
                 & "  " & Right("      " & CStr(myHighestMakeable(3)), 5) & vbCrLf
@@ -452,7 +450,7 @@ Partial Public Module veltazo_bridgeCommon
                 ' A deal where no hand makes seven tricks in any strain scores "0", whatever the
                 ' auction loop found. Otherwise the sign depends on which side made the last
                 ' winning bid and on which side is still marked to continue.
-                If bNSV(ii) Then
+                If bDealPassedOut(ii) Then
                     sOptimum(ii) = "0"
                 ElseIf iHighestMakeableLevelBidder Mod 2 = 0 And (bcontinue(0) Or bcontinue(2)) Then ' north south
                     sOptimum(ii) = CStr(-iHighestPresentBid)
@@ -465,9 +463,9 @@ Partial Public Module veltazo_bridgeCommon
                 Else
                     sOptimum(ii) = "err"
                 End If
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                     & "iHighestBidder: " & iHighestMakeableLevelBidder & vbCrLf
-                myErrStr = myErrStr _
+                sOptimumCheck = sOptimumCheck _
                     & "***************************************" & vbCrLf
 
             End If
@@ -492,7 +490,7 @@ Partial Public Module veltazo_bridgeCommon
             fftex = FreeFile()
             If File.Exists(tex) Then Kill(tex)
             FileOpen(fftex, tex, OpenMode.Output)
-            PrintLine(fftex, myErrStr)
+            PrintLine(fftex, sOptimumCheck)
             FileClose(fftex)
 
         End If
