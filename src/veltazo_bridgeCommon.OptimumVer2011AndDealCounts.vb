@@ -533,15 +533,14 @@ Pro_Error:
         ' Totals are resized, and so cleared, on every call, one slot per hand.
         ReDim tHpointD(3), tHpoint(3), tHsingleton(3), tHvoid(3), tHevenDist(3), tH7orMore(3)
         CountDealInfo = False
-        Dim s As String, ss As String, dbg As Boolean
-        dbg = bdbg
+        Dim s As String, ss As String
 #If DEBUG Then
         On Error GoTo Pro_Error
 #End If
 
         myRoutine = "CountDealInfo"
         myRoutine = "CountDealInfo first last: " & iFirst.ToString & " " & iLast.ToString
-        Debug.WriteLineIf(dbg, myRoutine)
+        Debug.WriteLineIf(bdbg, myRoutine)
         For i2 = iFirst - 1 To iLast - 1
             For i1 = 0 To 3
                 For i3 = 0 To 3
@@ -610,7 +609,7 @@ Pro_Error:
             tHpointD(i1) = tHpoint(i1) / tDeals
         Next
         myRoutine = "CountDealInfo run to end"
-        Debug.WriteLineIf(dbg, myRoutine)
+        Debug.WriteLineIf(bdbg, myRoutine)
         CountDealInfo = True
         Exit Function
 Pro_Error:

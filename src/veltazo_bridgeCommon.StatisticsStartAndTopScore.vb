@@ -3,7 +3,6 @@ Partial Public Module veltazo_bridgeCommon
     Public Function makeInfoStrings(ByRef iFirst As Integer, ByRef iLast As Integer, ByVal bdbg As Boolean) As Boolean
         Dim i As Integer, j As Integer
         Dim temp As String
-        Dim bdbgX As Boolean : bdbgX = bdbg
         makeInfoStrings = False
         On Error GoTo L0
         ' Mid assignment never lengthens a string, so both rows are pre-filled with 106 spaces and
@@ -114,7 +113,7 @@ L0:
             Mid(sInfoRowStatistics_3, 92 + 5 * (i) + 4 - j, j) = temp
             ' The expected HPC is 10.00 for every seat because the 40 high-card points of a deal
             ' divide evenly over four hands.
-            temp = CStr("10.00")
+            temp = "10.00"
             j = Len(temp)
             Mid(sInfoRowStatistics_4, 16 + 6 * (i) + 5 - j, j) = temp
             ' CShort rounds to the nearest whole number, so the added 0.499999 pushes most
@@ -149,10 +148,10 @@ L0:
 #End If
 #If 1 Then
     Public Function fCalcMinscore(ByRef iSwitch As Integer) As Boolean
-        Dim iResultCountI As Integer, iResultAmountI As Integer, iCheckSum As Integer
+        Dim iResultCountI As Integer, iResultAmountI As Integer, iCorrection As Integer
         Dim i As Integer, j As Integer
         Dim bFound As Boolean
-        Dim iMaxScore As Integer
+        Dim iDefaultScore As Integer
         Dim sRoutineInfo As String
         myRoutine = "fCalcMinscore "
         On Error GoTo L0
@@ -161,9 +160,9 @@ L0:
         If iSwitch = 1 Then
             ' iSwitch 1 gives a default starting score of 0 and 2 gives -1. Any other value leaves
             ' 0.
-            iMaxScore = 0
+            iDefaultScore = 0
         ElseIf iSwitch = 2 Then
-            iMaxScore = -1
+            iDefaultScore = -1
         End If
         fCalcMinscore = False
         ReDim iResultAmount(1)
@@ -192,33 +191,33 @@ L0:
         ' Every deal starts at the default. Only deals whose result count differs from the chosen
         ' one are overwritten below.
         For i = LBound(iStartingScore) To UBound(iStartingScore)
-            iStartingScore(i) = iMaxScore
+            iStartingScore(i) = iDefaultScore
         Next i
         If UBound(iResultAmount) = 1 Then
             sRoutineInfo = "Only one amount of results"
         ElseIf UBound(iResultAmount) = 2 Then
             sRoutineInfo = "Two different amount of results"
-            iCheckSum = Math.Abs(iResultAmount(1) - iResultAmount(2))
+            iCorrection = Math.Abs(iResultAmount(1) - iResultAmount(2))
             If iResultCount(1) > iResultCount(2) Then
                 iResultAmountI = iResultAmount(1)
                 If iResultAmount(1) > iResultAmount(2) Then
-                    iCheckSum = iCheckSum
+                    iCorrection = iCorrection
                 Else
-                    iCheckSum = 0 - iCheckSum
+                    iCorrection = 0 - iCorrection
                 End If
             Else
                 iResultAmountI = iResultAmount(2)
                 If iResultAmount(1) > iResultAmount(2) Then
-                    iCheckSum = 0 - iCheckSum
+                    iCorrection = 0 - iCorrection
                 Else
-                    iCheckSum = iCheckSum
+                    iCorrection = iCorrection
                 End If
             End If
             For i = LBound(iStartingScore) To UBound(iStartingScore)
                 ' iCountOfResults is indexed with the bounds of iStartingScore, so it must have at
                 ' least as many entries.
                 If iCountOfResults(i) <> iResultAmountI Then
-                    iStartingScore(i) = iCheckSum
+                    iStartingScore(i) = iCorrection
                 End If
             Next i
         ElseIf UBound(iResultAmount) = 3 Then
@@ -250,14 +249,14 @@ L0:
             Else
                 iResultAmountI3 = iResultAmount(2)
             End If
-            iCheckSum = 1
+            iCorrection = 1
 
             For i = LBound(iStartingScore) To UBound(iStartingScore)
                 If iCountOfResults(i) <> iResultAmountI Then
                     If iCountOfResults(i) = iResultAmountI3 Then
-                        iStartingScore(i) = iCheckSum
+                        iStartingScore(i) = iCorrection
                     Else
-                        iStartingScore(i) = 0 - iCheckSum
+                        iStartingScore(i) = 0 - iCorrection
                     End If
                 End If
             Next i
@@ -302,14 +301,13 @@ L0:
         Dim iMax As Integer
         Dim bNew As Boolean
         Dim temp As String
-        Dim bdbgX As Boolean : bdbgX = bdbg
         ' do not use data that has problems!!!!!
         On Error GoTo 0
         ' Error trapping is off, so a runtime error goes straight to the caller. This function
         ' either returns True or throws.
         fForTopscore = False
-        If bdbgX Then Debug.Print("iCdealmax   :" & iResults.GetUpperBound(1).ToString)
-        If bdbgX Then Debug.Print("iCresultMax :" & iResults.GetUpperBound(0).ToString)
+        If bdbg Then Debug.Print("iCdealmax   :" & iResults.GetUpperBound(1).ToString)
+        If bdbg Then Debug.Print("iCresultMax :" & iResults.GetUpperBound(0).ToString)
         ' The second dimension of iResults is the deal and the first is the result within that
         ' deal.
         For i = 0 To iResults.GetUpperBound(1)
@@ -360,7 +358,7 @@ L0:
             ArRe(i, 1) = Left(temp, 5)
             ArSc(i, 1) = Right(temp, 7)
         Next i
-        If bdbgX Then Debug.Print("fortopscore succesfully to end")
+        If bdbg Then Debug.Print("fortopscore succesfully to end")
         fForTopscore = True
         Exit Function
     End Function
