@@ -29,7 +29,7 @@ Partial Public Module veltazo_bridgeCommon
 
         Dim imom As Integer
         Dim imaxew As Integer
-        Dim iscores(mXDeX - 1) As Boolean
+        Dim bMissingTricks(mXDeX - 1) As Boolean
         'temporaries
         Dim iTargetLevel As Integer
         Dim myMiN As Integer
@@ -51,7 +51,7 @@ Partial Public Module veltazo_bridgeCommon
         veltazo_error.myRoutine = "CalcOptimumResult"
         On Error GoTo ErrorHandler
         For k = 0 To mXDeX - 1
-            iscores(k) = False
+            bMissingTricks(k) = False
         Next k
         ThedealNo = 0
 
@@ -106,13 +106,13 @@ Partial Public Module veltazo_bridgeCommon
                     myNScanmake = CShort(sMakeableData(k, 1, ThedealNo))
                 Else
                     myNScanmake = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If sMakeableData(k, 2, ThedealNo) <> "-" And sMakeableData(k, 2, ThedealNo) <> "?" Then
                     myEWcanmake = CShort(sMakeableData(k, 2, ThedealNo))
                 Else
                     myEWcanmake = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 ' Only myNScanmake is read after this point. In this loop myEWcanmake holds column
                 ' 2 of the NS pair, not EW tricks.
@@ -182,13 +182,13 @@ Partial Public Module veltazo_bridgeCommon
                     myLvlL = CShort(sMakeableData(k, 3, ThedealNo))
                 Else
                     myLvlL = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If sMakeableData(k, 4, ThedealNo) <> "-" And sMakeableData(k, 4, ThedealNo) <> "?" Then
                     myLvlR = CShort(sMakeableData(k, 4, ThedealNo))
                 Else
                     myLvlR = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If myLvlL <= myLvlR Then
                     Call veltazoSwap(myLvlL, myLvlR)
@@ -239,19 +239,19 @@ Partial Public Module veltazo_bridgeCommon
             End If
             veltazoMain.bOK = write_log(False, sLogFileN_6, "Deal: " & ThedealNo & "   NSmax: " & imom & "  EWmax: " & imaxew)
 
-            Dim doThemTricksDiffer As Boolean
+            Dim bMaxScoreHasMostTricks As Boolean
             ' True when the highest-scoring strain has at least the score and at least the tricks
             ' of the strain with most tricks. Only then are the two simpler branches below used.
             If iAmaxSCns_orig(ThedealNo) >= iAbestSCns(ThedealNo) And iAmaxSCnsTricks(ThedealNo) >= iAbestSCnsTricks(ThedealNo) Then
-                doThemTricksDiffer = True
+                bMaxScoreHasMostTricks = True
             Else
-                doThemTricksDiffer = False
+                bMaxScoreHasMostTricks = False
             End If
-            Dim doThemTricksDiffer_ew As Boolean
+            Dim bMaxScoreHasMostTricksEW As Boolean
             If iAmaxSCew_orig(ThedealNo) >= iAbestSCew(ThedealNo) And iAmaxSCewTricks(ThedealNo) >= iAbestSCewTricks(ThedealNo) Then
-                doThemTricksDiffer_ew = True
+                bMaxScoreHasMostTricksEW = True
             Else
-                doThemTricksDiffer_ew = False
+                bMaxScoreHasMostTricksEW = False
             End If
 
 
@@ -293,7 +293,7 @@ Partial Public Module veltazo_bridgeCommon
             If bDecidedDealResult = False Then 'so it is not a tie
                 veltazo_error.myRoutine = "Calcoptimum calc not tie for deal= " & ThedealNo
 
-                If bIsItNSItem = True And doThemTricksDiffer = True Then
+                If bIsItNSItem = True And bMaxScoreHasMostTricks = True Then
                     imom = iAmaxSCns_orig(ThedealNo)
                     sSuitEW = Mid(myContract, iAmaxSCewSuit(ThedealNo), 1)
                     iTemp = iAmaxSCnsTricks(ThedealNo)
@@ -323,7 +323,7 @@ Partial Public Module veltazo_bridgeCommon
                         iOptimum = imom
                     End If
 
-                ElseIf bIsItNSItem = False And doThemTricksDiffer_ew = True Then
+                ElseIf bIsItNSItem = False And bMaxScoreHasMostTricksEW = True Then
                     'If EW passes, what would happen ?
                     imaxew = -iAmaxSCew_orig(ThedealNo)
 
@@ -445,7 +445,7 @@ Partial Public Module veltazo_bridgeCommon
 
             veltazo_error.myRoutine = "Calcoptimum calc almost ready deal= " & ThedealNo
             ' A flagged deal is output as "?" although its result was worked out.
-            If iscores(ThedealNo) = True Then
+            If bMissingTricks(ThedealNo) = True Then
                 sOptimumOriginal(ThedealNo) = "?"
             Else
                 sOptimumOriginal(ThedealNo) = CStr(iOptimum)
