@@ -3,9 +3,9 @@ Option Explicit On
 Imports VB = Microsoft.VisualBasic
 Partial Public Module veltazo_bridgeCommon
     
-    'global parameters for hands, vul data, etc....
-    Private ag As Boolean 'for error msg.
-    Private ah As Integer
+    ' fGetIndexToiScoreFortricks' error box, shown once, and its result
+    Private bIndexErrorShown As Boolean
+    Private iScoreTabIndex As Integer
 
     ''' <summary>
     ''' Fills sOptimumOriginal for all mXDeX slots from sMakeableData. Returns True when the loop
@@ -29,7 +29,7 @@ Partial Public Module veltazo_bridgeCommon
 
         Dim imom As Integer
         Dim imaxew As Integer
-        Dim iscores(mXDeX - 1) As Boolean
+        Dim bMissingTricks(mXDeX - 1) As Boolean
         'temporaries
         Dim iTargetLevel As Integer
         Dim myMiN As Integer
@@ -50,9 +50,8 @@ Partial Public Module veltazo_bridgeCommon
 
         veltazo_error.myRoutine = "CalcOptimumResult"
         On Error GoTo ErrorHandler
-        ' 159 matches mXDeX - 1 and must change with it.
-        For k = 0 To 159
-            iscores(k) = False
+        For k = 0 To mXDeX - 1
+            bMissingTricks(k) = False
         Next k
         ThedealNo = 0
 
@@ -107,13 +106,13 @@ Partial Public Module veltazo_bridgeCommon
                     myNScanmake = CShort(sMakeableData(k, 1, ThedealNo))
                 Else
                     myNScanmake = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If sMakeableData(k, 2, ThedealNo) <> "-" And sMakeableData(k, 2, ThedealNo) <> "?" Then
                     myEWcanmake = CShort(sMakeableData(k, 2, ThedealNo))
                 Else
                     myEWcanmake = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 ' Only myNScanmake is read after this point. In this loop myEWcanmake holds column
                 ' 2 of the NS pair, not EW tricks.
@@ -183,13 +182,13 @@ Partial Public Module veltazo_bridgeCommon
                     myLvlL = CShort(sMakeableData(k, 3, ThedealNo))
                 Else
                     myLvlL = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If sMakeableData(k, 4, ThedealNo) <> "-" And sMakeableData(k, 4, ThedealNo) <> "?" Then
                     myLvlR = CShort(sMakeableData(k, 4, ThedealNo))
                 Else
                     myLvlR = 0
-                    iscores(ThedealNo) = True
+                    bMissingTricks(ThedealNo) = True
                 End If
                 If myLvlL <= myLvlR Then
                     Call veltazoSwap(myLvlL, myLvlR)
@@ -240,19 +239,19 @@ Partial Public Module veltazo_bridgeCommon
             End If
             veltazoMain.bOK = write_log(False, sLogFileN_6, "Deal: " & ThedealNo & "   NSmax: " & imom & "  EWmax: " & imaxew)
 
-            Dim doThemTricksDiffer As Boolean
+            Dim bMaxScoreHasMostTricks As Boolean
             ' True when the highest-scoring strain has at least the score and at least the tricks
             ' of the strain with most tricks. Only then are the two simpler branches below used.
             If iAmaxSCns_orig(ThedealNo) >= iAbestSCns(ThedealNo) And iAmaxSCnsTricks(ThedealNo) >= iAbestSCnsTricks(ThedealNo) Then
-                doThemTricksDiffer = True
+                bMaxScoreHasMostTricks = True
             Else
-                doThemTricksDiffer = False
+                bMaxScoreHasMostTricks = False
             End If
-            Dim doThemTricksDiffer_ew As Boolean
+            Dim bMaxScoreHasMostTricksEW As Boolean
             If iAmaxSCew_orig(ThedealNo) >= iAbestSCew(ThedealNo) And iAmaxSCewTricks(ThedealNo) >= iAbestSCewTricks(ThedealNo) Then
-                doThemTricksDiffer_ew = True
+                bMaxScoreHasMostTricksEW = True
             Else
-                doThemTricksDiffer_ew = False
+                bMaxScoreHasMostTricksEW = False
             End If
 
 
@@ -294,7 +293,7 @@ Partial Public Module veltazo_bridgeCommon
             If bDecidedDealResult = False Then 'so it is not a tie
                 veltazo_error.myRoutine = "Calcoptimum calc not tie for deal= " & ThedealNo
 
-                If bIsItNSItem = True And doThemTricksDiffer = True Then
+                If bIsItNSItem = True And bMaxScoreHasMostTricks = True Then
                     imom = iAmaxSCns_orig(ThedealNo)
                     sSuitEW = Mid(myContract, iAmaxSCewSuit(ThedealNo), 1)
                     iTemp = iAmaxSCnsTricks(ThedealNo)
@@ -324,7 +323,7 @@ Partial Public Module veltazo_bridgeCommon
                         iOptimum = imom
                     End If
 
-                ElseIf bIsItNSItem = False And doThemTricksDiffer_ew = True Then
+                ElseIf bIsItNSItem = False And bMaxScoreHasMostTricksEW = True Then
                     'If EW passes, what would happen ?
                     imaxew = -iAmaxSCew_orig(ThedealNo)
 
@@ -446,7 +445,7 @@ Partial Public Module veltazo_bridgeCommon
 
             veltazo_error.myRoutine = "Calcoptimum calc almost ready deal= " & ThedealNo
             ' A flagged deal is output as "?" although its result was worked out.
-            If iscores(ThedealNo) = True Then
+            If bMissingTricks(ThedealNo) = True Then
                 sOptimumOriginal(ThedealNo) = "?"
             Else
                 sOptimumOriginal(ThedealNo) = CStr(iOptimum)
@@ -580,30 +579,30 @@ ErrorHandler:
             ' Index = 5*(level-1) + suit offset (C 0, D 1, H 2, S 3, N 4), range 0 to 34. 3H gives
             ' 5*2+2 = 12.
             Case "N"
-                ah = 5 * (iLevel - 1) + 4
+                iScoreTabIndex = 5 * (iLevel - 1) + 4
             Case "S"
-                ah = 5 * (iLevel - 1) + 3
+                iScoreTabIndex = 5 * (iLevel - 1) + 3
             Case "H"
-                ah = 5 * (iLevel - 1) + 2
+                iScoreTabIndex = 5 * (iLevel - 1) + 2
             Case "D"
-                ah = 5 * (iLevel - 1) + 1
+                iScoreTabIndex = 5 * (iLevel - 1) + 1
             Case "C"
-                ah = 5 * (iLevel - 1) + 0
+                iScoreTabIndex = 5 * (iLevel - 1) + 0
             ' An unknown strain letter gives -1.
             Case Else
-                ah = -1
+                iScoreTabIndex = -1
         End Select
 
-        fGetIndexToiScoreFortricks = ah
+        fGetIndexToiScoreFortricks = iScoreTabIndex
         Exit Function
 ErrorHandler:
-        ' ag is set only below and never cleared here, so after the first error later ones return
-        ' without a message.
-        If ag = True Then
+        ' bIndexErrorShown is set only below and never cleared here, so after the first error later
+        ' ones return without a message.
+        If bIndexErrorShown = True Then
             Exit Function
         End If
         MsgBox("error in " & vbCrLf & "fGetIndexToiScoreFortricks" & "iLevel " & iLevel & " " & sSuitx & vbCrLf & Len(sSuitx), MsgBoxStyle.OkOnly, "veltazo info")
-        ag = True
+        bIndexErrorShown = True
     End Function
 
     Private Function fGetContractFromIndex(ByRef iIndex As Object) As Integer
@@ -628,7 +627,7 @@ ErrorHandler:
             If iCMK = 11 And (sSuity = "C" Or sSuity = "D") Then
                 fCanBid = iCMK
             Else
-                If iCMK >= NTaddT And (sSuity = "H" Or sSuity = "S") Then
+                If iCMK >= 10 And (sSuity = "H" Or sSuity = "S") Then
                     fCanBid = iCMK
                 ElseIf iCMK >= 9 And sSuity = "N" Then
                     fCanBid = iCMK
