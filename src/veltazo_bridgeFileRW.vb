@@ -122,19 +122,19 @@ Partial Public Module veltazo_bridgeFileRW
         Dim myEnd As Int32
         Dim st As String
         Dim Sx() As String, Sa() As String, Sab() As String
-        Dim myLp As Boolean, myO1 As Boolean
+        Dim myDoubled As Boolean, myRedoubled As Boolean
         Dim i, j, iLIN, ri, rs, rd, sl, se, sp, ss As Int32
         Dim nCountRs As Int32, nCountBn As Int32
         Dim myCrLfSp As String, myCrLf As String, STmp As String
         Dim sEnd As String, sKey As String
         Dim myDeals() As String
         Dim nStmp As String, sWork As String
-        Dim myDoubleQuote As Boolean
+        Dim myAllParsed As Boolean
         Dim myUse As String = "|"
         On Error GoTo L0
         rdVuGraph = -1
 
-        Dim nLINnone As String = ""
+        Dim sPlayerNames As String = ""
         Dim nLINvg As String = ""
 
         binLength = FileLen(myFileIn)
@@ -267,11 +267,11 @@ Partial Public Module veltazo_bridgeFileRW
                 aDeclarer(i) = UCase(Mid(sWork, 3, 1))
                 sWork = Mid(sWork, 4)
                 ' XX is tested before X because "X" also matches inside "XX".
-                myO1 = IIf(InStr(UCase(sWork), "XX") > 0, True, False)
-                myLp = IIf(InStr(UCase(sWork), "X") > 0, True, False)
-                If myO1 Then
+                myRedoubled = IIf(InStr(UCase(sWork), "XX") > 0, True, False)
+                myDoubled = IIf(InStr(UCase(sWork), "X") > 0, True, False)
+                If myRedoubled Then
                     aContract(i) = aContract(i) & "XX"
-                ElseIf myLp Then
+                ElseIf myDoubled Then
                     aContract(i) = aContract(i) & "X"
                 End If
                 If Left(UCase(sWork), 1) = "X" Then sWork = Mid(sWork, 2)
@@ -295,9 +295,9 @@ Partial Public Module veltazo_bridgeFileRW
         sp = InStr(nStmp, "pn")
         If sp > 0 Then se = InStr(sp, nStmp, myUse & "pg")
         If se = 0 Then se = InStr(sp + 3, nStmp, myUse)
-        If se > 0 Then nLINnone = Mid(nStmp, sp + 3, se - sp - 3)
-        nLINnone = Replace(nLINnone, myUse, "")
-        Sab = Split(nLINnone, ",")
+        If se > 0 Then sPlayerNames = Mid(nStmp, sp + 3, se - sp - 3)
+        sPlayerNames = Replace(sPlayerNames, myUse, "")
+        Sab = Split(sPlayerNames, ",")
         ReDim aPlayer(UBound(Sab) + 1)
         For i = 1 To 1 + UBound(Sab)
             aPlayer(i) = Sab(i - 1)
@@ -334,17 +334,17 @@ Partial Public Module veltazo_bridgeFileRW
             myLINoneDeal(i + 1) = sKey & myDeals(i)
         Next
 
-        myDoubleQuote = True
+        myAllParsed = True
 
         ' Parsing stops at the first board myParseLIN rejects. Later boards are skipped and the
         ' function returns -1.
         For ss = 1 To UBound(myLINoneDeal)
-            If myDoubleQuote Then
-                myDoubleQuote = myParseLIN(myLINoneDeal(ss), ss)
+            If myAllParsed Then
+                myAllParsed = myParseLIN(myLINoneDeal(ss), ss)
             End If
         Next
 
-        If myDoubleQuote Then
+        If myAllParsed Then
             Return UBound(myLINoneDeal)
         Else
             Return -1
@@ -362,21 +362,21 @@ L0:
 
     Function rdLIN(ByRef myExt As String) As Int32
         ' File reading of simple LIN files
-        Dim iLIN, myHand, kh, ck As Int32
+        Dim iLIN, kPos, kh, ck As Int32
         Dim Sx As String, sNum As String
-        Dim Q1 As Boolean
+        Dim bAllParsed As Boolean
         Dim Sa() As String
-        Dim aK() As Int32
-        Dim [aS]() As String
-        Dim aT() As Int32
+        Dim aDealerDigit() As Int32
+        Dim aVulnLetter() As String
+        Dim aBoardNo() As Int32
         Dim myUse As String = "|"
         On Error GoTo L0
         rdLIN = -1
 
         binLength = FileLen(myFileIn)
-        myHand = myZeroOldPBN()
-        myHand = myZeroPBNty()
-        myHand = myZeroPBN()
+        kPos = myZeroOldPBN()
+        kPos = myZeroPBNty()
+        kPos = myZeroPBN()
 
         ' the file name serves as the name of the event
         iLIN = InStr(myFileIn, "." & myExt)
@@ -388,7 +388,7 @@ L0:
             nPBNty.PBNevent = "Unknown event name"
         End If
         myHDLin = FreeFile()
-        myHand = 0
+        kPos = 0
         FoundDeal = False
         binLength = FileLen(myFileIn)
         binString = New String(" ", binLength)
@@ -400,21 +400,21 @@ L0:
         ' The text before the first "qx|" holds no board and is blanked.
         Sa = Split(binString, Sx)
         Sa(0) = "" ' to not take care about this one
-        ReDim aK(UBound(Sa)), [aS](UBound(Sa)), aT(UBound(Sa))
+        ReDim aDealerDigit(UBound(Sa)), aVulnLetter(UBound(Sa)), aBoardNo(UBound(Sa))
 
-        Q1 = True
+        bAllParsed = True
         For ck = 1 To UBound(Sa)
             ' The board id runs up to the first comma or "|" and is capped at nine characters. The
             ' room letters o and c are dropped before conversion, so "o12" gives 12. A non-numeric
             ' id raises an error that ends in L0.
             kh = InStr(Sa(ck), ",")
             If kh = 0 Or kh > 10 Then kh = 10
-            myHand = InStr(Sa(ck), myUse)
-            If myHand <= kh Then kh = myHand
+            kPos = InStr(Sa(ck), myUse)
+            If kPos <= kh Then kh = kPos
             sNum = Left(Sa(ck), kh - 1)
             sNum = Replace(sNum, "o", "")
             sNum = Replace(sNum, "c", "")
-            aT(ck) = CShort(sNum)
+            aBoardNo(ck) = CShort(sNum)
             Sx = "md" & myUse
             kh = InStr(Sa(ck), Sx)
             Sa(ck) = Mid(Sa(ck), kh + 3)
@@ -422,22 +422,22 @@ L0:
             kh = InStr(Sa(ck), Sx)
             ' A missing sv| field gives the vulnerability letter "Z".
             If kh = 0 Then
-                [aS](ck) = "Z" : myHand = InStrRev(Sa(ck), ",")
+                aVulnLetter(ck) = "Z" : kPos = InStrRev(Sa(ck), ",")
             Else
-                [aS](ck) = UCase(Mid(Sa(ck), kh + 3, 1))
+                aVulnLetter(ck) = UCase(Mid(Sa(ck), kh + 3, 1))
             End If
             ' The character right after md| must be a digit; anything else raises an error that
             ' ends in L0.
-            aK(ck) = CShort(Left(Sa(ck), 1))
+            aDealerDigit(ck) = CShort(Left(Sa(ck), 1))
             Sa(ck) = Mid(Sa(ck), 1, 55)
             Sa(ck) = Add13Cards(UCase(Sa(ck)))
             Sa(ck) = Mid(Sa(ck), 2)
             ' After one deal fails, the rest are not parsed. The count is still stored, but -1 is
             ' returned.
-            If Q1 Then Q1 = myParseLINDeal(Sa(ck), aK(ck), [aS](ck), aT(ck))
+            If bAllParsed Then bAllParsed = myParseLINDeal(Sa(ck), aDealerDigit(ck), aVulnLetter(ck), aBoardNo(ck))
         Next
         MyAllDealco_myCount = UBound(Sa)
-        If Q1 Then
+        If bAllParsed Then
             rdLIN = UBound(Sa)
         Else
             rdLIN = -1
