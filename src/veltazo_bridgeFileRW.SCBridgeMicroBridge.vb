@@ -16,8 +16,8 @@ Partial Public Module veltazo_bridgeFileRW
         Dim myArray(1) As String
         Dim myDeal As String
         Dim myEvent As String
-        Dim myCardS As String
-        Dim x1, x2 As Integer
+        Dim myDateField As String
+        Dim x1, nDealsInHeader As Integer
         Dim myDate, myDealsDate, myAns As String
         rdSCBridge = -1
         binLength = FileLen(myFileIn)
@@ -34,15 +34,15 @@ Partial Public Module veltazo_bridgeFileRW
         myEvent = Left(myDeal, s - 1)
         myDeal = Mid(myDeal, s + 1)
         s = InStr(myDeal, ",")
-        myCardS = Left(myDeal, s - 1)
+        myDateField = Left(myDeal, s - 1)
         ' Same comma as before, so this cuts past the date field and leaves the deal count.
         s = InStr(myDeal, ",")
         myDeal = Mid(myDeal, s + 1)
-        x2 = CShort(myDeal)
+        nDealsInHeader = CShort(myDeal)
         ' A date is taken only in the shape yyyy.mm.dd or yyyy-mm-dd. Otherwise the first 10
         ' characters of the current date are used, with the first two dashes turned into dots.
-        If Len(myCardS) = 10 And (Mid(myCardS, 5, 1) = "-" Or Mid(myCardS, 5, 1) = ".") And (Mid(myCardS, 8, 1) = "-" Or Mid(myCardS, 8, 1) = ".") Then
-            myDealsDate = myCardS
+        If Len(myDateField) = 10 And (Mid(myDateField, 5, 1) = "-" Or Mid(myDateField, 5, 1) = ".") And (Mid(myDateField, 8, 1) = "-" Or Mid(myDateField, 8, 1) = ".") Then
+            myDealsDate = myDateField
         Else
             myDate = Left(Now, 10)
             s = InStr(myDate, "-")
@@ -66,7 +66,7 @@ Partial Public Module veltazo_bridgeFileRW
         ' Drops the spare slot; slot 0 is unused, so UBound equals the number of deals read.
         ReDim Preserve myArray(UBound(myArray) - 1)
         ' The header count must equal the deals found, or nothing is stored.
-        If UBound(myArray) <> x2 Then
+        If UBound(myArray) <> nDealsInHeader Then
             MsgBox("Wrong amount of deals in SCBridgeDeal", MsgBoxStyle.Critical, "Exiting")
             rdSCBridge = -1
             Exit Function
@@ -127,7 +127,7 @@ Partial Public Module veltazo_bridgeFileRW
     Public Function rdMicroBridge() As Integer
         Dim n As Integer
         Dim myR(8) As String
-        Dim i, x, MyDF, myCommas, myLine, j, k As Integer
+        Dim i, x, MyDF, myLineOffset, myLine, j, k As Integer
         Dim x1 As Boolean
         Dim myPosition(8) As Integer
         Dim myPRS() As String
@@ -149,7 +149,7 @@ Partial Public Module veltazo_bridgeFileRW
             End If
         Next
         FileClose(myHDLin)
-        myCommas = 0
+        myLineOffset = 0
         myR(1) = Left(Trim(myR(1)), 1)
         myR(2) = Left(Trim(myR(2)), 1)
         myR(3) = Left(Trim(myR(3)), 1)
@@ -240,7 +240,7 @@ Partial Public Module veltazo_bridgeFileRW
         myOK = myZeroPBNty()
         For myLine = 1 To k
             For i = 1 To MB8loop + 4
-                myR(i) = myPRS(myCommas + i)
+                myR(i) = myPRS(myLineOffset + i)
             Next
             myR(2) = Trim(myR(2))
             x = InStr(myR(2), Chr(9))
@@ -405,7 +405,7 @@ Partial Public Module veltazo_bridgeFileRW
             End If
             bOK = mySetPBNclsData(0)
             myOK = myZeroPBNty()
-            myCommas = myCommas + 4 + MB8loop
+            myLineOffset = myLineOffset + 4 + MB8loop
         Next
         ' The results file name is everything up to the last "." plus "prs", so "deals.txt" gives
         ' "deals.prs". A name without a dot leaves it empty.
