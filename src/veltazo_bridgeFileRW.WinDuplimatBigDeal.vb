@@ -33,8 +33,8 @@ Partial Public Module veltazo_bridgeFileRW
         LastBoard = 1
         mystring = "This is not a WinDuplimate file with" & vbCrLf & "first line of file: " & vbCrLf & Chr(34) & UCase(WinDup) & Chr(34) & vbCrLf & vbCrLf & "Quitting read!" & vbCrLf & vbCrLf
         Dim mydeal, ss As String
-        Dim neworig, crlf As Boolean
-        Dim corrected, original As String
+        Dim bHasCr, crlf As Boolean
+        Dim sOrigFile, original As String
         Dim fileno As Integer = FreeFile()
         Dim length As Integer = CInt(FileLen(myFileIn))
         ' The buffer is pre-sized so FileGet fills exactly the whole file as one string.
@@ -46,21 +46,21 @@ Partial Public Module veltazo_bridgeFileRW
         If InStr(mydeal, vbCrLf) > 0 Then crlf = True Else crlf = False
         If Not crlf Then
             original = mydeal
-            Dim fileptr As Boolean
-            If InStr(mydeal, vbLf) > 0 Then fileptr = True Else fileptr = False
-            If InStr(mydeal, vbCr) > 0 Then neworig = True Else neworig = False
-            If neworig And fileptr Then
+            Dim bHasLf As Boolean
+            If InStr(mydeal, vbLf) > 0 Then bHasLf = True Else bHasLf = False
+            If InStr(mydeal, vbCr) > 0 Then bHasCr = True Else bHasCr = False
+            If bHasCr And bHasLf Then
                 MsgBox("The file" & vbCrLf & myFileIn & vbCrLf & "contains both CR and LF but no CrLf." & vbCrLf & "Trying to correct this", MsgBoxStyle.Exclamation, "Check the outcome!")
                 ' Turning CR into LF first lets the next Replace turn every line break into
                 ' exactly one CrLf.
                 mydeal = Replace(mydeal, vbCr, vbLf)
                 mydeal = Replace(mydeal, vbLf, vbCrLf)
             Else
-                If neworig Then
+                If bHasCr Then
                     MsgBox("The file" & vbCrLf & myFileIn & vbCrLf & "contains CR but no CrLf." & vbCrLf & "Trying to correct this", MsgBoxStyle.Exclamation, "Check the outcome!")
                     mydeal = Replace(mydeal, vbCr, vbCrLf)
                 Else
-                    If fileptr Then
+                    If bHasLf Then
                         MsgBox("The file" & vbCrLf & myFileIn & vbCrLf & "contains LF but no CrLf." & vbCrLf & "Trying to correct this.", MsgBoxStyle.Exclamation, "Check the outcome!")
                         mydeal = Replace(mydeal, vbLf, vbCrLf)
                     Else
@@ -71,13 +71,13 @@ Partial Public Module veltazo_bridgeFileRW
 
             ' The unconverted text is kept beside the input, e.g. "deal.dup" gives
             ' "deal_orig.dup", and the input is then overwritten with the converted text.
-            If neworig Or fileptr Then
+            If bHasCr Or bHasLf Then
                 dotPos = InStrRev(myFileIn, ".")
                 ' With no dot in the name, "_orig" is appended at the end.
                 If dotPos = 0 Then dotPos = Len(myFileIn) + 1
-                corrected = Left(myFileIn, dotPos - 1) & "_orig" & Mid(myFileIn, dotPos)
+                sOrigFile = Left(myFileIn, dotPos - 1) & "_orig" & Mid(myFileIn, dotPos)
                 fileno = FreeFile()
-                FileOpen(fileno, corrected, OpenMode.Binary)
+                FileOpen(fileno, sOrigFile, OpenMode.Binary)
                 FilePut(fileno, original)
                 FileClose(fileno)
                 fileno = FreeFile()
