@@ -7,13 +7,11 @@ Partial Public Module veltazo_bridgeFileRW
     ''' </summary>
     Public Function myParseCBF(ByRef a1 As String) As String
 
-        Dim myRtn As String
-
         Dim a, b As Integer
-        Dim sampleText As String = "SHDC"
+        Dim suitLetters As String = "SHDC"
         Dim textS As Char
 
-        ' Slots 1 to 4 hold S, H, D, C, found by the letter's position in sampleText. Slot 0 is
+        ' Slots 1 to 4 hold S, H, D, C, found by the letter's position in suitLetters. Slot 0 is
         ' not used.
         Dim textParts() As String : ReDim textParts(4)
 
@@ -22,11 +20,9 @@ Partial Public Module veltazo_bridgeFileRW
         textA = a1
 
         Dim myStr1 As String
-        Dim partPassword As String
-        Dim mySub As Boolean
 
         ' Spaces and dashes are removed, so a void written as "-" becomes an empty holding.
-        a = InStr(textA, " ") : mySub = False
+        a = InStr(textA, " ")
         Do While a > 0
             textA = Left(textA, a - 1) & Mid(textA, a + 1)
             a = InStr(textA, " ")
@@ -37,9 +33,6 @@ Partial Public Module veltazo_bridgeFileRW
             a = InStr(textA, "-")
         Loop
 
-        Dim myCSHDChold As Boolean : myCSHDChold = False ' e.g. "C: Kx HT Q AT Q83 C: KQx..."
-        Dim myReplacedCSHDChold As Boolean : myReplacedCSHDChold = False
-
         myStr1 = textA
 
         If MyFileTypeIn = 8 Then
@@ -48,7 +41,7 @@ Partial Public Module veltazo_bridgeFileRW
             ' and a missing clubs label is put at the end.
             a = 1
             Do
-                If InStr(myStr1, Mid(sampleText, a, 1)) = 0 Then
+                If InStr(myStr1, Mid(suitLetters, a, 1)) = 0 Then
                     If a = 1 Then myStr1 = "S:" & myStr1
                     If a = 4 Then myStr1 = myStr1 & "C:"
                 End If
@@ -60,9 +53,9 @@ Partial Public Module veltazo_bridgeFileRW
             ' ensured.
             a = 3
             Do
-                If InStr(myStr1, Mid(sampleText, a, 1)) = 0 Then
-                    b = InStr(myStr1, Mid(sampleText, a + 1, 1))
-                    myStr1 = Left(myStr1, b - 1) & Mid(sampleText, a, 1) & ":" & Mid(myStr1, b)
+                If InStr(myStr1, Mid(suitLetters, a, 1)) = 0 Then
+                    b = InStr(myStr1, Mid(suitLetters, a + 1, 1))
+                    myStr1 = Left(myStr1, b - 1) & Mid(suitLetters, a, 1) & ":" & Mid(myStr1, b)
                 End If
                 a = a - 1
             Loop While a >= 2
@@ -72,40 +65,26 @@ Partial Public Module veltazo_bridgeFileRW
 
         ' Each holding runs to two characters before the next colon, which drops the next suit
         ' letter. "S:AKQH:JT9D:C:2" gives "AKQ", then "JT9", then "".
-        textS = Left(textA, 1) : a = InStr(sampleText, textS)
-        textA = Mid(textA, 3) : b = InStr(textA, ":") : textParts(a) = Left(textA, b - 2)
-        textA = Mid(textA, b - 1)
-        Dim myHasCHD As Boolean : myHasCHD = False
-        Dim myHasHHD As Boolean : myHasHHD = False
-        Dim myHasSHD As Boolean : myHasSHD = False
-
-        textS = Left(textA, 1) : a = InStr(sampleText, textS)
-        textA = Mid(textA, 3) : b = InStr(textA, ":") : textParts(a) = Left(textA, b - 2)
-        textA = Mid(textA, b - 1)
-        Dim myHasCSD As Boolean : myHasCSD = False
-        Dim myHasHSD As Boolean : myHasHSD = False
-        Dim myHasSSD As Boolean : myHasSSD = False
-
-        textS = Left(textA, 1) : a = InStr(sampleText, textS)
+        textS = Left(textA, 1) : a = InStr(suitLetters, textS)
         textA = Mid(textA, 3) : b = InStr(textA, ":") : textParts(a) = Left(textA, b - 2)
         textA = Mid(textA, b - 1)
 
-        Dim myHasCHC As Boolean : myHasCHC = False
-        Dim myHasHHC As Boolean : myHasHHC = False
-        Dim myHasSHC As Boolean : myHasSHC = False
+        textS = Left(textA, 1) : a = InStr(suitLetters, textS)
+        textA = Mid(textA, 3) : b = InStr(textA, ":") : textParts(a) = Left(textA, b - 2)
+        textA = Mid(textA, b - 1)
+
+        textS = Left(textA, 1) : a = InStr(suitLetters, textS)
+        textA = Mid(textA, 3) : b = InStr(textA, ":") : textParts(a) = Left(textA, b - 2)
+        textA = Mid(textA, b - 1)
 
         ' The last suit takes the rest of the string.
-        textS = Mid(textA, 1, 1) : a = InStr(sampleText, textS)
+        textS = Mid(textA, 1, 1) : a = InStr(suitLetters, textS)
         textA = Mid(textA, 3)
         textParts(a) = textA
 
         ' Output is always in S.H.D.C order, whatever the input order. The example above gives
         ' "AKQ.JT9..2".
-        partPassword = textParts(1) & "." & textParts(2) & "." & textParts(3) & "." & textParts(4)
-
-        myRtn = partPassword
-
-        myParseCBF = myRtn
+        myParseCBF = textParts(1) & "." & textParts(2) & "." & textParts(3) & "." & textParts(4)
 
     End Function
 
