@@ -94,7 +94,6 @@ Partial Public Module veltazo_bridgeFileRW
     ''' of deals read.
     ''' </summary>
     Public Function rdDeepFinesse(ByRef fi As String) As Integer
-        Dim RetVal As Integer = -1
         Dim i As Integer
         Dim mystr As String
         Dim a As String
@@ -112,8 +111,8 @@ Partial Public Module veltazo_bridgeFileRW
 
         Dim nE As Integer
         Dim pbn() As String
-        Dim myPBNline1 As String : myPBNline1 = vbCrLf & "Deal:"
-        Dim myPBNline8 As String : myPBNline8 = vbCrLf & "Lead:"
+        Dim myDealMarker As String : myDealMarker = vbCrLf & "Deal:"
+        Dim myLeadMarker As String : myLeadMarker = vbCrLf & "Lead:"
 
 
         i = myZeroOldPBN() : i = myZeroPBNty() : i = myZeroPBN()
@@ -141,18 +140,18 @@ Partial Public Module veltazo_bridgeFileRW
         ReDim pbn(1)
 
         ' Anything before the first deal marker is dropped.
-        i = InStr(binString, myPBNline1)
+        i = InStr(binString, myDealMarker)
 
         If i > 0 Then
             binString = Mid(binString, i)
         End If
 
-        i = InStr(binString, myPBNline1)
+        i = InStr(binString, myDealMarker)
         If i > 0 Then
-            nE = InStr(i + 1, binString, myPBNline1)
+            nE = InStr(i + 1, binString, myDealMarker)
         End If
 
-        i = Len(myPBNline1)
+        i = Len(myDealMarker)
 
         myIndex = 1
         Do While nE > 0
@@ -167,7 +166,7 @@ Partial Public Module veltazo_bridgeFileRW
 
             ReDim Preserve pbn(UBound(pbn) + 1)
 
-            nE = InStr(myIndex, binString, myPBNline1)
+            nE = InStr(myIndex, binString, myDealMarker)
 
         Loop
 
@@ -285,7 +284,7 @@ Partial Public Module veltazo_bridgeFileRW
 
             nPBNty.PBNdeal = myCRDn2PBN()
 
-            i = InStr(mystr, myPBNline8) : pointer = Len(myPBNline8)
+            i = InStr(mystr, myLeadMarker) : pointer = Len(myLeadMarker)
             If i > 0 Then
                 c = Space(1) & Mid(mystr, i + pointer)
             Else
@@ -375,8 +374,7 @@ Partial Public Module veltazo_bridgeFileRW
 
         ' bEndPosition outlives this call, so it is reset here.
         bEndPosition = False
-        RetVal = UBound(pbn)
-        Return RetVal
+        Return UBound(pbn)
     End Function
 
 
