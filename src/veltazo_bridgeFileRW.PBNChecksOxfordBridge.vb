@@ -109,7 +109,7 @@ Partial Public Module veltazo_bridgeFileRW
 
 
         Dim CardDealt(52), CardSeveralTimes(52) As Boolean
-        Dim ccount, myOK, D1, D2, D3, D4, D5 As Integer
+        Dim ccount, nCards, D1, D2, D3, D4, D5 As Integer
         Dim error1, error2 As Boolean
         Dim myError As Boolean
         myError = False
@@ -140,26 +140,26 @@ Partial Public Module veltazo_bridgeFileRW
 
             'Check all 4 hands in one deal
             For D1 = 0 To 3
-                myOK = 0
+                nCards = 0
                 For D2 = 0 To 3
                     D3 = Len(MyCrdN(D1, D2))
-                    myOK = myOK + D3
+                    nCards = nCards + D3
                 Next D2
-                If myOK <> 13 Then
+                If nCards <> 13 Then
                     ' error2 makes the deal header print only once, before that deal's first error
                     ' line.
                     If error2 = False Then PrintLine(FF, "Error for deal " & nPBNty.PBNboard)
-                    PrintLine(FF, "Error for hand " & Mid("NESW", D1 + 1, 1) & "  " & myOK & " cards")
+                    PrintLine(FF, "Error for hand " & Mid("NESW", D1 + 1, 1) & "  " & nCards & " cards")
                     error2 = True
                     Beep()
                 End If
             Next D1
             'Check all 4 suits in one deal
             For D2 = 0 To 3
-                myOK = 0
+                nCards = 0
                 For D1 = 0 To 3
                     D3 = Len(MyCrdN(D1, D2))
-                    myOK = myOK + D3
+                    nCards = nCards + D3
                     For D5 = 1 To D3
                         If D3 > 0 Then
                             ' Rank position runs from 1 for A to 13 for 2, so 13 * suit + position
@@ -174,9 +174,9 @@ Partial Public Module veltazo_bridgeFileRW
                         End If
                     Next D5
                 Next D1
-                If myOK <> 13 Then
+                If nCards <> 13 Then
                     If error2 = False Then PrintLine(FF, "Error for deal " & nPBNty.PBNboard)
-                    PrintLine(FF, "Error for suit " & Mid("SHDC", D2 + 1, 1) & "  " & myOK & " cards")
+                    PrintLine(FF, "Error for suit " & Mid("SHDC", D2 + 1, 1) & "  " & nCards & " cards")
                     error2 = True
                     Beep()
                 End If
@@ -264,14 +264,14 @@ Partial Public Module veltazo_bridgeFileRW
 
     End Function
     ''' <summary>
-    ''' Translates rdonix file myFileIn to bridge deals
+    ''' Translates the Oxf file myFileIn (the layout svOxf_bridge writes) to bridge deals
     ''' </summary>
     Public Function rdOxf_bridge() As Integer
 
         Dim i As Integer
         Dim iPBNdeal(52) As Integer
         Dim myDlr As Integer
-        Dim myDlr1 As Integer
+        Dim myCallCount As Integer
         Dim myVul As Integer
         Dim myAc1 As Integer
         Dim myAc As Integer()
@@ -316,13 +316,13 @@ Partial Public Module veltazo_bridgeFileRW
             If Not EOF(myFF) Then myLine = LineInput(myFF)
             myVul = CShort(myLine)
             If Not EOF(myFF) Then myLine = LineInput(myFF)
-            myDlr1 = CShort(myLine)
+            myCallCount = CShort(myLine)
 
             ' 0 means no auction. -1 means four values follow: contract, double, a third value not
             ' read here, and declarer. A positive count means that many call codes follow.
-            If myDlr1 = 0 Then
+            If myCallCount = 0 Then
                 nPBNty.PBNdeclarer = "?"
-            ElseIf myDlr1 = -1 Then
+            ElseIf myCallCount = -1 Then
                 ReDim myCn(4)
                 For i = 1 To 4
                     myCn(i) = 0
@@ -330,11 +330,11 @@ Partial Public Module veltazo_bridgeFileRW
                     myCn(i) = CShort(myLine)
                 Next
             Else
-                ReDim myCn(myDlr1)
+                ReDim myCn(myCallCount)
                 For i = 0 To myCn.GetUpperBound(0)
                     myCn(i) = 0
                 Next
-                For i = 1 To myDlr1
+                For i = 1 To myCallCount
                     myCn(i) = 0
                     If Not EOF(myFF) Then myLine = LineInput(myFF)
                     myCn(i) = CShort(myLine)
@@ -400,9 +400,9 @@ Partial Public Module veltazo_bridgeFileRW
             End If
             nPBNty.PBNvulnerable = myVUstr(i)
 
-            If myDlr1 = 0 Then
+            If myCallCount = 0 Then
                 nPBNty.PBNdeclarer = "?"
-            ElseIf myDlr1 = -1 Then
+            ElseIf myCallCount = -1 Then
                 ' Slot 2 is shared and Static, so each branch sets its pass text before use: "AP"
                 ' for a contract code 0 here, "Pass" for the auction list below.
                 mybStrAc(2) = "AP"
@@ -412,27 +412,27 @@ Partial Public Module veltazo_bridgeFileRW
                     nPBNty.PBNcontract = nPBNty.PBNcontract & mybStrAc(2 + myCn(2))
                 End If
                 nPBNty.PBNdeclarer = Mid("NESW", 1 + (myCn(4) + 2) Mod 4, 1)
-            ElseIf myDlr1 <> 0 Then
+            ElseIf myCallCount <> 0 Then
                 mybStrAc(2) = "Pass"
                 nPBNty.PBNauction = ""
-                For i = 1 To myDlr1
-                    If i Mod 4 = 0 And i <> myDlr1 Then
+                For i = 1 To myCallCount
+                    If i Mod 4 = 0 And i <> myCallCount Then
                         nPBNty.PBNauction = nPBNty.PBNauction & Trim(Left(mybStrAc(2 + myCn(i)), 4)) & vbNewLine
                     Else
                         nPBNty.PBNauction = nPBNty.PBNauction & Trim(Left(mybStrAc(2 + myCn(i)), 4)) & " "
                     End If
                 Next
                 ' The fourth call from the end is taken as the last bid, since the auction ends in
-                ' three passes. myDlr1 must be at least 3 or the index is negative.
-                myLine = Trim(Left(mybStrAc(2 + myCn(myDlr1 - 3)), 4))
+                ' three passes. myCallCount must be at least 3 or the index is negative.
+                myLine = Trim(Left(mybStrAc(2 + myCn(myCallCount - 3)), 4))
                 If InStr(myLine, "X") = 0 Then
                     nPBNty.PBNcontract = myLine
                     myLine = Mid(myLine, 2)
                     ' iBid steps through every second call of the side that made the last bid,
                     ' from its first call, until one names the same denomination as the
                     ' contract, and that call's seat becomes declarer.
-                    iFirst = 1 + myDlr1 Mod 2
-                    For iBid = iFirst To myDlr1 Step 2
+                    iFirst = 1 + myCallCount Mod 2
+                    For iBid = iFirst To myCallCount Step 2
                         i = InStr(mybStrAc(2 + myCn(iBid)), myLine)
                         If i > 0 Then
                             Exit For
@@ -446,7 +446,7 @@ Partial Public Module veltazo_bridgeFileRW
                     myDclr = False
                     ' A doubled contract ends in X or XX, so the search goes back past doubles and
                     ' passes to the last real bid.
-                    For i = myDlr1 - 4 To 1 Step -1
+                    For i = myCallCount - 4 To 1 Step -1
                         myContract = Trim(Left(mybStrAc(2 + myCn(i)), 4))
                         If InStr(myContract, "X") > 0 Then
                         ElseIf InStr(myContract, "P") > 0 Then
@@ -461,7 +461,7 @@ Partial Public Module veltazo_bridgeFileRW
                     nPBNty.PBNcontract = myContract & myDouble
                     myLine = Mid(myContract, 2)
                     iFirst = 1 + (i + 1) Mod 2
-                    For iBid = iFirst To myDlr1 Step 2
+                    For iBid = iFirst To myCallCount Step 2
                         i = InStr(mybStrAc(2 + myCn(iBid)), myLine)
                         If i > 0 Then
                             Exit For
@@ -544,10 +544,8 @@ Partial Public Module veltazo_bridgeFileRW
             Else
                 nPBNty.PBNresult = "?"
             End If
-            Dim iPBNdealNumber As Integer
-            iPBNdealNumber = 0
             'Add nPBNty to nPBNco
-            veltazoMain.bOK = mySetPBNclsData(iPBNdealNumber)
+            veltazoMain.bOK = mySetPBNclsData(0)
 
             veltazo_realCommon.myOK = myZeroPBNty()
             ReDim myCn(0)
