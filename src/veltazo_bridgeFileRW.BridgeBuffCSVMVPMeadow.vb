@@ -6,7 +6,7 @@ Partial Public Module veltazo_bridgeFileRW
     Public Function rdBridgeBuffVisualDeal(ByRef aa As String) As Integer
         Dim a As Integer
         Dim b, c As String
-        Dim Counter, cSuitNr, cHandNr, cBoardNr, cDealerNr, cVulnNr, tCardLn As Integer
+        Dim Counter, cHandNr, cSuitNr, cBoardNr, cDealerNr, cVulnNr, tCardLn As Integer
         Dim bHLB As Boolean
         Dim Filenr As Integer
 
@@ -80,15 +80,14 @@ Partial Public Module veltazo_bridgeFileRW
                     c = b   'non-handprint format uses also leading/trailing ',' ???
                 End If
                 If Counter <= 15 Then
-                    cSuitNr = Counter \ 4       '0 --> 3
-                    cHandNr = Counter Mod 4    'default sequential, not crosswise !!
-                    MyCrdN(cSuitNr, cHandNr) = c
+                    cHandNr = Counter \ 4       '0 --> 3
+                    cSuitNr = Counter Mod 4    'default sequential, not crosswise !!
+                    MyCrdN(cHandNr, cSuitNr) = c
                 End If
             Next
 
             nPBNty.PBNdeal = myCRDn2PBN()
-            Dim bytIndex As Integer = 0
-            veltazoMain.bOK = mySetPBNclsData(bytIndex)
+            veltazoMain.bOK = mySetPBNclsData(0)
             myOK = myZeroPBNty()
         Loop
 
@@ -100,14 +99,14 @@ Partial Public Module veltazo_bridgeFileRW
         On Error GoTo 0
         Dim a As Integer
         Dim b, c As String
-        Dim cQaKj, cCards, cHand, cSuitNr, cHandUse As Integer
-        Dim cSuitNsEw As String
-        Dim cHandUsestr As String
+        Dim cCrPos, cFieldStart, cHand, cHandNr, cFieldEnd As Integer
+        Dim cDealer As String
+        Dim cBoardNo As String
         Dim cVul As String
         Dim Filenr As Integer
         Dim mycsvCounter As Integer = 0
         ' Assigning 0 stores "0", which stays the board number if the file has no lines.
-        cHandUsestr = 0
+        cBoardNo = 0
         a = -1
 
         Filenr = FreeFile()
@@ -116,10 +115,10 @@ Partial Public Module veltazo_bridgeFileRW
         FileOpen(Filenr, myFileIn, OpenMode.Binary)
         FileGet(Filenr, b)
         FileClose(Filenr)
-        cQaKj = InStr(b, Chr(13))     'check existence of chr(13)
+        cCrPos = InStr(b, Chr(13))     'check existence of chr(13)
         ' If the file has no CR anywhere, every LF becomes CR+LF and the input file itself is
         ' overwritten before the line-by-line read.
-        If cQaKj = 0 Then 'append all found chr(10) by chr(13)+chr(10)
+        If cCrPos = 0 Then 'append all found chr(10) by chr(13)+chr(10)
             b = Replace(b, Chr(10), Chr(13) + Chr(10))
             If File.Exists(myFileIn) Then
                 Kill(myFileIn)
@@ -147,54 +146,52 @@ Partial Public Module veltazo_bridgeFileRW
                 b = "," & b & ","
                 mycsvCounter = mycsvCounter + 1
                 veltazoMain.bOK = myZeroCRDn()
-                cCards = 2
+                cFieldStart = 2
                 For cHand = 0 To 15
-                    cHandUse = InStr(cCards, b, ",")
+                    cFieldEnd = InStr(cFieldStart, b, ",")
                     ' Takes the field between two commas minus one character at each end, so
                     ' ,"AT4", yields AT4. Every field must be at least two characters wide or the
                     ' length goes negative.
-                    c = Mid(b, cCards + 1, cHandUse - cCards - 2)
-                    cCards = cHandUse + 1
+                    c = Mid(b, cFieldStart + 1, cFieldEnd - cFieldStart - 2)
+                    cFieldStart = cFieldEnd + 1
                     If cHand <= 15 Then
-                        cSuitNr = cHand \ 4        '0 --> 3
-                        MyCrdN(cSuitNr, cHand Mod 4) = c   'default sequential, not crosswise !!!
+                        cHandNr = cHand \ 4        '0 --> 3
+                        MyCrdN(cHandNr, cHand Mod 4) = c   'default sequential, not crosswise !!!
                     End If
                 Next
 
-                cHandUse = InStr(cCards, b, ",")
-                c = Mid(b, cCards + 1, cHandUse - cCards - 2)
-                cCards = cHandUse + 1
-                cHandUsestr = c
+                cFieldEnd = InStr(cFieldStart, b, ",")
+                c = Mid(b, cFieldStart + 1, cFieldEnd - cFieldStart - 2)
+                cFieldStart = cFieldEnd + 1
+                cBoardNo = c
 
 
-                cHandUse = InStr(cCards, b, ",")
-                c = Mid(b, cCards + 1, cHandUse - cCards - 2)
+                cFieldEnd = InStr(cFieldStart, b, ",")
+                c = Mid(b, cFieldStart + 1, cFieldEnd - cFieldStart - 2)
                 ' Field 18 holds "dealer/vul". Without a slash, Left gets a negative length. A
                 ' vulnerability of "-" is stored as None.
-                cHandUse = InStr(1, c, "/")
+                cFieldEnd = InStr(1, c, "/")
 
-                cSuitNsEw = Left(c, cHandUse - 1)
-                b = Mid(c, cHandUse + 1)
-                Dim cDealerUsed As String = cSuitNsEw
+                cDealer = Left(c, cFieldEnd - 1)
+                b = Mid(c, cFieldEnd + 1)
                 cVul = IIf(b = "-", "None", b)
 
                 nPBNty.PBNdeal = myCRDn2PBN()
-                nPBNty.PBNboard = cHandUsestr
-                nPBNty.PBNdealer = cDealerUsed
+                nPBNty.PBNboard = cBoardNo
+                nPBNty.PBNdealer = cDealer
                 nPBNty.PBNvulnerable = cVul
 
                 If mycsvCounter = 1 Then    ' at first record where board-number is available
-                    FirstDupDeal = cHandUsestr
-                    Debug.Print("myCSVdealNo :" & cHandUsestr)    'save for later use
+                    FirstDupDeal = cBoardNo
+                    Debug.Print("myCSVdealNo :" & cBoardNo)    'save for later use
                 End If
-                Dim bytIndex As Integer = 0
-                veltazoMain.bOK = mySetPBNclsData(bytIndex)
+                veltazoMain.bOK = mySetPBNclsData(0)
                 myOK = myZeroPBNty()
             Else
                 Exit Do
             End If
         Loop
-        LastDupDeal = cHandUsestr
+        LastDupDeal = cBoardNo
         FileClose(Filenr)
         a = mycsvCounter
         ' First and last board numbers must span exactly the record count, for example boards 5 to
@@ -319,8 +316,7 @@ Partial Public Module veltazo_bridgeFileRW
             Next m
 
             nPBNty.PBNdeal = myCRDn2PBN()
-            Dim bytIndex As Integer = 0
-            veltazoMain.bOK = mySetPBNclsData(bytIndex)
+            veltazoMain.bOK = mySetPBNclsData(0)
             myOK = myZeroPBNty()
 
         Loop
