@@ -5,7 +5,7 @@ Partial Public Module veltazo_bridgeFileRW
 	''' are then not converted.
 	''' </summary>
 	Public Function rdOKbridge(ByRef iDeals As Integer) As Integer
-		Dim mrc As Integer, tlt As Integer, na As Integer, kdealer As Integer, lastpass As Integer
+		Dim leadRow As Integer, headerRow As Integer, na As Integer, kContractCol As Integer, contractCall As Integer
 		Dim lreturn As Integer, lpnt As Integer, pnt As Integer, ipld As Integer, lint As Integer, plyr As Integer, ncall As Integer, SaveLine As Integer
 		Dim line() As String, auction() As String, strN() As String
 		Dim t As String
@@ -13,7 +13,7 @@ Partial Public Module veltazo_bridgeFileRW
 		Dim dealer As String = " "
 		Dim leadSuit As String = " "
 		Dim declarer As String = " "
-		Dim martyr() As String = New String(4) {}
+		Dim trickCard() As String = New String(4) {}
 		Dim CrdN(3, 3) As String
 		lreturn = -1
 		Dim bdbl As Boolean, brdbl As Boolean, svalid As Boolean
@@ -117,7 +117,7 @@ Partial Public Module veltazo_bridgeFileRW
 				If InStr(line(pnt), "Opening lead: ") > 0 Then
 					lint = InStr(line(pnt), "Opening lead: ")
 					nPBNty.PBNplay = Mid(line(pnt), lint + Len("Opening lead: "), 2) & " *"
-					mrc = pnt
+					leadRow = pnt
 				End If
 				If InStr(line(pnt), "Score: ") > 0 Then
 					lint = InStr(line(pnt), "Score: ")
@@ -133,7 +133,7 @@ Partial Public Module veltazo_bridgeFileRW
 			For pnt = 8 To SaveLine
 				If InStr(line(pnt), "South") > 0 Then
 					na = pnt + 3
-					tlt = pnt
+					headerRow = pnt
 					Exit For
 				End If
 			Next pnt
@@ -203,7 +203,7 @@ Partial Public Module veltazo_bridgeFileRW
 				bdbl = True
 				plyr = lint - 1
 			Else
-				lastpass = lint
+				contractCall = lint
 				nPBNty.PBNcontract = auction(lint)
 			End If
 
@@ -221,17 +221,17 @@ Partial Public Module veltazo_bridgeFileRW
 				For pnt = plyr To 1 Step -1
 					If auction(pnt) <> "Pass" Then
 						nPBNty.PBNcontract = auction(pnt)
-						lastpass = pnt
+						contractCall = pnt
 						Exit For
 					End If
 				Next pnt
 			End If
 
-			' kdealer is the column of the first auction row containing the contract text.
+			' kContractCol is the column of the first auction row containing the contract text.
 			For pnt = na To SaveLine
-				lint = InStr(line(pnt), auction(lastpass))
+				lint = InStr(line(pnt), auction(contractCall))
 				If lint > 0 Then
-					kdealer = lint
+					kContractCol = lint
 					Exit For
 				End If
 			Next pnt
@@ -272,16 +272,16 @@ Partial Public Module veltazo_bridgeFileRW
 
 			nPBNty.PBNdeclarer = ""
 
-			For pnt = tlt + 2 To mrc
+			For pnt = headerRow + 2 To leadRow
 				lint = InStr(line(pnt), t)
 				' Every place in the row that holds the denomination is tried, left to right.
 				Do While lint
 					' Columns 1 and 19 belong to one partnership, 10 and 28 to the other. Declarer
 					' is the first player on the contract side to name the contract's
 					' denomination. The letter is read from the header row at that column.
-					If (kdealer = 1 Or kdealer = 19) And (lint - 1 = 1 Or lint - 1 = 19) _
-						Or (kdealer = 10 Or kdealer = 28) And (lint - 1 = 10 Or lint - 1 = 28) Then
-						If svalid = True Then nPBNty.PBNdeclarer = Mid(line(tlt), lint - 1, 1)
+					If (kContractCol = 1 Or kContractCol = 19) And (lint - 1 = 1 Or lint - 1 = 19) _
+						Or (kContractCol = 10 Or kContractCol = 28) And (lint - 1 = 10 Or lint - 1 = 28) Then
+						If svalid = True Then nPBNty.PBNdeclarer = Mid(line(headerRow), lint - 1, 1)
 						Exit For
 					End If
 					lint = InStr(lint + 1, line(pnt), t)
@@ -316,43 +316,43 @@ Partial Public Module veltazo_bridgeFileRW
 					End If
 
 					If plyr > 12 Then
-						martyr(1) = Trim(Mid(line(pnt), 12, 2))
+						trickCard(1) = Trim(Mid(line(pnt), 12, 2))
 					Else
-						martyr(1) = " "
+						trickCard(1) = " "
 					End If
 					If plyr > 16 Then
-						martyr(2) = Trim(Mid(line(pnt), 16, 2))
+						trickCard(2) = Trim(Mid(line(pnt), 16, 2))
 					Else
-						martyr(2) = " "
+						trickCard(2) = " "
 					End If
 					If plyr > 20 Then
-						martyr(3) = Trim(Mid(line(pnt), 20, 2))
+						trickCard(3) = Trim(Mid(line(pnt), 20, 2))
 					Else
-						martyr(3) = " "
+						trickCard(3) = " "
 					End If
 					If plyr > 24 Then
-						martyr(4) = Trim(Mid(line(pnt), 24, 2))
+						trickCard(4) = Trim(Mid(line(pnt), 24, 2))
 					Else
-						martyr(4) = " "
+						trickCard(4) = " "
 					End If
-					If Trim(martyr(1)) = "" Then martyr(1) = "-"
-					If Trim(martyr(2)) = "" Then martyr(2) = "-"
-					If Trim(martyr(3)) = "" Then martyr(3) = "-"
-					If Trim(martyr(4)) = "" Then martyr(4) = "-"
+					If Trim(trickCard(1)) = "" Then trickCard(1) = "-"
+					If Trim(trickCard(2)) = "" Then trickCard(2) = "-"
+					If Trim(trickCard(3)) = "" Then trickCard(3) = "-"
+					If Trim(trickCard(4)) = "" Then trickCard(4) = "-"
 					' Rotates the trick row right by the leader's offset from declarer's left-hand
 					' opponent, so each column always holds the same seat. Example: declarer S
 					' (3), leader N (1): (7+1-3) Mod 4 = 1, one shift.
 					plyr = (7 + InStr("NESW", dealer) - InStr("NESW", declarer)) Mod 4
 					If plyr Then
 						For lint = 1 To plyr
-							t = martyr(4)
-							martyr(4) = martyr(3)
-							martyr(3) = martyr(2)
-							martyr(2) = martyr(1)
-							martyr(1) = t
+							t = trickCard(4)
+							trickCard(4) = trickCard(3)
+							trickCard(3) = trickCard(2)
+							trickCard(2) = trickCard(1)
+							trickCard(1) = t
 						Next lint
 					End If
-					strN(UBound(strN)) = martyr(1) & " " & martyr(2) & " " & martyr(3) & " " & martyr(4)
+					strN(UBound(strN)) = trickCard(1) & " " & trickCard(2) & " " & trickCard(3) & " " & trickCard(4)
 					ReDim Preserve strN(UBound(strN) + 1)
 				Next pnt
 				' A short final row takes the " *" terminator itself. Otherwise the terminator
