@@ -15,9 +15,9 @@ Partial Public Module veltazo_bridgeFileRW
         Dim sDeal, sRoom As String
         Dim bVulnBot As Boolean
         Dim s As String = ""
-        Dim mySeparator, thePlayer As String
+        Dim mySeparator, sAuctionText As String
         Dim aSplit() As String
-        Dim sPlayerList() As String
+        Dim sCallList() As String
         Dim aCARDBUF(0 To 7) As String
         Dim aCARD() As String
         Dim aMove(0 To 3) As String
@@ -180,12 +180,12 @@ Partial Public Module veltazo_bridgeFileRW
 
         '~~~ score
         Dim bIsDoubled As Boolean
-        Dim theRed As Boolean
+        Dim bIsRedoubled As Boolean
         bIsDoubled = False
-        theRed = False
+        bIsRedoubled = False
         ' "XX" is tested first because a redoubled contract also contains "X".
         If InStr(nPBNty.PBNcontract, "XX") > 0 Then
-            theRed = True
+            bIsRedoubled = True
         Else
             If InStr(nPBNty.PBNcontract, "X") > 0 Then
                 bIsDoubled = True
@@ -227,9 +227,9 @@ Partial Public Module veltazo_bridgeFileRW
         ' The score is always from the North-South side, so it is negated when East or West
         ' declares.
         If nPBNty.PBNdeclarer = "N" Or nPBNty.PBNdeclarer = "S" Then
-            nPBNty.PBNscore = "NS " & CalcScore(Mid(nPBNty.PBNcontract, 2, 1), bVulnBot, x, y, bIsDoubled, theRed)
+            nPBNty.PBNscore = "NS " & CalcScore(Mid(nPBNty.PBNcontract, 2, 1), bVulnBot, x, y, bIsDoubled, bIsRedoubled)
         Else
-            nPBNty.PBNscore = "NS " & 0 - CalcScore(Mid(nPBNty.PBNcontract, 2, 1), bVulnBot, x, y, bIsDoubled, theRed)
+            nPBNty.PBNscore = "NS " & 0 - CalcScore(Mid(nPBNty.PBNcontract, 2, 1), bVulnBot, x, y, bIsDoubled, bIsRedoubled)
         End If
 
         'auction
@@ -238,12 +238,12 @@ Partial Public Module veltazo_bridgeFileRW
             t = InStr(1, sDeal, "mb" & mySeparator)
             x = InStr(t, sDeal, mySeparator & "pg")
             ' A closing "|mb" is appended so the last call is also ended by a delimiter.
-            thePlayer = Trim(Mid(sDeal, t + y, x - y - t)) & mySeparator & "mb"
-            ReDim sPlayerList(0 To 1)
+            sAuctionText = Trim(Mid(sDeal, t + y, x - y - t)) & mySeparator & "mb"
+            ReDim sCallList(0 To 1)
             t = 1
-            x = InStr(t, thePlayer, mySeparator & "mb")
+            x = InStr(t, sAuctionText, mySeparator & "mb")
             Do While x > 0
-                sRoom = Mid(thePlayer, t, x - t)
+                sRoom = Mid(sAuctionText, t, x - t)
                 If UCase(Right(sRoom, 1)) = "N" Then
                     sRoom = UCase(sRoom) & "T"
                 End If
@@ -257,48 +257,48 @@ Partial Public Module veltazo_bridgeFileRW
                     sRoom = "XX"
                 End If
                 ' Index 0 is never filled, because calls start at index 1. The slot added after
-                ' the last call is dropped at 241.
-                sPlayerList(UBound(sPlayerList)) = sRoom
-                ReDim Preserve sPlayerList(0 To UBound(sPlayerList) + 1)
+                ' the last call is dropped after the loop.
+                sCallList(UBound(sCallList)) = sRoom
+                ReDim Preserve sCallList(0 To UBound(sCallList) + 1)
                 ' x points at "|mb", so adding 4 skips the whole "|mb|" and starts at the next
                 ' call.
                 t = x + y + 1
-                x = InStr(t, thePlayer, mySeparator & "mb")
+                x = InStr(t, sAuctionText, mySeparator & "mb")
             Loop
-            ReDim Preserve sPlayerList(0 To UBound(sPlayerList) - 1)
+            ReDim Preserve sCallList(0 To UBound(sCallList) - 1)
 
             alsoRed = False
             ' Four closing passes mean the board was passed out, and they collapse to a single
             ' "AP".
-            If sPlayerList(UBound(sPlayerList) - 3) = "Pass" And
-               sPlayerList(UBound(sPlayerList) - 2) = "Pass" And
-               sPlayerList(UBound(sPlayerList) - 1) = "Pass" And
-               sPlayerList(UBound(sPlayerList)) = "Pass" Then
+            If sCallList(UBound(sCallList) - 3) = "Pass" And
+               sCallList(UBound(sCallList) - 2) = "Pass" And
+               sCallList(UBound(sCallList) - 1) = "Pass" And
+               sCallList(UBound(sCallList)) = "Pass" Then
                 alsoRed = True
             End If
             If alsoRed Then
-                sPlayerList(UBound(sPlayerList) - 3) = "AP"
-                ReDim Preserve sPlayerList(0 To UBound(sPlayerList) - 3)
+                sCallList(UBound(sCallList) - 3) = "AP"
+                ReDim Preserve sCallList(0 To UBound(sCallList) - 3)
             End If
 
             alsoRed = False
             ' After a contract, the three final passes are written as "AP".
-            If UBound(sPlayerList) >= 3 Then
-                If sPlayerList(UBound(sPlayerList) - 2) = "Pass" And
-                   sPlayerList(UBound(sPlayerList) - 1) = "Pass" And
-                   sPlayerList(UBound(sPlayerList)) = "Pass" Then
+            If UBound(sCallList) >= 3 Then
+                If sCallList(UBound(sCallList) - 2) = "Pass" And
+                   sCallList(UBound(sCallList) - 1) = "Pass" And
+                   sCallList(UBound(sCallList)) = "Pass" Then
                     alsoRed = True
                 End If
             End If
             If alsoRed Then
-                sPlayerList(UBound(sPlayerList) - 2) = "AP"
-                ReDim Preserve sPlayerList(0 To UBound(sPlayerList) - 2)
+                sCallList(UBound(sCallList) - 2) = "AP"
+                ReDim Preserve sCallList(0 To UBound(sCallList) - 2)
             End If
 
             sRoom = ""
-            For i = 1 To UBound(sPlayerList)
-                sRoom = sRoom & sPlayerList(i)
-                If i <> UBound(sPlayerList) Then
+            For i = 1 To UBound(sCallList)
+                sRoom = sRoom & sCallList(i)
+                If i <> UBound(sCallList) Then
                     ' This puts four calls on each line.
                     If i Mod 4 = 0 Then
                         sRoom = sRoom & vbNewLine
@@ -407,8 +407,7 @@ Partial Public Module veltazo_bridgeFileRW
             nPBNty.PBNplay = s
         End If
 
-        x = 0
-        veltazoMain.bOK = mySetPBNclsData(x)
+        veltazoMain.bOK = mySetPBNclsData(0)
         Return True
 L0:
         MsgBox("Unfortunately there is no official specification of" & vbNewLine &
@@ -468,8 +467,7 @@ L0:
         temp = Mid(nPBNty.PBNdeal, 3)
         myOK = mkDealToBern(temp, True)
 
-        x = 0
-        veltazoMain.bOK = mySetPBNclsData(x)
+        veltazoMain.bOK = mySetPBNclsData(0)
 
         Return True
 L0:
