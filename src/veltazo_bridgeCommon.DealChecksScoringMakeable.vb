@@ -11,30 +11,30 @@ Partial Public Module veltazo_bridgeCommon
 
         sD = "before ctls "
         If ctl = 1 Then
-            chDEALnumber = v
+            chDEALnumber = iBoardRangeGap
         End If
         If ctl = 2 Then
-            chDEALnumber = u
+            chDEALnumber = iBoardDuplicate
         End If
         If ctl = 3 Then
-            chDEALnumber = w
+            chDEALnumber = iBoardNotFromOne
         End If
         If ctl = 4 Then
-            chDEALnumber = q
+            chDEALnumber = iBoardNotNumeric
         End If
         If ctl = 5 Then
-            chDEALnumber = y
+            chDEALnumber = iBoardNotSorted
         End If
 
         ' Any ctl of 1 or more returns here, before the flags are reset. Only ctl 0 or below runs
         ' the checks.
         If ctl >= 1 Then Exit Function
 
-        v = 0
-        u = 0
-        w = 0
-        q = 0
-        y = 0
+        iBoardRangeGap = 0
+        iBoardDuplicate = 0
+        iBoardNotFromOne = 0
+        iBoardNotNumeric = 0
+        iBoardNotSorted = 0
 
         ' Only the first 120 boards are checked. The arrays are used from index 1, and index 0
         ' stays empty.
@@ -51,13 +51,13 @@ Partial Public Module veltazo_bridgeCommon
                 ' Codes 48 to 57 are the digits 0 to 9. An empty board string has no characters
                 ' and passes this test, so CShort then fails and lands in IsErr.
                 If (ii < 48 Or ii > 57) Then 'character not numeric
-                    q = 4
+                    iBoardNotNumeric = 4
                     Return 0
                 End If
             Next kk
         Next jj
         sD = "before nczq "
-        If q = 0 Then
+        If iBoardNotNumeric = 0 Then
             iMinDeal = 10000
             iMaxDeal = -10000
             For jj = 1 To imax
@@ -73,7 +73,7 @@ Partial Public Module veltazo_bridgeCommon
             Next jj
             For jj = iMinDeal To iMaxDeal
                 If iDealCount(jj) >= 2 Then 'duplicate deals in table
-                    u = 2
+                    iBoardDuplicate = 2
                 End If
             Next jj
             Array.Clear(iDealCount, 0, iDealCount.Length)
@@ -81,21 +81,21 @@ Partial Public Module veltazo_bridgeCommon
             sD = "before dnzq "
             ' The start and range checks are skipped when duplicates exist, because duplicates
             ' would also break the count-versus-range test. Example: boards 1, 2, 4 give 4 - 1 + 1
-            ' = 4 against 3 entries, so v = 1.
-            If u = 0 Then
+            ' = 4 against 3 entries, so iBoardRangeGap = 1.
+            If iBoardDuplicate = 0 Then
                 If iMinDeal <> 1 Then
-                    w = 3
+                    iBoardNotFromOne = 3
                 End If
                 If iMaxDeal - iMinDeal + 1 <> imax Then
-                    v = 1
+                    iBoardRangeGap = 1
                 End If
             End If
 
             ' Order is tested only when the boards form one unbroken range.
-            If v = 0 Then
+            If iBoardRangeGap = 0 Then
                 For jj = 1 To imax - 1
                     If (iMakeable(jj + 1) <= iMakeable(jj)) Then 'makeable table not sorted
-                        y = 5
+                        iBoardNotSorted = 5
                     End If
                 Next jj
             End If
@@ -113,7 +113,7 @@ IsErr:
         Dim qa() As String
 
         ' Builds a deal where each hand holds sCardsInOrder in one suit: N spades, E hearts, S
-        ' diamonds, W clubs. A table entry equal to it sets af to 6.
+        ' diamonds, W clubs. A table entry equal to it sets iDealSortedSuits to 6.
         sSortedPBN = sCardsInOrder & "... ." & sCardsInOrder & ".. .."
         sSortedPBN = sSortedPBN & sCardsInOrder & ". ..." & sCardsInOrder
 
@@ -122,34 +122,34 @@ IsErr:
         On Error GoTo IsErr
 
         If ctl = 1 Then
-            chSingleDEAL = ac
+            chSingleDEAL = iDealRepeated
         End If
         If ctl = 2 Then
-            chSingleDEAL = ad
+            chSingleDEAL = iDealMissingCard
         End If
         If ctl = 3 Then
-            chSingleDEAL = ab
+            chSingleDEAL = iDealDoubleCard
         End If
         If ctl = 4 Then
-            chSingleDEAL = ae
+            chSingleDEAL = iDealWrongLength
         End If
         If ctl = 5 Then
-            chSingleDEAL = z
+            chSingleDEAL = iDealBadCharacter
         End If
         If ctl = 6 Then
-            chSingleDEAL = af
+            chSingleDEAL = iDealSortedSuits
         End If
 
         If ctl >= 1 Then Exit Function
 
 
         jj = 1
-        ac = 0
-        ad = 0
-        ab = 0
-        ae = 0
-        z = 0
-        af = 0
+        iDealRepeated = 0
+        iDealMissingCard = 0
+        iDealDoubleCard = 0
+        iDealWrongLength = 0
+        iDealBadCharacter = 0
+        iDealSortedSuits = 0
         iMaxDeal = IIf(nPBNco.Count > 120, 120, nPBNco.Count)
 
 
@@ -164,7 +164,7 @@ IsErr:
             ' 64 in all) and 3 separating spaces. The two padding spaces added above are removed
             ' by Trim before measuring.
             If Len(sPBNdeal(ii).Trim) <> 4 * 17 + 1 Then 'deal string not required length
-                ae = 4
+                iDealWrongLength = 4
                 sPBNdeal = Nothing
                 Return False
             End If
@@ -189,25 +189,25 @@ IsErr:
             iRes = mkDealToBern(sPBNdeal(ii), True)
             jj = 7
             If iRes = -1 Then 'Completly different deal? 
-                z = 5 'deal number does not fit delaNumber
+                iDealBadCharacter = 5 'a character that is no card, dot or space
                 Exit For
             End If
             If iRes = -4 Then
-                ad = 2 'Equivalent deal in database
+                iDealMissingCard = 2 'a card missing
             End If
-            If iRes = -8 Then 'Duplicate deal in database
-                ab = 3
+            If iRes = -8 Then 'a card twice
+                iDealDoubleCard = 3
             End If
             If iRes = -16 Or iRes = -32 Then
-                ad = 2 'Equivalent deal in database
-                ab = 3
+                iDealMissingCard = 2
+                iDealDoubleCard = 3
                 Exit For
             End If
         Next ii
 
         ' Any early exit, like Return False above, gives the Integer result 0. Only a run that
         ' reaches the sort checks returns -99.
-        If z <> 0 Or ad <> 0 Or ab <> 0 Then Exit Function
+        If iDealBadCharacter <> 0 Or iDealMissingCard <> 0 Or iDealDoubleCard <> 0 Then Exit Function
 
         jj = 8
 
@@ -218,13 +218,13 @@ IsErr:
         jj = 9
         For ii = 1 To iMaxDeal - 1
             If sPBNdeal(ii) = sPBNdeal(ii + 1) Then
-                ac = 1
+                iDealRepeated = 1
                 Exit For
             End If
         Next ii
         For ii = 1 To iMaxDeal - 1
             If sPBNdeal(ii) = sSortedPBN Then
-                af = 6
+                iDealSortedSuits = 6
                 Exit For
             End If
         Next ii
@@ -546,17 +546,17 @@ IsErr:
     End Function
     'McParseMakable
 
-    Private q As Integer
-    Private u As Integer
-    Private v As Integer
-    Private w As Integer
-    Private y As Integer
-    Private z As Integer
-    Private ab As Integer
-    Private ac As Integer
-    Private ad As Integer
-    Private ae As Integer
-    Private af As Integer
+    Private iBoardNotNumeric As Integer
+    Private iBoardDuplicate As Integer
+    Private iBoardRangeGap As Integer
+    Private iBoardNotFromOne As Integer
+    Private iBoardNotSorted As Integer
+    Private iDealBadCharacter As Integer
+    Private iDealDoubleCard As Integer
+    Private iDealRepeated As Integer
+    Private iDealMissingCard As Integer
+    Private iDealWrongLength As Integer
+    Private iDealSortedSuits As Integer
     Public Function myParseMakeable_contractsVELTAZO(ByRef fn As String, ByRef bHandprint As Boolean, bdbg As Boolean) As Boolean
 
         Dim kk, ii, jj, iplace As Integer
