@@ -409,13 +409,13 @@ IsErr:
                     Case -3
                         mInt = If(bolVul, -800, -500)
                     Case Is < -3
-                        ' Each undertrick beyond the third costs GameBonusN (300). Example: 2
+                        ' Each undertrick beyond the third costs 300. Example: 2
                         ' doubled, non-vulnerable, 4 made gives iTrick -4, so -500 + (-1) * 300 =
                         ' -800.
-                        mInt = If(bolVul, -800, -500) + (intMade + 3 - (intBid + 6)) * GameBonusN
+                        mInt = If(bolVul, -800, -500) + (intMade + 3 - (intBid + 6)) * 300
                 End Select
             Else
-                mInt = If(bolVul, iTrick * GameLimit, iTrick * 50)
+                mInt = If(bolVul, iTrick * 100, iTrick * 50)
             End If
             Return mInt
         End If
@@ -437,7 +437,7 @@ IsErr:
             End If
         ElseIf strSuite = "N" Then
             If strDrd = "XX" Then
-                mInt = mXDeX + (intBid - 1) * 120
+                mInt = 160 + (intBid - 1) * 120
             ElseIf strDrd = "X " Then
                 mInt = 80 + (intBid - 1) * 60
             ElseIf strDrd = "  " Then
@@ -466,7 +466,7 @@ IsErr:
                 If bolVul Then
                     mInt = mInt + (intMade - (intBid + 6)) * 200
                 Else
-                    mInt = mInt + (intMade - (intBid + 6)) * GameLimit
+                    mInt = mInt + (intMade - (intBid + 6)) * 100
                 End If
             Else
                 If strSuite = "S" Or strSuite = "H" Then
@@ -486,19 +486,19 @@ IsErr:
         Else
             If intBid = 6 Then
                 If bolVul Then
-                    mInt = mInt + 500 + MSlamBonusV
+                    mInt = mInt + GameBonusV + MSlamBonusV
                 Else
-                    mInt = mInt + GameBonusN + 500
+                    mInt = mInt + GameBonusN + MSlamBonusN
                 End If
             ElseIf intBid = 7 Then
                 If bolVul Then
-                    mInt = mInt + 500 + GSlamBonusV
+                    mInt = mInt + GameBonusV + GSlamBonusV
                 Else
                     mInt = mInt + GameBonusN + GSlamBonusN
                 End If
             Else
                 If bolVul Then
-                    mInt = mInt + 500
+                    mInt = mInt + GameBonusV
                 Else
                     mInt = mInt + GameBonusN
                 End If
@@ -507,7 +507,7 @@ IsErr:
 
 
         If strDrd = "XX" Then
-            mInt = mInt + GameLimit
+            mInt = mInt + 100
         ElseIf strDrd = "X " Then
             mInt = mInt + 50
         End If

@@ -460,7 +460,7 @@ L0:
         SP_StandardScoreHeaderTag(7) = TAGscDe
         SP_StandardScoreHeaderTag(8) = TAGscRe
         SP_StandardScoreHeaderTag(9) = TAGscNS
-        SP_StandardScoreHeaderTag(NTaddT) = TAGscEW
+        SP_StandardScoreHeaderTag(10) = TAGscEW
         SP_StandardScoreHeaderTag(11) = TAGimpNS
         SP_StandardScoreHeaderTag(12) = TAGimpEW
         SP_StandardScoreHeaderTag(13) = TAGmpNS
@@ -470,17 +470,17 @@ L0:
         SP_StandardScoreHeaderTag(17) = TAGscMu
         SP_StandardScoreHeaderTag(18) = TAGtable
         SP_StandardScoreHeaderTag(19) = TAGlead
-        SP_StandardScoreHeaderTag(MinorT) = TAGidN
+        SP_StandardScoreHeaderTag(20) = TAGidN
         SP_StandardScoreHeaderTag(21) = TAGidS
         SP_StandardScoreHeaderTag(22) = TAGidE
-        SP_StandardScoreHeaderTag(mXRo) = TAGidW
+        SP_StandardScoreHeaderTag(23) = TAGidW
         SP_StandardScoreHeaderTag(24) = TAGmpN
         SP_StandardScoreHeaderTag(25) = TAGmpS
         SP_StandardScoreHeaderTag(26) = TAGmpE
         SP_StandardScoreHeaderTag(27) = TAGmpW
         SP_StandardScoreHeaderTag(28) = TAGpeN
         SP_StandardScoreHeaderTag(29) = TAGpeS
-        SP_StandardScoreHeaderTag(MajorT) = TAGpeE
+        SP_StandardScoreHeaderTag(30) = TAGpeE
         SP_StandardScoreHeaderTag(31) = TAGpeW
         SP_StandardScoreHeaderTag(32) = TAGbutl
 
@@ -502,7 +502,7 @@ L0:
         SPsc_taB(7) = True
         SPsc_taB(8) = True
         SPsc_taB(9) = True
-        SPsc_taB(NTaddT) = True
+        SPsc_taB(10) = True
         SPsc_taB(11) = False
         SPsc_taB(12) = False
         SPsc_taB(13) = True

@@ -544,8 +544,6 @@ Partial Public Module veltazo_bridgeCommon
                     myActualGame = 4 * myActualGame
                 End If
 
-                ' GameLimit is also used as a plain 100 further down, as the part-score threshold,
-                ' doubled overtrick value and penalty base. Changing it changes those too.
                 myGameBonus = IIf((myActualGame >= GameLimit) = True, GameBonusN, 0)
 
                 If mVuln = True Then
@@ -554,7 +552,7 @@ Partial Public Module veltazo_bridgeCommon
 
                 ' Doubled overtricks are 100 each non-vulnerable and 200 vulnerable. The redoubled
                 ' branch below doubles this. Undoubled contracts discard it.
-                mUp = myPlayedOverSpecial * IIf(mVuln = True, 200, GameLimit)
+                mUp = myPlayedOverSpecial * IIf(mVuln = True, 200, 100)
 
                 If (mDoubled = True Or mReDoubled = True) = False Then
                     mUp = 0
@@ -569,12 +567,12 @@ Partial Public Module veltazo_bridgeCommon
                     ' The 50 is the bonus for making a doubled contract. Below game, the 50
                     ' part-score bonus is added, giving 100. For example, 2H doubled, just made,
                     ' non-vulnerable: 120 + 50 + 300 = 470.
-                    mUp50 = IIf((myActualGame >= GameLimit) = True, 50, GameLimit)
+                    mUp50 = IIf((myActualGame >= GameLimit) = True, 50, 100)
                     mNotTricksPoints = (mTrickValue * mDeclared + MyNTadd) * 2
                 ElseIf mReDoubled = True Then
                     ' The 100 is the bonus for making a redoubled contract, plus 50 more when
                     ' below game, giving 150.
-                    mUp50 = IIf((myActualGame >= GameLimit) = True, GameLimit, 150) 'Only no vulnerability!
+                    mUp50 = IIf((myActualGame >= GameLimit) = True, 100, 150) 'Only no vulnerability!
                     mNotTricksPoints = (mTrickValue * mDeclared + MyNTadd) * 4
                     mUp = mUp * 2
                 End If
@@ -593,22 +591,20 @@ Partial Public Module veltazo_bridgeCommon
 
                 If (mDoubled = True Or mReDoubled = True) = False Then
                     ' Undoubled penalties are 50 per undertrick non-vulnerable and 100 vulnerable.
-                    mScore = -IIf(mVuln = True, GameLimit, 50) * mPlayedUnder
+                    mScore = -IIf(mVuln = True, 100, 50) * mPlayedUnder
                 Else
                     If mVuln = True Then
-                        ' GameBonusN is used here as 300 per undertrick, so changing that constant
-                        ' changes penalties. Vulnerable doubled: 1 down is 200, 2 down 500, 3 down
-                        ' 800.
-                        mUp = mPlayedUnder * GameBonusN - GameLimit
+                        ' Vulnerable doubled: 1 down is 200, 2 down 500, 3 down 800.
+                        mUp = mPlayedUnder * 300 - 100
                     Else
                         ' Non-vulnerable doubled: 1 down is 100, 2 down 300, then 300 more each (3
                         ' down 500, 4 down 800).
                         If mPlayedUnder = 1 Then
                             mUp = 100
                         ElseIf mPlayedUnder = 2 Then
-                            mUp = GameBonusN
+                            mUp = 300
                         Else
-                            mUp = mPlayedUnder * GameBonusN - 400
+                            mUp = mPlayedUnder * 300 - 400
                         End If
                     End If
                     ' Redoubled penalties are exactly twice the doubled ones.
