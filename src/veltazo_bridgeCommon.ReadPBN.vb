@@ -32,18 +32,18 @@ Partial Public Module veltazo_bridgeCommon
         '  0 => no card
         ' dir myPBNoneDeal(kk) is in front of this 
 
-        Dim k, j, tv, sv, hv, dv, cv As Integer 'suit value high, suit value low, count by iteration
+        Dim k, j, tv, sv, hv, dv, cv As Integer ' k cards counted; tv rank, sv suit, hv suit length, dv card position, cv hand (or card 1-52)
         Dim myIdx(52) As Integer ' 1-52 spades,hearts,diamonds, clubs
         Dim tmp As String
-        Dim mext As String ' manual deal altered time
+        Dim sPaddedDeal As String ' the deal with 3 spaces added, for the character check
         Dim cardAdrInMyCrdN() As String
-        Dim bding1, bding2 As Boolean
+        Dim bMissingCard, bDuplicateCard As Boolean
         Dim mystr4Idx() As String
 
 
         On Error GoTo 0
         'add 3 spaces if pbn comes from tht
-        mext = myStr + "   "
+        sPaddedDeal = myStr + "   "
         For Cv = 1 To 52
             myIdx(Cv) = 0
         Next
@@ -52,8 +52,8 @@ Partial Public Module veltazo_bridgeCommon
         DosDup = New String("0", 2 * 39 + 1) '0 must be added 1 char
         ' Each character is checked after uppercasing, so a dealer prefix such as "N:" returns -1.
         ' The caller passes only the four hands.
-        For Cv = 1 To Len(mext)
-            tmp = UCase(Mid$(mext, Cv, 1))
+        For Cv = 1 To Len(sPaddedDeal)
+            tmp = UCase(Mid$(sPaddedDeal, Cv, 1))
             If InStr(AllowedCharactersInDeal, tmp) = 0 Then
                 mkDealToBern = -1
                 Exit Function
@@ -121,21 +121,21 @@ Partial Public Module veltazo_bridgeCommon
             Next Sv
         Next Cv
 
-        ' bding1 marks a card never seen and bding2 a card seen twice. Together they give -4, -8
-        ' or -16.
-        bding1 = False
-        bding2 = False
+        ' bMissingCard marks a card never seen and bDuplicateCard a card seen twice. Together they
+        ' give -4, -8 or -16.
+        bMissingCard = False
+        bDuplicateCard = False
         For Cv = 1 To 52
-            If myIdx(Cv) = 0 Then bding1 = True
-            If myIdx(Cv) > 1 Then bding2 = True
+            If myIdx(Cv) = 0 Then bMissingCard = True
+            If myIdx(Cv) > 1 Then bDuplicateCard = True
         Next Cv
-        If bding1 = False And bding2 = False Then
+        If bMissingCard = False And bDuplicateCard = False Then
             mkDealToBern = 1
-        ElseIf bding1 = True And bding2 = False Then
+        ElseIf bMissingCard = True And bDuplicateCard = False Then
             mkDealToBern = -4 ' ME
-        ElseIf bding1 = False And bding2 = True Then
+        ElseIf bMissingCard = False And bDuplicateCard = True Then
             mkDealToBern = -8 ' Dup
-        ElseIf bding1 = True And bding2 = True Then
+        ElseIf bMissingCard = True And bDuplicateCard = True Then
             mkDealToBern = -16 ' Both error dup and missing card = strange PBN
         End If
     End Function
@@ -259,7 +259,7 @@ Partial Public Module veltazo_bridgeCommon
         Dim myfileout, myfile As String
         Dim bDoReadFlag As Boolean
         Dim sRoutine As String
-        Dim mydeel As String
+        Dim sDealSeparator As String
 
 
         On Error GoTo partsErr
@@ -397,9 +397,9 @@ Partial Public Module veltazo_bridgeCommon
         binString = binString.Trim
         ' Chr(137) serves as the separator for the split, so a file already containing it cannot
         ' be split.
-        mydeel = Chr(137)
-        If InStr(binString, mydeel) > 0 Then
-            MsgBox("You cannot parse this pbn because it contains" & vbCrLf & "character '" & mydeel & "'", MsgBoxStyle.Exclamation, "take away")
+        sDealSeparator = Chr(137)
+        If InStr(binString, sDealSeparator) > 0 Then
+            MsgBox("You cannot parse this pbn because it contains" & vbCrLf & "character '" & sDealSeparator & "'", MsgBoxStyle.Exclamation, "take away")
             Exit Function
         End If
         ' Removing a space after "]" or before "[" lets a blank line between deals match CRLF
@@ -410,8 +410,8 @@ Partial Public Module veltazo_bridgeCommon
         binString = binString.Replace(vbCrLf & " [", vbCrLf & "[")
         ' Each blank line separates two deals. Three blank lines in a row produce an empty piece,
         ' and the count check below then fails.
-        binString = binString.Replace(vbCrLf & vbCrLf, mydeel) 'Reorganized & copied, myPBNoneDeal
-        Word = binString.Split(mydeel)
+        binString = binString.Replace(vbCrLf & vbCrLf, sDealSeparator) 'Reorganized & copied, myPBNoneDeal
+        Word = binString.Split(sDealSeparator)
 
         iDealsInPBNSplitted = 1 + Word.GetUpperBound(0)
         Debug.WriteLineIf(False, "in rdPBN iDealsInPBNSplitted: " & iDealsInPBNSplitted.ToString)
