@@ -36,9 +36,9 @@ Partial Module veltazo_bridgeCommon
         Dim sScoreData As String
         Dim tmps As String
         Dim tmp3 As String
-        Dim zz() As String
-        Dim zz1() As String
-        Dim zz2() As String
+        Dim sHeaderNames() As String
+        Dim sRows() As String
+        Dim sFields() As String
         Dim wrkmn(33) As Integer
         Dim wrkmx(33) As Integer
         Dim dbg As Boolean
@@ -120,30 +120,30 @@ Partial Module veltazo_bridgeCommon
 
             '3. now split record
             System.Diagnostics.Debug.WriteLineIf(False, sScoreheader_found)
-            zz = sScoreheader_found.Split(";"c)
-            For jj = 0 To zz.GetUpperBound(0)
+            sHeaderNames = sScoreheader_found.Split(";"c)
+            For jj = 0 To sHeaderNames.GetUpperBound(0)
                 ' The width follows "\" and its last character is dropped: "Score\6R" gives width
                 ' 6, stored one index higher.
-                kk = InStr(zz(jj), "\", CompareMethod.Binary)
+                kk = InStr(sHeaderNames(jj), "\", CompareMethod.Binary)
                 If kk > 0 Then
-                    tmp2 = Mid(zz(jj), kk + 1)
+                    tmp2 = Mid(sHeaderNames(jj), kk + 1)
                     uu2 = Len(tmp2)
                     SP_ScoreCharLength(1 + jj) = CInt(Left(tmp2, uu2 - 1))
-                    zz(jj) = Left(zz(jj), kk - 1)
+                    sHeaderNames(jj) = Left(sHeaderNames(jj), kk - 1)
                 End If
                 ' Everything up to and including the first "-", then the first "+", is cut off the
                 ' name.
-                kk = InStr(zz(jj), "-", CompareMethod.Binary)
+                kk = InStr(sHeaderNames(jj), "-", CompareMethod.Binary)
                 If kk > 0 Then
-                    zz(jj) = Mid(zz(jj), kk + 1)
+                    sHeaderNames(jj) = Mid(sHeaderNames(jj), kk + 1)
                 End If
-                kk = InStr(zz(jj), "+", CompareMethod.Binary)
+                kk = InStr(sHeaderNames(jj), "+", CompareMethod.Binary)
                 If kk > 0 Then
-                    zz(jj) = Mid(zz(jj), kk + 1)
+                    sHeaderNames(jj) = Mid(sHeaderNames(jj), kk + 1)
                 End If
             Next
-            For kk = 0 To zz.GetUpperBound(0)
-                SP_FoundScoreHeaders(kk) = zz(kk).Trim
+            For kk = 0 To sHeaderNames.GetUpperBound(0)
+                SP_FoundScoreHeaders(kk) = sHeaderNames(kk).Trim
                 For jj = 1 To iMaxScoreTag
                     ' Matching ignores case and surrounding blanks; a header naming the same tag
                     ' twice leaves SP_IndexFromStandardToFound at the later column.
@@ -200,23 +200,23 @@ Partial Module veltazo_bridgeCommon
 
         sScoreDataIn = sScoreDataIn & "  "   'added later anway in skript
         ' Only the last row gets the two trailing blanks.
-        zz1 = sScoreDataIn.Split(vbLf)
+        sRows = sScoreDataIn.Split(vbLf)
 
         System.Diagnostics.Debug.WriteLineIf(dbg, "rows in score iZeroBasedDealIndex " & iZeroBasedDealIndex.ToString)
-        For jj = 0 To zz1.GetUpperBound(0)
-            System.Diagnostics.Debug.WriteLineIf(dbg, zz1(jj))
+        For jj = 0 To sRows.GetUpperBound(0)
+            System.Diagnostics.Debug.WriteLineIf(dbg, sRows(jj))
         Next
 
-        For jj = 0 To zz1.GetUpperBound(0)
+        For jj = 0 To sRows.GetUpperBound(0)
             uu2 = 1
             ' Rows are cut into at most 33 fields, 0 to 32.
-            ReDim zz2(33)
+            ReDim sFields(33)
             wrkmn(0) = 0
             ' Field widths sit one index above their column, so column kk uses
             ' SP_ScoreCharLength(1 + kk). Each next column starts two after the previous end,
             ' leaving one separator character: widths 2, 4, 3 give positions 0-1, 3-6 and 8-10.
             wrkmx(0) = SP_ScoreCharLength(1) - 1
-            zz2(0) = ""
+            sFields(0) = ""
             For kk = 1 To 32
                 If SP_ScoreCharLength(1 + kk) <> 0 Then
                     wrkmn(kk) = 2 + wrkmx(kk - 1)
@@ -227,15 +227,15 @@ Partial Module veltazo_bridgeCommon
                     wrkmn(kk) = wrkmx(kk - 1)
                     wrkmx(kk) = wrkmn(kk)
                 End If
-                zz2(kk) = ""
+                sFields(kk) = ""
             Next
             dbg = False
             For kk = 0 To iMaxScoreTag
                 System.Diagnostics.Debug.WriteLineIf(dbg, "score# " & kk.ToString & "<> begins at " & wrkmn(kk) & " ends " & wrkmx(kk))
             Next
             dbg = False
-            zz1(jj) = zz1(jj).Replace("-", "¿")
-            uu3 = zz1(jj).Length
+            sRows(jj) = sRows(jj).Replace("-", "¿")
+            uu3 = sRows(jj).Length
             For kk = 0 To iMaxScoreTag
                 If Not (wrkmx(kk) < uu3) Then
                     wrkmx(kk) = uu3 - 1
@@ -243,15 +243,15 @@ Partial Module veltazo_bridgeCommon
                 If wrkmn(kk) > wrkmx(kk) Then wrkmn(kk) = wrkmx(kk)
             Next
             System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "Split positions zerobound:" & vbCrLf & sScoreData)
-            System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "this is going to split1: " & vbCrLf & zz1(jj) & "<<--")
+            System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "this is going to split1: " & vbCrLf & sRows(jj) & "<<--")
             dbg = False
             For kk = 0 To 32
                 If Not (wrkmn(kk) = wrkmx(kk)) Then
-                    zz2(kk) = zz1(jj).Substring(wrkmn(kk), 1 + wrkmx(kk) - wrkmn(kk))
+                    sFields(kk) = sRows(jj).Substring(wrkmn(kk), 1 + wrkmx(kk) - wrkmn(kk))
                 Else
-                    zz2(kk) = ""
+                    sFields(kk) = ""
                 End If
-                System.Diagnostics.Debug.WriteLineIf(dbg, kk.ToString & "  " & zz2(kk))
+                System.Diagnostics.Debug.WriteLineIf(dbg, kk.ToString & "  " & sFields(kk))
             Next
             System.Diagnostics.Debug.WriteLineIf(dbg, "splitting ok  ")
             dbg = False
@@ -261,29 +261,29 @@ Partial Module veltazo_bridgeCommon
             ' dropped columns keep the value from the previous row.
             For kk = 32 To 0 Step -1
                 uu3 = kk
-                If zz2(kk) <> "" Then
+                If sFields(kk) <> "" Then
                     Exit For
                 End If
             Next
-            ReDim Preserve zz2(uu3)
+            ReDim Preserve sFields(uu3)
             sScoreData = ""
-            For iCol = 0 To zz2.GetUpperBound(0)
-                zz2(iCol) = zz2(iCol).Replace(sXchange(1, 0), sXchange(0, 0))
-                zz2(iCol) = zz2(iCol).Replace(sXchange(1, 1), sXchange(0, 1))
-                zz2(iCol) = zz2(iCol).Replace(sXchange(1, 2), sXchange(0, 2))
-                zz2(iCol) = zz2(iCol).Replace("""", "")
-                zz2(iCol) = zz2(iCol).Trim
-                sScoreData = sScoreData & zz2(iCol) & "<>"
+            For iCol = 0 To sFields.GetUpperBound(0)
+                sFields(iCol) = sFields(iCol).Replace(sXchange(1, 0), sXchange(0, 0))
+                sFields(iCol) = sFields(iCol).Replace(sXchange(1, 1), sXchange(0, 1))
+                sFields(iCol) = sFields(iCol).Replace(sXchange(1, 2), sXchange(0, 2))
+                sFields(iCol) = sFields(iCol).Replace("""", "")
+                sFields(iCol) = sFields(iCol).Trim
+                sScoreData = sScoreData & sFields(iCol) & "<>"
             Next
             System.Diagnostics.Debug.WriteLineIf(False And jj = 0, "splitted data: " & vbCrLf & sScoreData)
             tmps = "´Brenning and Standard ok"
             ' The count defaults to 1 per row; a header column mapped to slot 17 overwrites it.
             SP_StandardScore(17) = CStr(1)
-            For kk = 0 To zz2.GetUpperBound(0)
+            For kk = 0 To sFields.GetUpperBound(0)
                 ' Index 0 is never a standard tag, so > 0 leaves out unmatched columns, which hold
                 ' -1.
                 If SP_IndexFromFoundToStandard(kk) > 0 Then
-                    SP_StandardScore(SP_IndexFromFoundToStandard(kk)) = zz2(kk)
+                    SP_StandardScore(SP_IndexFromFoundToStandard(kk)) = sFields(kk)
                 End If
             Next
             If Not bBrennaonStandardScorecardOK Then
@@ -501,11 +501,11 @@ errorhandling:
     End Function
 
     ''' <summary>
-    ''' Firsttime
+    ''' Stores one score-table row in the last column of iArAllTe: NS minus EW score, points, multiplicity.
     ''' </summary>
-    Public Function fScoreFirst(ByRef m1 As Integer,
-                                ByRef m2 As Integer,
-                                ByRef m3 As Integer,
+    Public Function fScoreFirst(ByRef iScoreDiff As Integer,
+                                ByRef iPoints As Integer,
+                                ByRef iMultiplicity As Integer,
                                 ByVal bdbg As Boolean) As Boolean
         Dim uub As Integer
         Dim dbg As Boolean
@@ -519,9 +519,9 @@ errorhandling:
         ' The new entry goes into the current last column and the array then grows by one, so one
         ' empty spare column always stays at the end; fParseScores removes it after its row loop.
         ' Starting from bound 0, three calls fill columns 0 to 2 and leave bound 3.
-        iArAllTe(1, uub) = m1
-        iArAllTe(2, uub) = m2
-        iArAllTe(3, uub) = m3
+        iArAllTe(1, uub) = iScoreDiff
+        iArAllTe(2, uub) = iPoints
+        iArAllTe(3, uub) = iMultiplicity
         ReDim Preserve iArAllTe(3, uub + 1)
         Return True
     End Function
