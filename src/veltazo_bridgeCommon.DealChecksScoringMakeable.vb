@@ -2,7 +2,7 @@ Partial Public Module veltazo_bridgeCommon
 
     Public Function chDEALnumber(ByRef ctl As Integer) As Integer
         Dim jj, kk, ii, iMaxDeal, iMinDeal As Integer
-        Dim iMakeable() As Integer
+        Dim iBoardNumbers() As Integer
         Dim iDealCount() As Integer
         Dim sD As String
         Dim sDealNumbers() As String
@@ -39,7 +39,7 @@ Partial Public Module veltazo_bridgeCommon
         ' Only the first 120 boards are checked. The arrays are used from index 1, and index 0
         ' stays empty.
         Dim imax As Integer = IIf(nPBNco.Count > 120, 120, nPBNco.Count)
-        ReDim iMakeable(imax)
+        ReDim iBoardNumbers(imax)
         ReDim sDealNumbers(imax)
         'add each dealnumber in dic sort low to high and find duplications
         sD = "after redim to "
@@ -63,7 +63,7 @@ Partial Public Module veltazo_bridgeCommon
             For jj = 1 To imax
                 If CShort(nPBNco(jj).PBNboard) > iMaxDeal Then iMaxDeal = CShort(nPBNco(jj).PBNboard)
                 If CShort(nPBNco(jj).PBNboard) < iMinDeal Then iMinDeal = CShort(nPBNco(jj).PBNboard)
-                iMakeable(jj) = CShort(nPBNco(jj).PBNboard)
+                iBoardNumbers(jj) = CShort(nPBNco(jj).PBNboard)
             Next jj
             sD = CStr(iMinDeal) & " minmax " & CStr(iMaxDeal)
             ' Counts are indexed directly by board number, so the array must reach iMaxDeal.
@@ -94,12 +94,12 @@ Partial Public Module veltazo_bridgeCommon
             ' Order is tested only when the boards form one unbroken range.
             If iBoardRangeGap = 0 Then
                 For jj = 1 To imax - 1
-                    If (iMakeable(jj + 1) <= iMakeable(jj)) Then 'makeable table not sorted
+                    If (iBoardNumbers(jj + 1) <= iBoardNumbers(jj)) Then 'board numbers not ascending
                         iBoardNotSorted = 5
                     End If
                 Next jj
             End If
-            Array.Clear(iMakeable, 0, iMakeable.Length)
+            Array.Clear(iBoardNumbers, 0, iBoardNumbers.Length)
         End If
         Return True
 IsErr:
@@ -292,7 +292,7 @@ IsErr:
 
     Private Function mySortPlay() As Boolean
 
-        Dim ii, kk, jj, iSp, iSruit, iPos As Integer
+        Dim ii, kk, jj, iSp, iSuitNo, iPos As Integer
         Dim nd, sj As String
         Dim s() As String
         Dim results As String
@@ -331,7 +331,7 @@ IsErr:
             Next ii
             Dim sFoundOne As Boolean = False
             iSp = 0
-            iSruit = -1
+            iSuitNo = -1
             sj = ""
 
             For ii = 0 To UBound(s1)
@@ -342,14 +342,14 @@ IsErr:
                 If InStr(mySuits, nd) > 0 Then 'sFind found
                     iSp = ii
                     sFoundOne = True
-                    iSruit = -1 + InStr(mySuits, nd)
+                    iSuitNo = -1 + InStr(mySuits, nd)
                     Exit For
                 End If
             Next ii
-            If iSruit >= 0 Then
+            If iSuitNo >= 0 Then
                 'This line could be member of the next trick
                 For kk = 0 To 3
-                    iPos = InStr(MyCrdN(kk, iSruit), sj)
+                    iPos = InStr(MyCrdN(kk, iSuitNo), sj)
                     If iPos > 0 Then 'card is in this players hand
                         For ii = 0 To UBound(s1)
                             ' The 8 keeps the sum non-negative before Mod, because VB Mod keeps

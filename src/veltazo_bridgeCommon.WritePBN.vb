@@ -10,7 +10,7 @@ Partial Public Module veltazo_bridgeCommon
         Dim x As Integer
         Dim y As Integer
         Dim d As Integer
-        Dim whoDealer As Integer
+        Dim iLeader As Integer
         Dim myAnsB As Integer
 
         Dim d1 As Integer
@@ -40,7 +40,7 @@ Partial Public Module veltazo_bridgeCommon
         svPBN = -1
         bFirst = True
 
-        Dim bM As Integer = My.Application.Info.Version.Revision
+        Dim iRevision As Integer = My.Application.Info.Version.Revision
         Dim myMajor As Integer = My.Application.Info.Version.Major
         Dim myMinor As Integer = My.Application.Info.Version.Minor
         ' The caller chain is kept for the error box.
@@ -107,7 +107,7 @@ Partial Public Module veltazo_bridgeCommon
             ElseIf myType = 1 Or myType = 2 Or myType = 3 Or myType = 4 Then
                 PrintLine(outfileN, "% VELTAZO's score integrator and optimum calculations")
             End If
-            PrintLine(outfileN, "% HandPrint program version " & myMajor & "." & myMinor & ", build is " & bM)
+            PrintLine(outfileN, "% HandPrint program version " & myMajor & "." & myMinor & ", build is " & iRevision)
 
             PrintLine(outfileN, "% Converted " & (Today) & "T" & TimeOfDay)
             If Not myPBNmessage(2, 3).Trim = "" Then
@@ -366,12 +366,12 @@ Partial Public Module veltazo_bridgeCommon
                 ' Worked example with p = InStr(myBoard, declarer): p=1 gives 2, p=2 gives 3, p=3
                 ' gives 4, p=4 gives 1, so the Play tag names the seat after the declarer in
                 ' myBoard. A declarer not found (p=0) gives 1.
-                whoDealer = InStr(myBoard, nPBNty.PBNdeclarer)
-                whoDealer += 1
-                whoDealer = whoDealer Mod 4
-                whoDealer += 3
-                whoDealer = 1 + whoDealer Mod 4
-                PrintLine(outfileN, SPplay & Mid(myBoard, whoDealer, 1) & Chr(34) & "]")
+                iLeader = InStr(myBoard, nPBNty.PBNdeclarer)
+                iLeader += 1
+                iLeader = iLeader Mod 4
+                iLeader += 3
+                iLeader = 1 + iLeader Mod 4
+                PrintLine(outfileN, SPplay & Mid(myBoard, iLeader, 1) & Chr(34) & "]")
                 ' Play strings of 8 characters or fewer are written as they are.
                 If Len(nPBNty.PBNplay) > 8 Then
                     bOK = mkPBN2CRDn(nPBNty.PBNdeal)
