@@ -522,9 +522,6 @@ L0:
     ''' </summary>
     Public Function myDoPBNcheck() As Integer
 
-        Dim JaNee As Boolean = False
-
-        Dim popper As Integer
         Dim eindResult As Integer
 
         On Error GoTo L0
@@ -535,10 +532,9 @@ L0:
             eindResult = eindResult + 1
         End If
 
-        popper = 0
         ' Called with 0 first, and the result is discarded into myOK. The checks below then query
         ' each index.
-        veltazo_realCommon.myOK = chDEALnumber(popper)
+        veltazo_realCommon.myOK = chDEALnumber(0)
 
         If chDEALnumber(1) = 1 Then
             eindResult = eindResult + 2
@@ -560,8 +556,7 @@ L0:
             eindResult = eindResult + 32
         End If
 
-        popper = 0
-        veltazo_realCommon.myOK = chSingleDEAL(popper)
+        veltazo_realCommon.myOK = chSingleDEAL(0)
 
         If chSingleDEAL(1) = 1 Then
             eindResult = eindResult + 64
@@ -590,7 +585,6 @@ L0:
 
         myDoPBNcheck = eindResult
 
-        Dim jk As Boolean = False
         Exit Function
 L0:
         ' An error before the mask is assigned returns 0, the same as no failed checks.
