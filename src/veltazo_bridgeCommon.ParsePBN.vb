@@ -13,9 +13,7 @@ Partial Public Module veltazo_bridgeCommon
         Dim i0 As Integer, i1 As Integer
         Dim pos5 As Integer, pos6 As Integer, pos7 As Integer, pos8 As Integer
         Dim myData(4) As String, startpos As Integer, endpos As Integer
-        Dim dbgl As Integer
 
-        dbgl = dnu
         j = True
         k = True
         l = True
@@ -29,7 +27,7 @@ Partial Public Module veltazo_bridgeCommon
         Dim flagDefect As Boolean, flagShow As Boolean, flagShow2 As Boolean
         Dim debugLine As String
 
-        If dbgl > 2 Then flagShow = False : flagShow2 = False Else flagShow = False : flagShow2 = False
+        If dnu > 2 Then flagShow = False : flagShow2 = False Else flagShow = False : flagShow2 = False
         '.. make sure dealstring readonly in calling function
         a0 = "mParsePBNprogram start"
         Debug.WriteLineIf(flagShow, a0)
@@ -234,7 +232,7 @@ Partial Public Module veltazo_bridgeCommon
             nPBNty.PBNvulnerable = MyPBNvulnerable
         End If
 
-        a0 = "before deal with deal number " & dbgl.ToString
+        a0 = "before deal with deal number " & dnu.ToString
         Debug.WriteLineIf(flagShow, a0)
         If InStr(1, a1, SPdeal) > 0 Then
             pos1 = InStr(1, a1, SPdeal)
@@ -269,7 +267,7 @@ Partial Public Module veltazo_bridgeCommon
             myPBNdeal = "N:" & myData((0 + pos5) Mod 4) & " " & myData((1 + pos5) Mod 4) & " " & myData((2 + pos5) Mod 4) & " " & myData((3 + pos5) Mod 4)
 
             nPBNty.PBNdeal = myPBNdeal
-            mPBNdeal(dbgl - 1) = myPBNdeal
+            mPBNdeal(dnu - 1) = myPBNdeal
         End If
 
         a0 = "before declarer"
@@ -325,7 +323,7 @@ Partial Public Module veltazo_bridgeCommon
             pos2 = InStr(pos0 + 1, a1, "]")
             pos3 = Len(SPboard)
             tagValue = Mid(a1, pos1 + pos3, pos2 - pos3 - 1 - pos1).Trim
-            Debug.WriteLineIf(flagShow, dbgl.ToString & " myData: >" & tagValue & "< in fParsePBN board number")
+            Debug.WriteLineIf(flagShow, dnu.ToString & " myData: >" & tagValue & "< in fParsePBN board number")
             If tagValue = EmSt Then
             Else
                 myPBNboard = tagValue
@@ -339,14 +337,14 @@ Partial Public Module veltazo_bridgeCommon
             Next c
             Debug.WriteLineIf(flagShow, "has characters: " & notNumber2.ToString)
             If notNumber2 Then
-                PBNdealNumbers(dbgl) = -1
+                PBNdealNumbers(dnu) = -1
             Else
-                PBNdealNumbers(dbgl) = CInt(myPBNboard)
+                PBNdealNumbers(dnu) = CInt(myPBNboard)
                 ' FirstDupDeal and LastDupDeal are set only when dnu equals the lower or upper
                 ' bound of myPBNoneDeal, so they hold the board numbers of the first and last deal
                 ' slots.
-                If dbgl = myPBNoneDeal.GetLowerBound(0) Then FirstDupDeal = CInt(myPBNboard)
-                If dbgl = myPBNoneDeal.GetUpperBound(0) Then LastDupDeal = CInt(myPBNboard)
+                If dnu = myPBNoneDeal.GetLowerBound(0) Then FirstDupDeal = CInt(myPBNboard)
+                If dnu = myPBNoneDeal.GetUpperBound(0) Then LastDupDeal = CInt(myPBNboard)
             End If
             ' Without a numeric first board, FirstDupDeal falls back to 1.
             If FirstDupDeal = 0 Then FirstDupDeal = 1
@@ -467,7 +465,7 @@ Partial Public Module veltazo_bridgeCommon
 
             nPBNty.PBNauction = myPBNauction
 
-            mPBNauct(dbgl - 1) = myPBNauction
+            mPBNauct(dnu - 1) = myPBNauction
         End If
 
         a0 = "before play"
@@ -500,10 +498,10 @@ Partial Public Module veltazo_bridgeCommon
             myPBNplay = Microsoft.VisualBasic.Mid(a1, pos5, pos8 - pos5)
             nPBNty.PBNplay = myPBNplay
 
-            mPBNplay(dbgl - 1) = myPBNplay
+            mPBNplay(dnu - 1) = myPBNplay
         End If
 
-        a0 = "deal numnder: " & dbgl.ToString & " before scoretable [ScoreTable """
+        a0 = "deal numnder: " & dnu.ToString & " before scoretable [ScoreTable """
         debugLine = " in fparsepbn "
         For i0 = 0 To 1
             For i1 = 0 To 2
@@ -551,18 +549,18 @@ Partial Public Module veltazo_bridgeCommon
             myPBNscoreTable = myPBNscoreTable.Replace(sXchange(0, 1), sXchange(1, 1))
             myPBNscoreTable = myPBNscoreTable.Replace(sXchange(0, 2), sXchange(1, 2))
 
-            Debug.WriteLineIf(flagShow, "myPBNscoredata2 ideal: " & dbgl.ToString)
+            Debug.WriteLineIf(flagShow, "myPBNscoredata2 ideal: " & dnu.ToString)
 
             nPBNty.PBNscoreTable = myPBNscoreTable
-            mPBNscrT(dbgl - 1) = myPBNscoreTable
-            mPBNscrH(dbgl - 1) = myPBNscoreHeader
+            mPBNscrT(dnu - 1) = myPBNscoreTable
+            mPBNscrH(dnu - 1) = myPBNscoreHeader
 
 
             Debug.WriteLineIf(flagShow, "myPBNscoredata3 :" & vbCrLf & myPBNscoreTable & "<---" & vbCrLf & "=========================")
 
-            If dbgl <= 2 Then
+            If dnu <= 2 Then
                 Debug.WriteLineIf(flagShow2, "scoreheader in parsepbn " & vbCrLf & myPBNscoreHeader)
-                Debug.WriteLineIf(flagShow2, "scoretable in parsepbn " & dbgl.ToString & vbCrLf & mPBNscrT(dbgl - 1))
+                Debug.WriteLineIf(flagShow2, "scoretable in parsepbn " & dnu.ToString & vbCrLf & mPBNscrT(dnu - 1))
             End If
 
             If Not j Then
@@ -615,7 +613,7 @@ Partial Public Module veltazo_bridgeCommon
                 myPBNoptimumScore = tagValue
             End If
             nPBNty.PBNoptimumScore = myPBNoptimumScore
-            mPBNopti(dbgl - 1) = myPBNoptimumScore
+            mPBNopti(dnu - 1) = myPBNoptimumScore
         End If
 
         a0 = "before optimum result header"
@@ -652,7 +650,7 @@ Partial Public Module veltazo_bridgeCommon
             Debug.WriteLineIf(flagShow, "optimum myData:" & vbCrLf & ">" & tagValue & "<")
             ' When a result table is present, it overwrites the optimum score stored in mPBNopti
             ' by the optimum score tag above.
-            mPBNopti(dbgl - 1) = tagValue
+            mPBNopti(dnu - 1) = tagValue
         End If
 
         If Not l Then
@@ -688,7 +686,7 @@ Partial Public Module veltazo_bridgeCommon
 L0:
 
         If Not m Then
-            MsgBox("error in function fParsePBN" & vbCrLf & "error place: " & a0 & vbCrLf & "deal number: " & CStr(dbgl) & vbCrLf & a1, MsgBoxStyle.Critical, "This error message is shown only once, informs VELTAZO ")
+            MsgBox("error in function fParsePBN" & vbCrLf & "error place: " & a0 & vbCrLf & "deal number: " & CStr(dnu) & vbCrLf & a1, MsgBoxStyle.Critical, "This error message is shown only once, informs VELTAZO ")
             m = True
         End If
         Exit Function
