@@ -8,12 +8,11 @@ Imports System.Runtime.InteropServices.Marshal
 Partial Module veltazo_bridgeCommon
 
     ''' <summary>
-    ''' parsescores(from bboscore now)
+    ''' Parses one deal's score table into iArAllTe and, through fScoreTruncate, into ArRe and ArSc.
     ''' </summary>
     ''' <param name="datain">all the relevant part of one deal</param>
     ''' <param name="sScoreHeader">##[scoreTable "deal#C"; "#C"; .... .........</param>
     ''' <param name="iZeroBasedDealIndex">Zerobased deal#</param>
-    ''' <remarks>not atodtomorrow</remarks>
     Public Function fParseScores(ByRef sScoreHeader As String,
                                     ByRef dataIn As String,
                                     ByVal iZeroBasedDealIndex As Integer, ByRef bDbg As Boolean) As Boolean
@@ -528,13 +527,9 @@ errorhandling:
 
 
     ''' <summary>
-    ''' only makes final contingency
-    ''' per line there is s single value 1
-    ''' ontop of each score difference
-    ''' will deal with
-    ''' scorestest3([0] is not seen) score mult freel hh clld c dbl mll ?? whate is all this whats its function
+    ''' Merges the columns of the sorted iArAllTe that share a score difference, drops the emptied
+    ''' ones and sets each column's points from the counts.
     ''' </summary>
-    ''' <remarks> same </remarks>
     Public Function fScoreMultiple(ByVal bdbg As Boolean) As Boolean
         Dim i As Integer
         Dim ii As Integer

@@ -4,7 +4,7 @@ Partial Public Module veltazo_bridgeCommon
 
         Dim myInput As String
         Dim bFirst As Boolean
-        Dim Mydeal As String
+        Dim sDenomination As String
         Dim Vmydeal(4) As String
         Dim outfileN As Integer
         Dim x As Integer
@@ -426,12 +426,12 @@ Partial Public Module veltazo_bridgeCommon
                     Do While x <= 3
                         y = 4
                         Do While y >= 0
-                            Mydeal = Mid(myContract, y + 1, 1)
-                            If Mydeal = "N" Then
-                                Mydeal = "NT"
+                            sDenomination = Mid(myContract, y + 1, 1)
+                            If sDenomination = "N" Then
+                                sDenomination = "NT"
                             End If
-                            Mydeal = Right("  " & Mydeal, 2)
-                            PrintLine(outfileN, Mid(myHands, x + 1, 1) & " " & Mydeal & " " & Right("  " & (sMakeable(x, y, d1 - 1)), 2))
+                            sDenomination = Right("  " & sDenomination, 2)
+                            PrintLine(outfileN, Mid(myHands, x + 1, 1) & " " & sDenomination & " " & Right("  " & (sMakeable(x, y, d1 - 1)), 2))
                             y += -1
                         Loop
                         x += 1
