@@ -566,7 +566,7 @@ IsErr:
         Dim fNum As Integer
         Dim iOff, jA, iB As Integer
         Dim iDealNo As Integer = 0
-        Dim a, b As String
+        Dim b As String
         Dim bFound, bMakeable, bDNZQ As Boolean
         Dim itmpList() As String
         Dim jC As String()
@@ -578,14 +578,13 @@ IsErr:
         myRoutine = "myParseMakeableVELTAZO, called from " & myRoutine
         On Error GoTo IsErr
         Debug.WriteLineIf(dbg, fn & " " & Now)
-        a = fn
-        lenF = FileLen(a)
+        lenF = FileLen(fn)
         ii = CInt(lenF)
         b = Space(CInt(lenF))
 
 
         fNum = FreeFile()
-        FileOpen(fNum, a, OpenMode.Binary, OpenAccess.Default)
+        FileOpen(fNum, fn, OpenMode.Binary, OpenAccess.Default)
         'Get file and put it into b
         FileGet(fNum, b)
         FileClose(fNum)
