@@ -2,7 +2,7 @@ Partial Public Module veltazo_bridgeCommon
 
     Public Function chDEALnumber(ByRef ctl As Integer) As Integer
         Dim jj, kk, ii, iMaxDeal, iMinDeal As Integer
-        Dim iMakeable() As Integer
+        Dim iBoardNumbers() As Integer
         Dim iDealCount() As Integer
         Dim sD As String
         Dim sDealNumbers() As String
@@ -11,35 +11,35 @@ Partial Public Module veltazo_bridgeCommon
 
         sD = "before ctls "
         If ctl = 1 Then
-            chDEALnumber = v
+            chDEALnumber = iBoardRangeGap
         End If
         If ctl = 2 Then
-            chDEALnumber = u
+            chDEALnumber = iBoardDuplicate
         End If
         If ctl = 3 Then
-            chDEALnumber = w
+            chDEALnumber = iBoardNotFromOne
         End If
         If ctl = 4 Then
-            chDEALnumber = q
+            chDEALnumber = iBoardNotNumeric
         End If
         If ctl = 5 Then
-            chDEALnumber = y
+            chDEALnumber = iBoardNotSorted
         End If
 
         ' Any ctl of 1 or more returns here, before the flags are reset. Only ctl 0 or below runs
         ' the checks.
         If ctl >= 1 Then Exit Function
 
-        v = 0
-        u = 0
-        w = 0
-        q = 0
-        y = 0
+        iBoardRangeGap = 0
+        iBoardDuplicate = 0
+        iBoardNotFromOne = 0
+        iBoardNotNumeric = 0
+        iBoardNotSorted = 0
 
         ' Only the first 120 boards are checked. The arrays are used from index 1, and index 0
         ' stays empty.
         Dim imax As Integer = IIf(nPBNco.Count > 120, 120, nPBNco.Count)
-        ReDim iMakeable(imax)
+        ReDim iBoardNumbers(imax)
         ReDim sDealNumbers(imax)
         'add each dealnumber in dic sort low to high and find duplications
         sD = "after redim to "
@@ -51,19 +51,19 @@ Partial Public Module veltazo_bridgeCommon
                 ' Codes 48 to 57 are the digits 0 to 9. An empty board string has no characters
                 ' and passes this test, so CShort then fails and lands in IsErr.
                 If (ii < 48 Or ii > 57) Then 'character not numeric
-                    q = 4
+                    iBoardNotNumeric = 4
                     Return 0
                 End If
             Next kk
         Next jj
         sD = "before nczq "
-        If q = 0 Then
+        If iBoardNotNumeric = 0 Then
             iMinDeal = 10000
             iMaxDeal = -10000
             For jj = 1 To imax
                 If CShort(nPBNco(jj).PBNboard) > iMaxDeal Then iMaxDeal = CShort(nPBNco(jj).PBNboard)
                 If CShort(nPBNco(jj).PBNboard) < iMinDeal Then iMinDeal = CShort(nPBNco(jj).PBNboard)
-                iMakeable(jj) = CShort(nPBNco(jj).PBNboard)
+                iBoardNumbers(jj) = CShort(nPBNco(jj).PBNboard)
             Next jj
             sD = CStr(iMinDeal) & " minmax " & CStr(iMaxDeal)
             ' Counts are indexed directly by board number, so the array must reach iMaxDeal.
@@ -73,7 +73,7 @@ Partial Public Module veltazo_bridgeCommon
             Next jj
             For jj = iMinDeal To iMaxDeal
                 If iDealCount(jj) >= 2 Then 'duplicate deals in table
-                    u = 2
+                    iBoardDuplicate = 2
                 End If
             Next jj
             Array.Clear(iDealCount, 0, iDealCount.Length)
@@ -81,25 +81,25 @@ Partial Public Module veltazo_bridgeCommon
             sD = "before dnzq "
             ' The start and range checks are skipped when duplicates exist, because duplicates
             ' would also break the count-versus-range test. Example: boards 1, 2, 4 give 4 - 1 + 1
-            ' = 4 against 3 entries, so v = 1.
-            If u = 0 Then
+            ' = 4 against 3 entries, so iBoardRangeGap = 1.
+            If iBoardDuplicate = 0 Then
                 If iMinDeal <> 1 Then
-                    w = 3
+                    iBoardNotFromOne = 3
                 End If
                 If iMaxDeal - iMinDeal + 1 <> imax Then
-                    v = 1
+                    iBoardRangeGap = 1
                 End If
             End If
 
             ' Order is tested only when the boards form one unbroken range.
-            If v = 0 Then
+            If iBoardRangeGap = 0 Then
                 For jj = 1 To imax - 1
-                    If (iMakeable(jj + 1) <= iMakeable(jj)) Then 'makeable table not sorted
-                        y = 5
+                    If (iBoardNumbers(jj + 1) <= iBoardNumbers(jj)) Then 'board numbers not ascending
+                        iBoardNotSorted = 5
                     End If
                 Next jj
             End If
-            Array.Clear(iMakeable, 0, iMakeable.Length)
+            Array.Clear(iBoardNumbers, 0, iBoardNumbers.Length)
         End If
         Return True
 IsErr:
@@ -113,7 +113,7 @@ IsErr:
         Dim qa() As String
 
         ' Builds a deal where each hand holds sCardsInOrder in one suit: N spades, E hearts, S
-        ' diamonds, W clubs. A table entry equal to it sets af to 6.
+        ' diamonds, W clubs. A table entry equal to it sets iDealSortedSuits to 6.
         sSortedPBN = sCardsInOrder & "... ." & sCardsInOrder & ".. .."
         sSortedPBN = sSortedPBN & sCardsInOrder & ". ..." & sCardsInOrder
 
@@ -122,34 +122,34 @@ IsErr:
         On Error GoTo IsErr
 
         If ctl = 1 Then
-            chSingleDEAL = ac
+            chSingleDEAL = iDealRepeated
         End If
         If ctl = 2 Then
-            chSingleDEAL = ad
+            chSingleDEAL = iDealMissingCard
         End If
         If ctl = 3 Then
-            chSingleDEAL = ab
+            chSingleDEAL = iDealDoubleCard
         End If
         If ctl = 4 Then
-            chSingleDEAL = ae
+            chSingleDEAL = iDealWrongLength
         End If
         If ctl = 5 Then
-            chSingleDEAL = z
+            chSingleDEAL = iDealBadCharacter
         End If
         If ctl = 6 Then
-            chSingleDEAL = af
+            chSingleDEAL = iDealSortedSuits
         End If
 
         If ctl >= 1 Then Exit Function
 
 
         jj = 1
-        ac = 0
-        ad = 0
-        ab = 0
-        ae = 0
-        z = 0
-        af = 0
+        iDealRepeated = 0
+        iDealMissingCard = 0
+        iDealDoubleCard = 0
+        iDealWrongLength = 0
+        iDealBadCharacter = 0
+        iDealSortedSuits = 0
         iMaxDeal = IIf(nPBNco.Count > 120, 120, nPBNco.Count)
 
 
@@ -164,7 +164,7 @@ IsErr:
             ' 64 in all) and 3 separating spaces. The two padding spaces added above are removed
             ' by Trim before measuring.
             If Len(sPBNdeal(ii).Trim) <> 4 * 17 + 1 Then 'deal string not required length
-                ae = 4
+                iDealWrongLength = 4
                 sPBNdeal = Nothing
                 Return False
             End If
@@ -189,25 +189,25 @@ IsErr:
             iRes = mkDealToBern(sPBNdeal(ii), True)
             jj = 7
             If iRes = -1 Then 'Completly different deal? 
-                z = 5 'deal number does not fit delaNumber
+                iDealBadCharacter = 5 'a character that is no card, dot or space
                 Exit For
             End If
             If iRes = -4 Then
-                ad = 2 'Equivalent deal in database
+                iDealMissingCard = 2 'a card missing
             End If
-            If iRes = -8 Then 'Duplicate deal in database
-                ab = 3
+            If iRes = -8 Then 'a card twice
+                iDealDoubleCard = 3
             End If
             If iRes = -16 Or iRes = -32 Then
-                ad = 2 'Equivalent deal in database
-                ab = 3
+                iDealMissingCard = 2
+                iDealDoubleCard = 3
                 Exit For
             End If
         Next ii
 
         ' Any early exit, like Return False above, gives the Integer result 0. Only a run that
         ' reaches the sort checks returns -99.
-        If z <> 0 Or ad <> 0 Or ab <> 0 Then Exit Function
+        If iDealBadCharacter <> 0 Or iDealMissingCard <> 0 Or iDealDoubleCard <> 0 Then Exit Function
 
         jj = 8
 
@@ -218,13 +218,13 @@ IsErr:
         jj = 9
         For ii = 1 To iMaxDeal - 1
             If sPBNdeal(ii) = sPBNdeal(ii + 1) Then
-                ac = 1
+                iDealRepeated = 1
                 Exit For
             End If
         Next ii
         For ii = 1 To iMaxDeal - 1
             If sPBNdeal(ii) = sSortedPBN Then
-                af = 6
+                iDealSortedSuits = 6
                 Exit For
             End If
         Next ii
@@ -292,7 +292,7 @@ IsErr:
 
     Private Function mySortPlay() As Boolean
 
-        Dim ii, kk, jj, iSp, iSruit, iPos As Integer
+        Dim ii, kk, jj, iSp, iSuitNo, iPos As Integer
         Dim nd, sj As String
         Dim s() As String
         Dim results As String
@@ -331,7 +331,7 @@ IsErr:
             Next ii
             Dim sFoundOne As Boolean = False
             iSp = 0
-            iSruit = -1
+            iSuitNo = -1
             sj = ""
 
             For ii = 0 To UBound(s1)
@@ -342,14 +342,14 @@ IsErr:
                 If InStr(mySuits, nd) > 0 Then 'sFind found
                     iSp = ii
                     sFoundOne = True
-                    iSruit = -1 + InStr(mySuits, nd)
+                    iSuitNo = -1 + InStr(mySuits, nd)
                     Exit For
                 End If
             Next ii
-            If iSruit >= 0 Then
+            If iSuitNo >= 0 Then
                 'This line could be member of the next trick
                 For kk = 0 To 3
-                    iPos = InStr(MyCrdN(kk, iSruit), sj)
+                    iPos = InStr(MyCrdN(kk, iSuitNo), sj)
                     If iPos > 0 Then 'card is in this players hand
                         For ii = 0 To UBound(s1)
                             ' The 8 keeps the sum non-negative before Mod, because VB Mod keeps
@@ -409,13 +409,13 @@ IsErr:
                     Case -3
                         mInt = If(bolVul, -800, -500)
                     Case Is < -3
-                        ' Each undertrick beyond the third costs GameBonusN (300). Example: 2
+                        ' Each undertrick beyond the third costs 300. Example: 2
                         ' doubled, non-vulnerable, 4 made gives iTrick -4, so -500 + (-1) * 300 =
                         ' -800.
-                        mInt = If(bolVul, -800, -500) + (intMade + 3 - (intBid + 6)) * GameBonusN
+                        mInt = If(bolVul, -800, -500) + (intMade + 3 - (intBid + 6)) * 300
                 End Select
             Else
-                mInt = If(bolVul, iTrick * GameLimit, iTrick * 50)
+                mInt = If(bolVul, iTrick * 100, iTrick * 50)
             End If
             Return mInt
         End If
@@ -437,7 +437,7 @@ IsErr:
             End If
         ElseIf strSuite = "N" Then
             If strDrd = "XX" Then
-                mInt = mXDeX + (intBid - 1) * 120
+                mInt = 160 + (intBid - 1) * 120
             ElseIf strDrd = "X " Then
                 mInt = 80 + (intBid - 1) * 60
             ElseIf strDrd = "  " Then
@@ -466,7 +466,7 @@ IsErr:
                 If bolVul Then
                     mInt = mInt + (intMade - (intBid + 6)) * 200
                 Else
-                    mInt = mInt + (intMade - (intBid + 6)) * GameLimit
+                    mInt = mInt + (intMade - (intBid + 6)) * 100
                 End If
             Else
                 If strSuite = "S" Or strSuite = "H" Then
@@ -486,19 +486,19 @@ IsErr:
         Else
             If intBid = 6 Then
                 If bolVul Then
-                    mInt = mInt + 500 + MSlamBonusV
+                    mInt = mInt + GameBonusV + MSlamBonusV
                 Else
-                    mInt = mInt + GameBonusN + 500
+                    mInt = mInt + GameBonusN + MSlamBonusN
                 End If
             ElseIf intBid = 7 Then
                 If bolVul Then
-                    mInt = mInt + 500 + GSlamBonusV
+                    mInt = mInt + GameBonusV + GSlamBonusV
                 Else
                     mInt = mInt + GameBonusN + GSlamBonusN
                 End If
             Else
                 If bolVul Then
-                    mInt = mInt + 500
+                    mInt = mInt + GameBonusV
                 Else
                     mInt = mInt + GameBonusN
                 End If
@@ -507,7 +507,7 @@ IsErr:
 
 
         If strDrd = "XX" Then
-            mInt = mInt + GameLimit
+            mInt = mInt + 100
         ElseIf strDrd = "X " Then
             mInt = mInt + 50
         End If
@@ -546,17 +546,17 @@ IsErr:
     End Function
     'McParseMakable
 
-    Private q As Integer
-    Private u As Integer
-    Private v As Integer
-    Private w As Integer
-    Private y As Integer
-    Private z As Integer
-    Private ab As Integer
-    Private ac As Integer
-    Private ad As Integer
-    Private ae As Integer
-    Private af As Integer
+    Private iBoardNotNumeric As Integer
+    Private iBoardDuplicate As Integer
+    Private iBoardRangeGap As Integer
+    Private iBoardNotFromOne As Integer
+    Private iBoardNotSorted As Integer
+    Private iDealBadCharacter As Integer
+    Private iDealDoubleCard As Integer
+    Private iDealRepeated As Integer
+    Private iDealMissingCard As Integer
+    Private iDealWrongLength As Integer
+    Private iDealSortedSuits As Integer
     Public Function myParseMakeable_contractsVELTAZO(ByRef fn As String, ByRef bHandprint As Boolean, bdbg As Boolean) As Boolean
 
         Dim kk, ii, jj, iplace As Integer
@@ -566,7 +566,7 @@ IsErr:
         Dim fNum As Integer
         Dim iOff, jA, iB As Integer
         Dim iDealNo As Integer = 0
-        Dim a, b As String
+        Dim b As String
         Dim bFound, bMakeable, bDNZQ As Boolean
         Dim itmpList() As String
         Dim jC As String()
@@ -578,14 +578,13 @@ IsErr:
         myRoutine = "myParseMakeableVELTAZO, called from " & myRoutine
         On Error GoTo IsErr
         Debug.WriteLineIf(dbg, fn & " " & Now)
-        a = fn
-        lenF = FileLen(a)
+        lenF = FileLen(fn)
         ii = CInt(lenF)
         b = Space(CInt(lenF))
 
 
         fNum = FreeFile()
-        FileOpen(fNum, a, OpenMode.Binary, OpenAccess.Default)
+        FileOpen(fNum, fn, OpenMode.Binary, OpenAccess.Default)
         'Get file and put it into b
         FileGet(fNum, b)
         FileClose(fNum)
