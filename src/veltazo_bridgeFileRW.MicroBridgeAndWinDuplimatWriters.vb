@@ -174,13 +174,13 @@ Partial Public Module veltazo_bridgeFileRW
 EXIT_FUNC:
         theAns = MsgBox(Err.Description & myErrPr, myBTN, "VELTAZO informs error in: " & myRoutine)
         Select Case theAns
-            Case Is = 3 ' Cancel
+            Case MsgBoxResult.Abort
                 Exit Function
             ' Retry runs the failing statement again. Ignore continues with the statement after
             ' it.
-            Case Is = 4 ' Retry
+            Case MsgBoxResult.Retry
                 Resume
-            Case Is = 5 ' Ignore
+            Case MsgBoxResult.Ignore
                 Resume Next
         End Select
     End Function
