@@ -9,20 +9,19 @@ Partial Public Module veltazo_bridgeFileRW
     Public Function svMicroBridge() As Integer
         Dim myFNr As Integer
         Dim myOK As Integer
-        Dim mirdR As Integer
-        Dim mirK As Integer
+        Dim i As Integer
+        Dim iHand As Integer
         Dim myMdeal As String
         Dim myVuln As String
         Dim MyMicroExtract(8) As String
         Dim myCalcDeals As Integer
         Dim ix As Integer
 
-        Dim BigPBN() As String
+        Dim sPartFile() As String
         Dim ResultName As String
-        Dim Word11 As String
-        Dim Word12 As String
-        Dim Word13 As String
-        Dim deals_to_do As Integer
+        Dim sBaseName As String
+        Dim sExtension As String
+        Dim sSplitNote As String
         Dim first_Deal_this_time As Integer
         Dim iy As Integer
         Dim last_deal_this_time As Integer
@@ -53,32 +52,32 @@ Partial Public Module veltazo_bridgeFileRW
         ResultName = myFileOut
 
         ix = InStrRev(ResultName, ".")
-        ' Word12 keeps the dot, so "deals.txt" becomes "deals_1.txt", "deals_2.txt" and so on.
-        Word11 = Left(ResultName, ix - 1)
-        Word12 = Mid(ResultName, ix)
-        ReDim BigPBN(mySplitD(0))
+        ' sExtension keeps the dot, so "deals.txt" becomes "deals_1.txt", "deals_2.txt" and so on.
+        sBaseName = Left(ResultName, ix - 1)
+        sExtension = Mid(ResultName, ix)
+        ReDim sPartFile(mySplitD(0))
         For ix = 1 To mySplitD(0)
-            BigPBN(ix) = Word11 & "_" & CStr(ix) & Word12
+            sPartFile(ix) = sBaseName & "_" & CStr(ix) & sExtension
         Next ix
         If (mySplitD(0) = 1) Then
-            BigPBN(1) = ResultName
-            Word13 = "All deals were saved in one file."
+            sPartFile(1) = ResultName
+            sSplitNote = "All deals were saved in one file."
         Else
-            Word13 = "MicroBridge file " & myFileOut & vbCr & vbLf & "will be split in " & CStr(mySplitD(0)) & " parts" & vbCr & vbLf & "due to file restrictions."
+            sSplitNote = "MicroBridge file " & myFileOut & vbCr & vbLf & "will be split in " & CStr(mySplitD(0)) & " parts" & vbCr & vbLf & "due to file restrictions."
         End If
 
         ' Every part rescans the whole collection with the numbering restarted. Only deals inside
         ' this part's range are written.
-        For iy = 1 To UBound(BigPBN)
+        For iy = 1 To UBound(sPartFile)
             ' Part iy covers deal numbers mySplitD(iy)+1 through mySplitD(iy+1). mySplitD(0) holds
             ' the number of parts.
             first_Deal_this_time = 1 + mySplitD(iy)
             last_deal_this_time = mySplitD(iy + 1)
             myFNr = FreeFile()
-            If System.IO.File.Exists(BigPBN(iy)) Then
-                Kill(BigPBN(iy)) ' Delete old file
+            If System.IO.File.Exists(sPartFile(iy)) Then
+                Kill(sPartFile(iy)) ' Delete old file
             End If
-            FileOpen(myFNr, BigPBN(iy), OpenMode.Output)
+            FileOpen(myFNr, sPartFile(iy), OpenMode.Output)
             myPrevDeal = "abcdef"
             MicroNuW = 0
             myCalcDeals = 0
@@ -89,7 +88,6 @@ Partial Public Module veltazo_bridgeFileRW
                     Exit Function
                 End If
                 myCalcDeals = myCalcDeals + 1
-                deals_to_do = myCalcDeals + (iy - 1) * nPBNco.Count
                 System.Windows.Forms.Application.DoEvents()
                 veltazo_realCommon.myOK = myZeroPBNty()
                 veltazo_realCommon.myOK = myGetData()
@@ -118,11 +116,11 @@ Partial Public Module veltazo_bridgeFileRW
                             myVuln = nPBNty.PBNvulnerable & "  "
                         End If
 
-                        For mirK = 0 To 3
-                            For mirdR = 0 To 3
+                        For iHand = 0 To 3
+                            For i = 0 To 3
                                 ' An empty suit prints as "-" so the columns stay aligned.
-                                If Len(MyCrdN(mirK, mirdR)) = 0 Then
-                                    MyCrdN(mirK, mirdR) = "-"
+                                If Len(MyCrdN(iHand, i)) = 0 Then
+                                    MyCrdN(iHand, i) = "-"
                                 End If
                             Next
                         Next
@@ -154,12 +152,12 @@ Partial Public Module veltazo_bridgeFileRW
                         MyMicroExtract(8) = "        " & MyCrdN(2, 3) & New String(" "c, 16 - Len(MyCrdN(2, 3))) & MyCrdN(3, 3) _
                                          & New String(" "c, 16 - Len(MyCrdN(3, 3))) & MyCrdN(0, 3) & New String(" "c, 16 - Len(MyCrdN(0, 3))) & MyCrdN(1, 3)
 
-                        For mirdR = 1 To 8
+                        For i = 1 To 8
                             If useDeal Then
-                                PrintLine(myFNr, MyMicroExtract(mirdR))
+                                PrintLine(myFNr, MyMicroExtract(i))
 
                             End If
-                        Next mirdR
+                        Next i
                     End If
                 End If
             Next
