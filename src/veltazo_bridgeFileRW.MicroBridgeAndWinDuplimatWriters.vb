@@ -197,16 +197,15 @@ EXIT_FUNC:
         Dim myCrypto As String
         Dim myCntrl As Integer
         Dim myCalcDeals As Integer
-        Dim tX As String = Space(26)
+        Dim sLetters As String = Space(26)
 
         svWinDuplimat = -1
-        Dim myDebugfull As Boolean = bdbg
 
         Dim kcx As Integer
         Dim kas As Integer
         Dim kcharX As Integer
         Dim kcharY As Integer
-        Dim kOff As Integer
+        Dim kChecksum As Integer
         Dim kthisWuDeal As Integer
         Dim lbased As String
 
@@ -230,7 +229,7 @@ EXIT_FUNC:
             End If
             myPrevDeal = myMdeal
         Next
-        Debug.WriteLineIf(myDebugfull, "FirstDupDeal: " + FirstDupDeal.ToString + " LastDupDeal:" + LastDupDeal.ToString)
+        Debug.WriteLineIf(bdbg, "FirstDupDeal: " + FirstDupDeal.ToString + " LastDupDeal:" + LastDupDeal.ToString)
         ' When both are zero, all distinct deals are used, capped at 99 boards.
         If ((FirstDupDeal = 0) And (LastDupDeal = 0)) Then
             If myCalcDeals > 99 Then
@@ -266,7 +265,7 @@ EXIT_FUNC:
         WinDuNuW = 0
         ' The marker must start the identification. It is then stripped, and the headline and the
         ' duplicates count come from the caller's values.
-        bBOS = IIf(InStr(myBDidentification, "zcxmywqq") = 1, True, False)
+        bBOS = InStr(myBDidentification, "zcxmywqq") = 1
         If bBOS Then
             myBDidentification = Mid(myBDidentification, 1 + Len("zcxmywqq"))
         End If
@@ -349,24 +348,24 @@ EXIT_FUNC:
                 WinDuNuW = WinDuNuW + 1
                 kthisWuDeal = WinDuNuW
                 kWinduDeal = Right$("00" & CStr(kthisWuDeal), 2)
-                kOff = kthisWuDeal
+                kChecksum = kthisWuDeal
                 ' Each pair of Bernasconi digits (1 to 4) becomes one letter from 'a' to 'p', one
                 ' letter per two cards. For example, the pair "23" gives 4*1 + 2 + 97 = 103, which
-                ' is 'g'. kOff starts at the board number and XORs in all 26 letters. The values
+                ' is 'g'. kChecksum starts at the board number and XORs in all 26 letters. The values
                 ' stay below 128, so the three-digit field always fits.
                 For kcharY = 1 To 26
                     kcharX = CShort(Mid(Bernasconi, 2 * kcharY - 1, 1))
                     kas = CShort(Mid(Bernasconi, 2 * kcharY, 1))
                     kcx = 4 * (kcharX - 1) + (kas - 1) + 97
-                    kOff = kOff Xor kcx
-                    Mid$(tX, kcharY, 1) = Chr(kcx)
+                    kChecksum = kChecksum Xor kcx
+                    Mid$(sLetters, kcharY, 1) = Chr(kcx)
                 Next
                 ' Deals numbered past LastDupDeal are skipped but still counted.
                 If WinDuNuW <= LastDupDeal Then
                     PrintLine(myFileNum, "Duplicates " & kWinduDeal & "=" & CStr(0))
                     PrintLine(myFileNum, "Property " & kWinduDeal & "=" & CStr(1))
-                    myWinDuDeal = "Board " & kWinduDeal & "=" & tX
-                    myWinDuDeal = myWinDuDeal & Right$("000" & CStr(kOff), 3)
+                    myWinDuDeal = "Board " & kWinduDeal & "=" & sLetters
+                    myWinDuDeal = myWinDuDeal & Right$("000" & CStr(kChecksum), 3)
                     PrintLine(myFileNum, myWinDuDeal)
                 End If
             End If
@@ -390,7 +389,7 @@ EXIT_FUNC:
         PrintLine(myFileNum, "All copies=1")
 
         FileClose(myFileNum)
-        Return CShort(nPBNco.Count)
+        Return nPBNco.Count
     End Function
 
 End Module
