@@ -1,14 +1,14 @@
 Partial Public Module veltazo_bridgeFileRW
 
-    Public Function svBridgeBuffVisualDeal(ByRef aa As String) As Integer
+    Public Function svBridgeBuffVisualDeal(ByRef sExtension As String) As Integer
         'hlb or hnd
         '-------------------------------------------------------------------------------------------------
         Dim fNo As Integer
-        Dim oldDeal, newDeal, highestDeal As String, ix, jx, kx As Integer, s0 As String, x1 As Boolean
-        If Trim(UCase(aa)) = "HLB" Then
-            x1 = True
-        ElseIf Trim(UCase(aa)) = "HND" Then
-            x1 = False
+        Dim oldDeal, newDeal, swappedDeal As String, ix, jx, kx As Integer, s0 As String, bLibrary As Boolean
+        If Trim(UCase(sExtension)) = "HLB" Then
+            bLibrary = True
+        ElseIf Trim(UCase(sExtension)) = "HND" Then
+            bLibrary = False
         Else
             Return 0
         End If
@@ -32,14 +32,14 @@ Partial Public Module veltazo_bridgeFileRW
             oldDeal = newDeal
         Next
         ' The single-deal format cannot hold more than one distinct deal.
-        If x1 = False And kx > 1 Then
+        If bLibrary = False And kx > 1 Then
             MsgBox("You must use the library file type" & vbCrLf & vbCrLf &
                     "Exiting without save", MsgBoxStyle.Critical, "VELTAZO informs of error")
             Return 0
         End If
         fNo = FreeFile()
         FileOpen(fNo, myFileOut, OpenMode.Output, OpenAccess.Default, OpenShare.Default)
-        If x1 = True Then
+        If bLibrary = True Then
             ' The library header is " 1" and then the number of deals.
             PrintLine(fNo, " " & 1)
             PrintLine(fNo, " " & kx)
@@ -62,11 +62,11 @@ Partial Public Module veltazo_bridgeFileRW
             ' written before the first two. Each hand is 13 cards, 3 dots and a separating space
             ' (17 characters), so two hands take 34.
             newDeal = Mid(newDeal, 35, 34) & Left(newDeal, 34) & "  "
-            highestDeal = newDeal
+            swappedDeal = newDeal
             s0 = ""
             kx = 1
 
-            If highestDeal <> oldDeal And Trim(nPBNty.PBNdeal) <> "?" Then
+            If swappedDeal <> oldDeal And Trim(nPBNty.PBNdeal) <> "?" Then
                 s0 = ""
                 For jx = 1 To 4
                     For ix = 1 To 3
@@ -75,13 +75,13 @@ Partial Public Module veltazo_bridgeFileRW
                         ' or as "" in HND.
                         kx = InStr(newDeal, ".")
                         If kx > 1 Then
-                            If x1 Then
+                            If bLibrary Then
                                 s0 = s0 & Trim(Left(newDeal, kx - 1)) & vbCrLf
                             Else
                                 s0 = s0 & """" & Trim(Left(newDeal, kx - 1)) & """" & vbCrLf
                             End If
                         Else
-                            If x1 Then
+                            If bLibrary Then
                                 s0 = s0 & vbCrLf
                             Else
                                 s0 = s0 & """""" & vbCrLf
@@ -91,13 +91,13 @@ Partial Public Module veltazo_bridgeFileRW
                     Next
                     kx = InStr(newDeal, " ")
                     If kx > 1 Then
-                        If x1 Then
+                        If bLibrary Then
                             s0 = s0 & Trim(Left(newDeal, kx - 1)) & vbCrLf
                         Else
                             s0 = s0 & """" & Trim(Left(newDeal, kx - 1)) & """" & vbCrLf
                         End If
                     Else
-                        If x1 Then
+                        If bLibrary Then
                             s0 = s0 & vbCrLf
                         Else
                             s0 = s0 & """""" & vbCrLf
@@ -110,7 +110,7 @@ Partial Public Module veltazo_bridgeFileRW
             End If
             ' This compares the reordered string, so a deal repeated on consecutive boards is
             ' written once.
-            oldDeal = highestDeal
+            oldDeal = swappedDeal
         Next
         FileClose(fNo)
         ' This returns the size of the whole collection, not the number of deals written.
