@@ -16,13 +16,13 @@ Partial Public Module veltazo_bridgeFileRW
         Dim ii2 As Integer
         Dim ii3 As Integer
         Dim ii7 As Integer
-        Dim ii8 As Integer
-        Dim re_zz As Integer
-        Dim cards_law As Integer
-        Dim rest As Integer
+        Dim iLines As Integer
+        Dim iCardRows As Integer
+        Dim iLine As Integer
+        Dim iTable As Integer
         Dim statement As String
         Dim myuppr As String
-        Dim load As String
+        Dim sPlayText As String
         Dim findbased As String
         Dim fb1 As String
         Dim fb2 As String
@@ -90,7 +90,7 @@ Partial Public Module veltazo_bridgeFileRW
                 PrintLine(fnRev, "DEAL: " & nPBNty.PBNboard)
                 PrintLine(fnRev, "DEALER: " & nPBNty.PBNdealer)
                 PrintLine(fnRev, "VULN: " & myuppr)
-                rest = 1
+                iTable = 1
                 'DEAL: can be a problem
                 'SAS^172^KHD^QC3^HKS^HK5^DK2^SA642^HJ^986^CKJT4^CA72^^,^C543^HT72^DJ875^SJT83^,^HAQ8643^D9643^SQ9^C,^SK62^DAT^CQ65^SQJ965^|^
 
@@ -114,12 +114,12 @@ Partial Public Module veltazo_bridgeFileRW
                 End If
             End If
 
-            ' Without a usable table name, rest is used. rest only grows after a board whose play
+            ' Without a usable table name, iTable is used. iTable only grows after a board whose play
             ' was written.
             If (nPBNty.PBNtable <> "") And ("?" <> nPBNty.PBNtable) Then
                 PrintLine(fnRev, "Table: " & nPBNty.PBNtable)
             Else
-                PrintLine(fnRev, "Table: " & rest)
+                PrintLine(fnRev, "Table: " & iTable)
             End If
 
             If (nPBNty.PBNnorth <> "") And ("?" <> nPBNty.PBNnorth) Then
@@ -282,8 +282,8 @@ Partial Public Module veltazo_bridgeFileRW
 
                 mystab = Chr(13) & Chr(10)
                 ii1 = 1
-                cards_law = 0
-                re_zz = 0
+                iLine = 0
+                iCardRows = 0
                 ' zz1 is used from index 1. Element 0 stays empty.
                 Dim zz1(0) As String
 
@@ -294,32 +294,32 @@ Partial Public Module veltazo_bridgeFileRW
                 If ii2 = 0 Then
                     ReDim Preserve zz1(1)
                     zz1(1) = Trim(mystaa)
-                    cards_law = 1
+                    iLine = 1
                 Else
                     ' A line ends in CRLF; the text after the last CRLF, if any, is the last line.
                     While ii2 > 0
-                        cards_law = cards_law + 1
-                        ReDim Preserve zz1(cards_law)
-                        zz1(cards_law) = Trim(Mid(mystaa, ii1, ii2 - ii1)) + " "
+                        iLine = iLine + 1
+                        ReDim Preserve zz1(iLine)
+                        zz1(iLine) = Trim(Mid(mystaa, ii1, ii2 - ii1)) + " "
                         ii1 = ii2 + 2
-                        ' re_zz ends one below the first line that contains "[". Lines up to re_zz
+                        ' iCardRows ends one below the first line that contains "[". Lines up to iCardRows
                         ' are treated as card rows and the rest as notes.
-                        If re_zz = 0 And InStr(zz1(cards_law), "[", CompareMethod.Binary) >= 1 Then
-                            re_zz = cards_law - 1
+                        If iCardRows = 0 And InStr(zz1(iLine), "[", CompareMethod.Binary) >= 1 Then
+                            iCardRows = iLine - 1
                         End If
                         ii2 = InStr(ii1, mystaa, mystab, CompareMethod.Binary)
                         If ii2 = 0 And ii1 <= Len(mystaa) Then ii2 = Len(mystaa) + 1
                     End While
                 End If
 
-                ii8 = cards_law
+                iLines = iLine
 
                 ' With no "[" line, every line is a card row.
-                If re_zz = 0 Then
-                    re_zz = ii8
+                If iCardRows = 0 Then
+                    iCardRows = iLines
                 End If
 
-                For ii = 1 To ii8
+                For ii = 1 To iLines
                     mystaa = zz1(ii)
                     findbased = "!"
                     jj = InStr(mystaa, findbased, CompareMethod.Binary)
@@ -357,7 +357,7 @@ Partial Public Module veltazo_bridgeFileRW
                 ' Runs of spaces in card rows are collapsed to single spaces, so that each card is
                 ' one token for the swap below.
                 findbased = "  "
-                For ii = 1 To re_zz
+                For ii = 1 To iCardRows
                     strls = zz1(ii)
                     jj = InStr(strls, findbased, CompareMethod.Binary)
                     While (jj > 0)
@@ -373,7 +373,7 @@ Partial Public Module veltazo_bridgeFileRW
                 ' Each two-character card token is reversed, e.g. "SA HK" becomes "AS KH". Tokens
                 ' containing "-" are left as they are.
                 findbased = " "
-                For ii = 1 To re_zz
+                For ii = 1 To iCardRows
                     fb1 = zz1(ii)
                     jj = 0
                     mm = Len(zz1(ii))
@@ -399,7 +399,7 @@ Partial Public Module veltazo_bridgeFileRW
                 Next
 
                 findbased = "="
-                For ii = 1 To re_zz
+                For ii = 1 To iCardRows
                     jj = InStr(zz1(ii), findbased, CompareMethod.Binary)
                     While (jj > 0)
                         Mid(zz1(ii), jj, 1) = "("
@@ -414,10 +414,10 @@ Partial Public Module veltazo_bridgeFileRW
                 findbased = "[Note " & Char.ConvertFromUtf32(34)
                 ii7 = Len(findbased)
                 findbased = Char.ConvertFromUtf32(34) + "]"
-                ' Note lines are numbered 1, 2, ... by their position after re_zz. Each is cut at
+                ' Note lines are numbered 1, 2, ... by their position after iCardRows. Each is cut at
                 ' the closing quote and bracket.
-                For ii = (re_zz + 1) To ii8
-                    zz1(ii) = "REM: (" + CType((ii - re_zz), String) + ") " + Mid(zz1(ii), ii7)
+                For ii = (iCardRows + 1) To iLines
+                    zz1(ii) = "REM: (" + CType((ii - iCardRows), String) + ") " + Mid(zz1(ii), ii7)
                     jj = InStr(zz1(ii), findbased, CompareMethod.Binary)
                     If jj > 0 Then
                         zz1(ii) = Left(zz1(ii), jj - 1)
@@ -427,7 +427,7 @@ Partial Public Module veltazo_bridgeFileRW
                 ' This runs over note lines as well as card rows. Every "-" becomes "...".
                 findbased = "-"
                 ii7 = Len(findbased)
-                For ii = 1 To ii8
+                For ii = 1 To iLines
                     jj = InStr(zz1(ii), findbased, CompareMethod.Binary)
                     While (jj > 0)
                         zz1(ii) = Left(zz1(ii), jj - 1) + "..." + Mid(zz1(ii), jj + 1)
@@ -436,15 +436,15 @@ Partial Public Module veltazo_bridgeFileRW
                 Next
 
                 ' zz1(1) always exists here, since a non-empty play text yields at least one line.
-                load = zz1(1)
-                For ii = 2 To ii8
-                    load = load + Chr(13) + Chr(10) + zz1(ii)
+                sPlayText = zz1(1)
+                For ii = 2 To iLines
+                    sPlayText = sPlayText + Chr(13) + Chr(10) + zz1(ii)
                 Next
 
-                PrintLine(fnRev, load)
+                PrintLine(fnRev, sPlayText)
 
-                ' rest counts the boards with play written since the last deal header.
-                rest = rest + 1
+                ' iTable counts the boards with play written since the last deal header.
+                iTable = iTable + 1
             End If
 
         Next nPBNcls
