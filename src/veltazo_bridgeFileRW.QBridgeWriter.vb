@@ -3,12 +3,11 @@ Imports System.IO
 Partial Public Module veltazo_bridgeFileRW
 
     Public Function svQ_bridge() As Integer
-        Dim myRC As Integer
         Dim myPrOut As Integer            ' output file number
 
-        Dim myS1, myDl, myMyS1, myVuln As String
-        Dim myFrmTr(4) As String
-        Dim myUfTr() As Object
+        Dim myS1, myDl, myPrevDeal, myVuln As String
+        Dim myTrickCards(4) As String
+        Dim myTrickLines() As Object
 
         Dim myDelim As String = " "
 
@@ -16,14 +15,14 @@ Partial Public Module veltazo_bridgeFileRW
 
         Dim myAT, myAW, myAX, myAY, myAZ, myTrump As String
         Dim myBT As String = " "
-        Dim myBern As String = ""
+        Dim myAuction As String = ""
         Dim myPlay As String = ""
-        Dim i, j, k, ia, ib, ic, id, myDiv As Integer
+        Dim i, j, k, ia, ib, ic, id, myTricks As Integer
 
         ' new stuff end
 
         Dim serr As Boolean = False
-        myMyS1 = "wrewrr"
+        myPrevDeal = "wrewrr"
 
         myPrOut = FreeFile()
         FileOpen(myPrOut, myFileOut, OpenMode.Output)
@@ -56,9 +55,9 @@ Partial Public Module veltazo_bridgeFileRW
             myOK = myGetData()
             ' A "?" auction or play reuses the value from the previous record.
             If Trim(nPBNty.PBNauction) <> "?" Then
-                myBern = nPBNty.PBNauction
+                myAuction = nPBNty.PBNauction
             Else
-                nPBNty.PBNauction = myBern
+                nPBNty.PBNauction = myAuction
             End If
 
             If Trim(nPBNty.PBNplay) <> "?" Then
@@ -68,9 +67,9 @@ Partial Public Module veltazo_bridgeFileRW
             End If
 
             ' A deal equal to the previous one, or given as "?", is skipped. The start value of
-            ' myMyS1 makes sure the first real deal differs from it.
-            If myMyS1 <> nPBNty.PBNdeal And "?" <> Trim(nPBNty.PBNdeal) Then
-                myMyS1 = nPBNty.PBNdeal
+            ' myPrevDeal makes sure the first real deal differs from it.
+            If myPrevDeal <> nPBNty.PBNdeal And "?" <> Trim(nPBNty.PBNdeal) Then
+                myPrevDeal = nPBNty.PBNdeal
                 myAW = mkDealToBern(Mid(nPBNty.PBNdeal, 3), True)
 
                 PrintLine(myPrOut, "")
@@ -393,30 +392,30 @@ Partial Public Module veltazo_bridgeFileRW
                     myDelim = vbCrLf
                     ib = 1
                     k = 0
-                    myDiv = 0
+                    myTricks = 0
                     serr = False
-                    ReDim myUfTr(0)
+                    ReDim myTrickLines(0)
                     myAT = nPBNty.PBNplay
                     ib = 1
                     j = InStr(ib, myAT, myDelim)
 
                     If j = 0 Then
-                        ReDim Preserve myUfTr(1)
-                        myUfTr(1) = Trim(myAT)
+                        ReDim Preserve myTrickLines(1)
+                        myTrickLines(1) = Trim(myAT)
                         k = 1
-                        myDiv = 1
+                        myTricks = 1
 
                     Else
                         While j > 0
 
                             k = k + 1
-                            ReDim Preserve myUfTr(k)
-                            myUfTr(k) = Trim(Mid(myAT, ib, j - ib)) & " "
+                            ReDim Preserve myTrickLines(k)
+                            myTrickLines(k) = Trim(Mid(myAT, ib, j - ib)) & " "
                             ib = j + 2
 
                             ' A line holding "[" is not kept as a trick; k is stepped back so the
                             ' next line reuses the slot.
-                            If InStr(myUfTr(k), "[") >= 1 Then
+                            If InStr(myTrickLines(k), "[") >= 1 Then
                                 serr = True
                                 k = k - 1
                             End If
@@ -428,17 +427,17 @@ Partial Public Module veltazo_bridgeFileRW
 
                     ' The text after the last CRLF is a trick too, unless a note came before
                     ' it or it is one.
-                    If Not serr And myDiv = 0 And InStr(Mid(myAT, ib), "[") = 0 Then
+                    If Not serr And myTricks = 0 And InStr(Mid(myAT, ib), "[") = 0 Then
                         k = k + 1
-                        ReDim Preserve myUfTr(k)
-                        myUfTr(k) = Trim(Mid(myAT, ib))
+                        ReDim Preserve myTrickLines(k)
+                        myTrickLines(k) = Trim(Mid(myAT, ib))
                     End If
 
-                    myDiv = k
+                    myTricks = k
 
-                    For j = 1 To myDiv
+                    For j = 1 To myTricks
 
-                        myS1 = myUfTr(j)
+                        myS1 = myTrickLines(j)
 
                         ' get rid of "!" and "?"
 
@@ -521,15 +520,15 @@ Partial Public Module veltazo_bridgeFileRW
                         While ia > 0
 
                             If ia > 1 Then
-                                myUfTr(j) = Left(myS1, ia - 1) & Mid(myS1, ia + 1)
+                                myTrickLines(j) = Left(myS1, ia - 1) & Mid(myS1, ia + 1)
                             Else
-                                myUfTr(j) = Mid(myS1, ia + 1)
+                                myTrickLines(j) = Mid(myS1, ia + 1)
                             End If
-                            myS1 = myUfTr(j)
+                            myS1 = myTrickLines(j)
                             ia = InStr(myS1, myAZ)
                         End While
 
-                        myUfTr(j) = myS1
+                        myTrickLines(j) = myS1
 
 
                     Next j
@@ -545,23 +544,23 @@ Partial Public Module veltazo_bridgeFileRW
 
                     j = 0
 
-                    For k = 1 To myDiv
+                    For k = 1 To myTricks
 
                         ' Lines are padded to 12 characters so every Mid below reads within the
                         ' string.
-                        myS1 = Left(myUfTr(k) & New String(" "c, 12), 12)
+                        myS1 = Left(myTrickLines(k) & New String(" "c, 12), 12)
                         For ib = 1 To 4
                             ' Each card is two characters on a three-character stride. Column ib
                             ' reads slot (j + ib - 1) Mod 4, so with j=2 column 1 takes characters
                             ' 7-8.
-                            myFrmTr(ib) = Mid(myS1, 3 * ((j + ib - 1) Mod 4) + 1, 2)
+                            myTrickCards(ib) = Mid(myS1, 3 * ((j + ib - 1) Mod 4) + 1, 2)
 
                         Next
 
-                        ' id indexes myFrmTr from 1 to 4; 0 means no winner letter is printed.
-                        id = myWinner(myTrump, myFrmTr)
+                        ' id indexes myTrickCards from 1 to 4; 0 means no winner letter is printed.
+                        id = myWinner(myTrump, myTrickCards)
                         If id <> 0 Then
-                            myAZ = UCase(Left(myFrmTr(id), 1))
+                            myAZ = UCase(Left(myTrickCards(id), 1))
                         Else
                             myAZ = " "
                         End If
@@ -591,34 +590,34 @@ Partial Public Module veltazo_bridgeFileRW
 
                         For ib = 1 To 4
                             ' Only the first character is lowercased, so "SA" becomes "sA".
-                            Mid(myFrmTr(ib), 1, 1) = LCase(Mid(myFrmTr(ib), 1, 1))
+                            Mid(myTrickCards(ib), 1, 1) = LCase(Mid(myTrickCards(ib), 1, 1))
                             If ib = id Then
-                                myFrmTr(ib) = myFrmTr(ib) & myDelim
+                                myTrickCards(ib) = myTrickCards(ib) & myDelim
                             Else
-                                myFrmTr(ib) = myFrmTr(ib) & " "
+                                myTrickCards(ib) = myTrickCards(ib) & " "
                             End If
                         Next
 
                         ' The trick number is right-aligned in three characters: 7 gives "  7", 12
                         ' gives " 12".
-                        myUfTr(k) = Right("  " & CStr(k), 3) & "  " & myBT & "   "
+                        myTrickLines(k) = Right("  " & CStr(k), 3) & "  " & myBT & "   "
 
                         For ib = 1 To 4
-                            myUfTr(k) = myUfTr(k) & myFrmTr(ib) & "  "
+                            myTrickLines(k) = myTrickLines(k) & myTrickCards(ib) & "  "
 
                         Next
 
-                        myUfTr(k) = myUfTr(k) & "  " & myAZ
+                        myTrickLines(k) = myTrickLines(k) & "  " & myAZ
 
                     Next
 
-                    ' The first trick shares the "Tricks" label line; this needs myDiv to be at
+                    ' The first trick shares the "Tricks" label line; this needs myTricks to be at
                     ' least 1.
-                    myAZ = Left("Tricks" & New String(" "c, 13), 13) & ":" & myUfTr(1)
+                    myAZ = Left("Tricks" & New String(" "c, 13), 13) & ":" & myTrickLines(1)
 
-                    For k = 2 To myDiv
+                    For k = 2 To myTricks
 
-                        myAZ = myAZ & vbCr & vbLf & New String(" "c, 13) & ":" & myUfTr(k)
+                        myAZ = myAZ & vbCr & vbLf & New String(" "c, 13) & ":" & myTrickLines(k)
 
                     Next
 
