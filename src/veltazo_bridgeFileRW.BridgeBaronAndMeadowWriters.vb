@@ -237,7 +237,7 @@ myErr: theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "Output file:" & myF
 	''' number of records.
 	''' </summary>
 	Public Function svMeadow() As Integer
-		Dim iFileHand As String
+		Dim iFileHand As Integer
 		Dim myLines As Integer, myN As Integer, k As Integer, veltazo As String
 		Dim mP1 As Byte, mP2 As Byte, mP3 As Byte, mP4 As Byte
 		Dim myResultLine As Integer
@@ -266,18 +266,17 @@ myErr: theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "Output file:" & myF
 		mP4 = CInt(myResultLine - (mP3 * (2 ^ 8)))
 		myN = 12 + mP4 + (2 ^ 8) * (mP3 + (2 ^ 8) * (mP2 + (2 ^ 8) * mP1))
 
-		Dim dealer_to_remake As Boolean = False
 		If File.Exists(myFileOut) Then Kill(myFileOut)
 
-		iFileHand = CStr(FreeFile())
-		FileOpen(CInt(iFileHand), myFileOut, OpenMode.Binary)
+		iFileHand = FreeFile()
+		FileOpen(iFileHand, myFileOut, OpenMode.Binary)
 		myHead = New String(Chr(0), Len(myHead))
 		' The length goes in least significant byte first.
 		Mid(myHead, 5, 1) = Chr(mP4) : Mid(myHead, 6, 1) = Chr(mP3)
 		Mid(myHead, 7, 1) = Chr(mP2) : Mid(myHead, 8, 1) = Chr(mP1)
 		veltazo = "CATS" : myLines = Len(veltazo) : Mid(myHead, 1, myLines) = veltazo
 		veltazo = "HAND" : myLines = Len(veltazo) : Mid(myHead, 9, myLines) = veltazo
-		FilePut(CInt(iFileHand), myHead, 1)
+		FilePut(iFileHand, myHead, 1)
 		myS = "ZXCVVB2"
 		myLines = 0
 		For Each nPBNcls In nPBNco
@@ -313,10 +312,10 @@ myErr: theAns = MsgBox(Err.Description & myErrPr & vbCrLf & "Output file:" & myF
 				Mid(myBoardInfo, 21, 52) = MeadowCrd
 				' Positions are 1-based: record n starts at 13 + (n-1)*150, just after the 12-byte
 				' header, so the second deal starts at 163.
-				FilePut(CInt(iFileHand), myBoardInfo, CInt(13 + (myLines - 1) * Len(myBoardInfo)))
+				FilePut(iFileHand, myBoardInfo, 13 + (myLines - 1) * Len(myBoardInfo))
 			End If
 		Next
-		FileClose(CInt(iFileHand))
+		FileClose(iFileHand)
 		Return (myLines)
 	End Function
 End Module
