@@ -11,7 +11,7 @@ Partial Public Module veltazo_bridgeFileRW
         Dim myFile As Integer
         Dim s As String
         Dim ss As String
-        Dim nocontract As String
+        Dim sPrevDeal As String
         Dim x As String
         Dim mycontract As String
         Dim ditto As String
@@ -29,7 +29,7 @@ Partial Public Module veltazo_bridgeFileRW
         myCompass(2) = "South"
         myCompass(3) = "West"
         cn = 0
-        nocontract = "ZXCVVB2"
+        sPrevDeal = "ZXCVVB2"
 
         'this is pass 1 for handprint
         For Each nPBNcls In nPBNco
@@ -40,11 +40,11 @@ Partial Public Module veltazo_bridgeFileRW
             myResult = myGetData()
             x = nPBNty.PBNdeal
 
-            If x <> nocontract And Trim(nPBNty.PBNdeal) <> "?" Then
+            If x <> sPrevDeal And Trim(nPBNty.PBNdeal) <> "?" Then
                 cn = cn + 1
             End If
 
-            nocontract = x
+            sPrevDeal = x
         Next
 
         'myfileout is now the full name of the deepfinesse file
@@ -273,8 +273,8 @@ dealError:
         MsgBox("should not be here Private Sub Form_Initialize()", vbOKOnly, "error")
     End Sub
 
-    Public Function Initialize_Variables(aa As String) As Integer
-        myRoutine = "Initialize_variables from " & aa
+    Public Function Initialize_Variables(sCaller As String) As Integer
+        myRoutine = "Initialize_variables from " & sCaller
         On Error GoTo dealError
         Const mySub As Integer = 9
 
@@ -363,7 +363,7 @@ dealError:
         End Select
     End Function
     '   this routine for handprint for set-up-for-converion
-    Public Function Initialize_as_for_handprint(aa As String) As Boolean
+    Public Function Initialize_as_for_handprint(sCaller As String) As Boolean
 
         Initialize_as_for_handprint = False ' undefined at present
 
@@ -398,7 +398,7 @@ dealError:
         sDeskTopInfoArr(7) = ""
 
         Initialize_as_for_handprint = True
-        myRoutine = "Initialize_as_for_handprint " & aa
+        myRoutine = "Initialize_as_for_handprint " & sCaller
     End Function
 
     '---------------------------------------------------------------
