@@ -187,18 +187,6 @@ Partial Public Module veltazo_bridgeFileRW
 
         MyProg(MyMax) = "All Files (show them!)"
         MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
-        MyProg(MyMax) = "All Files (show them!)"
-        MyExte(MyMax) = "*"
 
         ' MyExteO holds the extensions used when writing. It copies MyExte and then replaces the
         ' "bd?" wildcard of entries 6 and 7 with a concrete extension.
@@ -249,7 +237,7 @@ L0:
 
         Dim cdsSize, Nhnd, ReadFile As Int32
         Dim HndAll, HndOne As String
-        Dim NoCards, i, j, k, kk As Int32
+        Dim NoCards, j, kk As Int32
         Dim SuitC As String
 
         ' -1 means a length that is not a multiple of 14, and nothing is read then.
@@ -343,13 +331,13 @@ L0:
     End Function
     Public Function svCDS(ByRef fext As String) As Int32
 
-        Dim CDS, CDSLen As Int32
+        Dim iDeals, iFile As Int32
         Dim NoCards, i, j, k, l As Int32
 
         Dim inBit1(13) As Int32
         Dim inBit2(3) As Int32
         Dim inBit3(3) As Int32
-        Dim i3Hands() As String
+        Dim sRecords() As String
 
         Dim SuitC As String
         Dim HandC As String
@@ -382,14 +370,14 @@ L0:
         inBit3(3) = 1
 
         ' Only the first 99 deals are written, the same cap rdCDS applies on reading.
-        CDS = CInt(IIf(nPBNco.Count > 99, 99, nPBNco.Count))
+        iDeals = CInt(IIf(nPBNco.Count > 99, 99, nPBNco.Count))
 
-        ReDim i3Hands(CDS)
+        ReDim sRecords(iDeals)
 
 
         'verwerk alle handen
 
-        For NoCards = 1 To CDS
+        For NoCards = 1 To iDeals
             For i = 1 To 13
                 inBit1(i) = 0
             Next
@@ -448,10 +436,10 @@ L0:
                 inC(i + 1) = CType(inBit1(i), Byte)
             Next i
 
-            i3Hands(NoCards) = ""
+            sRecords(NoCards) = ""
 
             For i = 1 To 14
-                i3Hands(NoCards) = i3Hands(NoCards) & Chr(inC(i))
+                sRecords(NoCards) = sRecords(NoCards) & Chr(inC(i))
             Next
 
         Next
@@ -464,18 +452,18 @@ L0:
         End If
 
 
-        CDSLen = FreeFile()
-        FileOpen(CDSLen, myFileOut, OpenMode.Binary)
+        iFile = FreeFile()
+        FileOpen(iFile, myFileOut, OpenMode.Binary)
 
-        For NoCards = 1 To CDS
+        For NoCards = 1 To iDeals
             ' Each record is 14 characters with no separator, so the file length is 14 times the
             ' count, the rule rdCDS checks.
-            FilePut(CDSLen, i3Hands(NoCards))
+            FilePut(iFile, sRecords(NoCards))
         Next
 
-        FileClose(CDSLen)
+        FileClose(iFile)
 
-        Return CDS
+        Return iDeals
 
 ' Only reached on error. The function then returns -1 as set at the start.
 E007: MsgBox("Error: " & Err.Number & " " & Err.Description & ", during registration!",
