@@ -24,7 +24,6 @@ Partial Public Module veltazo_bridgeFileRW
         Dim myuppr As String
         Dim sPlayText As String
         Dim findbased As String
-        Dim fb1 As String
         Dim fb2 As String
         Dim matyp As Integer
         Dim mystaa As String
@@ -374,7 +373,6 @@ Partial Public Module veltazo_bridgeFileRW
                 ' containing "-" are left as they are.
                 findbased = " "
                 For ii = 1 To iCardRows
-                    fb1 = zz1(ii)
                     jj = 0
                     mm = Len(zz1(ii))
                     Do

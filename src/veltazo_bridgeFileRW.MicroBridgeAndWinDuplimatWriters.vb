@@ -207,13 +207,6 @@ EXIT_FUNC:
         Dim kcharY As Integer
         Dim kChecksum As Integer
         Dim kthisWuDeal As Integer
-        Dim lbased As String
-
-        If bDoShowDeals Then
-            lbased = "No"
-        Else
-            lbased = "Yes"
-        End If
         ' Errors in this function propagate to the caller. They are not shown in a dialog.
         On Error GoTo 0
         myCalcDeals = 0
