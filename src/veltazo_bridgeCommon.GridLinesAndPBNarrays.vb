@@ -54,7 +54,7 @@ Partial Public Module veltazo_bridgeCommon
             iXMAX = 5 : iYMAX = 5
         ElseIf iMaxPerPage = 18 Then
             iXMAX = 7 : iYMAX = 4
-        ElseIf iMaxPerPage = MinorT Then
+        ElseIf iMaxPerPage = 20 Then
             iXMAX = 6 : iYMAX = 5
         ElseIf iMaxPerPage = 24 Then
             iXMAX = 7 : iYMAX = 5
@@ -361,9 +361,9 @@ L0:
                 "*******************" & vbCrLf & sLine & "<<<<" & vbCrLf & "**********************")
             sLine = sLine.Replace("[", "") : sLine = sLine.Replace("]", "")
 
-            ' A line shorter than NTaddT (10) characters counts as having no scores. bOK latches,
+            ' A line shorter than 10 characters counts as having no scores. bOK latches,
             ' so this note is built only once.
-            If Len(sLine) < NTaddT And Not bOK Then
+            If Len(sLine) < 10 And Not bOK Then
                 sBuildResults =
                     "No scores seems to be available" & vbCrLf & "Facit card's backside will not" & vbCrLf &
                     "show any scores."
