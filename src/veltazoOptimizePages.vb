@@ -24,7 +24,7 @@ Public Module veltazoOptimizePages
     ''' </summary>
     Public Function fSetPageDivision35(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
         Dim ii As Integer
-        Dim iDealsOnPage As Integer
+        Dim iPages As Integer
         ' Any run-time error below jumps to myErrHandler. That includes a division by a zero iPP
         ' and an index past the bounds of an array.
         On Error GoTo myErrHandler
@@ -33,18 +33,18 @@ Public Module veltazoOptimizePages
         
         ' This first pass is the same in every table: a plain split into pages of iPP slots.
         For ii = 1 To 160
-            ' Despite its name this holds the page count, ceil(ii / iPP). With iPP = 35, 70 deals
+            ' The page count, ceil(ii / iPP). With iPP = 35, 70 deals
             ' give 69 \ 35 + 1 = 2 pages and 71 deals give 70 \ 35 + 1 = 3 pages.
-            iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-            iPagesPerA4(ii) = iDealsOnPage
-            iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-            iMaxPerA4(ii) = CInt(iPP)
+            iPages = (ii - 1) \ iPP + 1
+            iPagesPerA4(ii) = iPages
+            iDealAmountToPageSizeIndex(ii) = jPI
+            iMaxPerA4(ii) = iPP
             If bFillFirstPageTotally = True Then
-                iUsedPerA4(ii) = CInt(iPP)
+                iUsedPerA4(ii) = iPP
             Else
                 ' This is the number of deals left for the last page. For example, 71 - (3 - 1) *
                 ' 35 = 1, and every earlier page is full with iPP deals.
-                iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+                iUsedPerA4(ii) = ii - (iPages - 1) * iPP
             End If
         Next ii
         
@@ -314,20 +314,20 @@ End Function
 ''' </summary>
 Public Function fSetPageDivision32(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     fSetPageDivision32 = False
     On Error GoTo myErrHandler
     myRoutine = "fSetPageDivision32"
         
     For ii = 1 To 160
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
@@ -553,19 +553,19 @@ End Function
 ''' </summary>
 Public Function fSetPageDivision28(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     On Error GoTo myErrHandler
     myRoutine = "fSetPageDivision28"
     fSetPageDivision28 = False
     For ii = 1 To 160
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
@@ -798,20 +798,20 @@ End Function
 ''' </summary>
 Public Function fSetPageDivision24(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     fSetPageDivision24 = False
     On Error GoTo myErrHandler
     myRoutine = "fSetPageDivision24"
       
     For ii = 1 To 160
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
@@ -1035,20 +1035,20 @@ End Function
 ''' </summary>
 Public Function fSetPageDivision16(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     fSetPageDivision16 = True
     On Error GoTo myErrHandler
     myRoutine = "fSetPageDivision16"
     
     For ii = 1 To 160
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
@@ -1285,21 +1285,21 @@ End Function
 ''' </summary>
 Public Function fSetPageDivision08(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     fSetPageDivision08 = True
     
     On Error GoTo myErrHandler
     myRoutine = "fSetPageDivision08"
     
     For ii = 1 To 160
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
@@ -1421,7 +1421,7 @@ End Function
 ''' </summary>
 Public Function fSetPageDivisionOther(ByRef iPP As Integer, ByRef jPI As Integer) As Boolean
     Dim ii As Integer
-    Dim iDealsOnPage As Integer
+    Dim iPages As Integer
     fSetPageDivisionOther = True
     
     On Error GoTo myErrHandler
@@ -1429,14 +1429,14 @@ Public Function fSetPageDivisionOther(ByRef iPP As Integer, ByRef jPI As Integer
         
     For ii = 1 To 160
         ' A zero iPP fails here with a division error and opens the error box.
-        iDealsOnPage = (ii - 1) \ CInt(iPP) + 1
-        iPagesPerA4(ii) = iDealsOnPage
-        iDealAmountToPageSizeIndex(ii) = CInt(jPI)
-        iMaxPerA4(ii) = CInt(iPP)
+        iPages = (ii - 1) \ iPP + 1
+        iPagesPerA4(ii) = iPages
+        iDealAmountToPageSizeIndex(ii) = jPI
+        iMaxPerA4(ii) = iPP
         If bFillFirstPageTotally = True Then
-            iUsedPerA4(ii) = CInt(iPP)
+            iUsedPerA4(ii) = iPP
         Else
-            iUsedPerA4(ii) = ii - (iDealsOnPage - 1) * CInt(iPP)
+            iUsedPerA4(ii) = ii - (iPages - 1) * iPP
         End If
     Next ii
     
