@@ -81,7 +81,7 @@ Public Module veltazo_Postscript
         Dim y_bott As Double ' in cm
         Dim He As Double ' in cm
         Dim LineW As Double
-        Dim RGB_Renamed As RGBmodel
+        Dim Colour As RGBmodel
         Dim rot As Integer
         Dim center As Boolean 'True is XL is center of logo
         Dim iHdl As Integer
@@ -159,7 +159,7 @@ Public Module veltazo_Postscript
         lnP.lW = 0.0001
         bEz.lW = 0.0001
 
-        wJa = iNp.RGB_Renamed.fillGrey
+        wJa = iNp.Colour.fillGrey
         If Len(wJa) = 0 Then
             wJa = 0.9
         End If
@@ -313,7 +313,7 @@ Public Module veltazo_Postscript
         Dim bgStr As String = ""
         Dim wJa As String
         Dim iHdl As Integer
-        Dim bGreyScale As Boolean
+        Dim bRGB As Boolean
         bEz.newPath = False
         lnP.newPath = False
         lnP.lW = 0.0001
@@ -328,32 +328,32 @@ Public Module veltazo_Postscript
             bgStr = bgStr & iNp.rot & " rotate " & vbCrLf
         End If
         ' If the RGB parts sum to 0, grey is used. A fillGrey of 0 then means the default 0.9, not
-        ' black. bGreyScale True selects setrgbcolor.
-        If iNp.RGB_Renamed.fillBlue + iNp.RGB_Renamed.fillGreen + iNp.RGB_Renamed.fillRed = 0 Then
-            If iNp.RGB_Renamed.fillGrey = 0 Then
-                bGreyScale = False
+        ' black. bRGB True selects setrgbcolor.
+        If iNp.Colour.fillBlue + iNp.Colour.fillGreen + iNp.Colour.fillRed = 0 Then
+            If iNp.Colour.fillGrey = 0 Then
+                bRGB = False
                 wJa = "0.9"
             Else
                 ' iNp is ByRef, so the clamping to 0..1 is written back into the caller's
                 ' structure.
-                If iNp.RGB_Renamed.fillGrey > 1 Then iNp.RGB_Renamed.fillGrey = 1
-                If iNp.RGB_Renamed.fillGrey <= 0 Then iNp.RGB_Renamed.fillGrey = 0
-                bGreyScale = False
-                wJa = MyNumTostring(iNp.RGB_Renamed.fillGrey, 4)
+                If iNp.Colour.fillGrey > 1 Then iNp.Colour.fillGrey = 1
+                If iNp.Colour.fillGrey <= 0 Then iNp.Colour.fillGrey = 0
+                bRGB = False
+                wJa = MyNumTostring(iNp.Colour.fillGrey, 4)
             End If
         Else
-            bGreyScale = True
-            If iNp.RGB_Renamed.fillRed > 1 Then iNp.RGB_Renamed.fillRed = 1
-            If iNp.RGB_Renamed.fillRed <= 0 Then iNp.RGB_Renamed.fillRed = 0
-            If iNp.RGB_Renamed.fillGreen > 1 Then iNp.RGB_Renamed.fillGreen = 1
-            If iNp.RGB_Renamed.fillGreen <= 0 Then iNp.RGB_Renamed.fillGreen = 0
-            If iNp.RGB_Renamed.fillBlue > 1 Then iNp.RGB_Renamed.fillBlue = 1
-            If iNp.RGB_Renamed.fillBlue <= 0 Then iNp.RGB_Renamed.fillBlue = 0
+            bRGB = True
+            If iNp.Colour.fillRed > 1 Then iNp.Colour.fillRed = 1
+            If iNp.Colour.fillRed <= 0 Then iNp.Colour.fillRed = 0
+            If iNp.Colour.fillGreen > 1 Then iNp.Colour.fillGreen = 1
+            If iNp.Colour.fillGreen <= 0 Then iNp.Colour.fillGreen = 0
+            If iNp.Colour.fillBlue > 1 Then iNp.Colour.fillBlue = 1
+            If iNp.Colour.fillBlue <= 0 Then iNp.Colour.fillBlue = 0
 
-            wJa = MyNumTostring(iNp.RGB_Renamed.fillRed, 4) & " " & MyNumTostring(iNp.RGB_Renamed.fillGreen, 4) &
-                  " " & MyNumTostring(iNp.RGB_Renamed.fillBlue, 4)
+            wJa = MyNumTostring(iNp.Colour.fillRed, 4) & " " & MyNumTostring(iNp.Colour.fillGreen, 4) &
+                  " " & MyNumTostring(iNp.Colour.fillBlue, 4)
         End If
-        If bGreyScale Then
+        If bRGB Then
             bgStr = bgStr & wJa & " setrgbcolor "
         Else
             bgStr = bgStr & wJa & " setgray "
