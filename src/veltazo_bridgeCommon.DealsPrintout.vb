@@ -479,7 +479,7 @@ Partial Public Module veltazo_bridgeCommon
             nTy.rot = 0
             nTy.center = False
             nTy.bolD = bBLDdeal
-            Debug.WriteLineIf(myShow, "iFirstdealOnPage(jPageIndex): " & CStr(iFirstDealOnPage(CInt(i1.ToString))) & "  iLastDealOnPage(jPageIndex): " & CStr(iLastDealOnPage(CInt(i1.ToString))))
+            Debug.WriteLineIf(myShow, "iFirstdealOnPage(jPageIndex): " & CStr(iFirstDealOnPage(i1)) & "  iLastDealOnPage(jPageIndex): " & CStr(iLastDealOnPage(i1)))
             Debug.WriteLineIf(myShow, "cardsindex0: " & mCards.GetUpperBound(0).ToString)
             Debug.WriteLineIf(myShow, "cardsindex1: " & mCards.GetUpperBound(1).ToString)
             Debug.WriteLineIf(myShow, "cardsindex2: " & mCards.GetUpperBound(2).ToString)
@@ -487,7 +487,7 @@ Partial Public Module veltazo_bridgeCommon
                 For i = 0 To nX - 1
                     iFArrayIx = k * nX + i + 1
                     If iFArrayIx <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
-                        iIndexC = CInt((iFArrayIx - 1 + i1 * usedPrintData.selPerA4))
+                        iIndexC = iFArrayIx - 1 + i1 * usedPrintData.selPerA4
                         '
                         For l = 0 To 3 ' CDsH
                             If iIndexC <= iDealsToPrint Then
@@ -562,7 +562,7 @@ Partial Public Module veltazo_bridgeCommon
                         If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                            iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             For l = 0 To 3 '0,1,2,3 giving CDsH
@@ -609,11 +609,11 @@ Partial Public Module veltazo_bridgeCommon
                         If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                            iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             sExecStr5 = "before test makeabledataexists"
-                            If iIndexC <= iDealsToPrint And bMakeableDataExists(CInt(iIndexC - 1 + iDealsToPrintBeg)) Then
+                            If iIndexC <= iDealsToPrint And bMakeableDataExists(iIndexC - 1 + iDealsToPrintBeg) Then
                                 '** bmakeabledataexists means that the band gave some data to crunch
                                 sExecStr5 = "after test makeabledataexists"
                                 nTy.center = True
@@ -671,7 +671,7 @@ Partial Public Module veltazo_bridgeCommon
                                 For l = 4 To 5
                                     nTy.mXX = mLeftM + i * usedPrintData.SizeX + usedPrintData.OpointXcent
                                     nTy.mYY = A4hight - mUpperM + k * usedPrintData.SizeY + ((l * 3 / 5) + 1) * usedPrintData.RowStep + usedPrintData.Margin - usedPrintData.MpointYoffs
-                                    sExecStr3 = sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim
+                                    sExecStr3 = sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim
                                     If sExecStr3 <> sNotCalculated Then
                                         ' An optimum that is not calculated or is "?" prints
                                         ' nothing, neither label nor value.
@@ -699,19 +699,19 @@ Partial Public Module veltazo_bridgeCommon
                                 ' An optimum of "?" forces "0", and "0" is never printed, so such
                                 ' a deal shows no trick counts. A real count of 0 is not printed
                                 ' either.
-                                If sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim = "?" Then
+                                If sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim = "?" Then
                                     nTy.mTxt = "0"
                                 Else
-                                    nTy.mTxt = CStr(iAmaxSCns(CInt(iIndexC - 1 + iDealsToPrintBeg))).Trim
+                                    nTy.mTxt = CStr(iAmaxSCns(iIndexC - 1 + iDealsToPrintBeg)).Trim
                                 End If
                                 If nTy.mTxt <> "0" Then
                                     myOK = myWriteR(nTy, 0) 'to right
                                 End If
                                 nTy.mYY = A4hight - mUpperM + k * usedPrintData.SizeY + ((l - 1) * 3 / 5 + 9) * usedPrintData.RowStep + usedPrintData.Margin - usedPrintData.MpointYoffs
-                                If sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim = "?" Then
+                                If sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim = "?" Then
                                     nTy.mTxt = "0"
                                 Else
-                                    nTy.mTxt = CStr(iAmaxSCew(CInt(iIndexC - 1 + iDealsToPrintBeg))).Trim
+                                    nTy.mTxt = CStr(iAmaxSCew(iIndexC - 1 + iDealsToPrintBeg)).Trim
                                 End If
                                 If nTy.mTxt <> "0" Then
                                     myOK = myWriteR(nTy, 0) 'to right
@@ -736,7 +736,7 @@ Partial Public Module veltazo_bridgeCommon
                     If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                         '
                         '
-                        iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                        iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
                         '
                         '
                         If iIndexC <= iDealsToPrint Then
