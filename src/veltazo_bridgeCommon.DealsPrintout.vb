@@ -25,8 +25,8 @@ Partial Public Module veltazo_bridgeCommon
         Dim bVuln As Boolean
         Dim nTy As New TextModel
         Dim mBOk As Boolean
-        Dim mTemp As String = ""
-        Dim myLogoString As String
+        Dim sImageCode As String = ""
+        Dim sHeaderText As String
         Dim sExecStr1 As String, sExecStr2 As String, sExecStr3 As String, sExecStr4 As String, sExecStr5 As String
         Dim sDbgStr As String, ext_dbg_str2 As String, sExtDbgStr1 As String
         Dim sNone As String = ""
@@ -268,8 +268,8 @@ Partial Public Module veltazo_bridgeCommon
         '
         myRoutine = "fgeneratedealsprintout 1"
         Debug.WriteLineIf(myShow, myRoutine)
-        ' This is forced on, so a logo is always looked for. If none is found, mTemp stays empty
-        ' and the pages get no image.
+        ' This is forced on, so a logo is always looked for. If none is found, sImageCode stays
+        ' empty and the pages get no image.
         bJPG = True
         If bJPG Then
             bHasJPG = fGetLogoFile(False)
@@ -281,7 +281,7 @@ Partial Public Module veltazo_bridgeCommon
         If bHasJPG Then
             bOK = fChangeLogoSize(False)
             sExecStr4 = "after fchangelogosize"
-            mTemp = fReadImageCode(False)
+            sImageCode = fReadImageCode(False)
         End If
         '
         sExecStr4 = "after fReadImageCode"
@@ -305,13 +305,13 @@ Partial Public Module veltazo_bridgeCommon
         sExecStr4 = "before Open ps_FileDeals FILE= " & ps_FileDeals
         Debug.WriteLineIf(myShow, sExecStr4)
         FileOpen(myHdl, ps_FileDeals, OpenMode.Output)
-        myLogoString = "Deal print program,"
-        myLogoString = myLogoString & "Programmed by RalneTra,"
-        myLogoString = myLogoString & Now() & ","
-        myLogoString = myLogoString & "Possible to use free of charge in public domain"
+        sHeaderText = "Deal print program,"
+        sHeaderText = sHeaderText & "Programmed by RalneTra,"
+        sHeaderText = sHeaderText & Now() & ","
+        sHeaderText = sHeaderText & "Possible to use free of charge in public domain"
         'ok first print out header data to notepad file
         '
-        myOK = myHeader(myHdl, False, myLogoString)
+        myOK = myHeader(myHdl, False, sHeaderText)
         myRoutine = "fGenerateDealsPrintout2"
         Debug.WriteLineIf(myShow, myRoutine)
         '
@@ -340,8 +340,8 @@ Partial Public Module veltazo_bridgeCommon
             '
             'maybe a picure of the club or organization
             '
-            If mTemp <> "" Then
-                myOK = MyPrintOut(mTemp, myHdl)
+            If sImageCode <> "" Then
+                myOK = MyPrintOut(sImageCode, myHdl)
             End If
 
             'ok and now the lines
