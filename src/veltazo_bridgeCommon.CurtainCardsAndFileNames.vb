@@ -11,7 +11,7 @@ Partial Public Module veltazo_bridgeCommon
 
         fGenerateCurtainStart = False
         Dim mCurtainC As TextModel
-        Dim aa, n, i, j, l As Integer
+        Dim iSheet, iSide, i, j, l As Integer
         Dim iCount, cRow As Integer
         Dim mM, mIn As String
         Dim dbg As Boolean = bdbg
@@ -78,12 +78,12 @@ Partial Public Module veltazo_bridgeCommon
         ' Each sheet holds four deals, one per row, so this is the deal count divided by four and
         ' rounded up. For example, 10 deals gives (3 + 10) \ 4 = 3 sheets. Each sheet is written
         ' as two pages, a front and a back.
-        For aa = 1 To (3 + sDealInfoArr(2)) \ 4
-            For n = 0 To 1
+        For iSheet = 1 To (3 + sDealInfoArr(2)) \ 4
+            For iSide = 0 To 1
                 mypageN += 1
-                ' l counts sheets and only advances on the front page, so the back page (n = 1)
+                ' l counts sheets and only advances on the front page, so the back page (iSide = 1)
                 ' reuses the same deals as its front.
-                If n = 0 Then l += 1 'flipped card should be generated after non f card
+                If iSide = 0 Then l += 1 'flipped card should be generated after non f card
                 lnP.lW = 0.5
                 mM = "%%Page: " & mypageN & " " & mypageN
                 myOK = MyPrintOut(mM, myHdl)
@@ -121,8 +121,8 @@ Partial Public Module veltazo_bridgeCommon
                 mCurtainC.iHdl = myHdl
                 For i = 0 To 3
 
-                    ' On the back page, n * 2 moves the card text by 2 units.
-                    mCurtainC.mYY = 0.5 + 0.7 + i * mYmaxA4 / 4 + n * 2
+                    ' On the back page, iSide * 2 moves the card text by 2 units.
+                    mCurtainC.mYY = 0.5 + 0.7 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
 
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
@@ -139,10 +139,10 @@ Partial Public Module veltazo_bridgeCommon
                         myOK = KGBlogoToLineCenter(mCurtainC.mXX, mCurtainC.mYY - 0.8, 0.16, 0.015, myHdl)
 
                     Next j
-                    mCurtainC.mYY = 2.1 + i * mYmaxA4 / 4 + n * 2
+                    mCurtainC.mYY = 2.1 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
-                        If n = 0 Then
+                        If iSide = 0 Then
                             mCurtainC.mTxt = mPl(j)
                         Else
                             ' The back page lists the seats in reverse column order.
@@ -157,7 +157,7 @@ Partial Public Module veltazo_bridgeCommon
                 mCurtainC.bolD = True
                 For i = 0 To 3
 
-                    mCurtainC.mYY = 0.5 + 2.1 + i * mYmaxA4 / 4 + n * 2
+                    mCurtainC.mYY = 0.5 + 2.1 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
                         mIn = "File " & FileCommon
@@ -174,7 +174,7 @@ Partial Public Module veltazo_bridgeCommon
 
                 ' Suit symbols and hands are only printed on the front page. The back page gets
                 ' the grid, deal numbers, seats and file name only.
-                If n = 0 Then
+                If iSide = 0 Then
                     mCurtainC.Type = 3 ' ZapfChancery
                     mCurtainC.rot = 90
                     mCurtainC.Size = usedPrintData.FontSySz
@@ -257,8 +257,8 @@ Partial Public Module veltazo_bridgeCommon
 
                 mM = "showpage "
                 myOK = MyPrintOut(mM, myHdl)
-            Next n
-        Next aa
+            Next iSide
+        Next iSheet
 
         myOK = myFooter(myHdl, False)
         FileClose(myHdl)

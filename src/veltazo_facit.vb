@@ -10,7 +10,7 @@ Partial Public Module veltazo_bridgeCommon
     ''' </summary>
     Function fGenerateFacitStart(ByVal bdbg As Boolean) As Boolean
         Dim mFacitC As TextModel
-        Dim aa, n, i, j, l, cHand, iDeal As Integer
+        Dim iSheet, iSide, i, j, l, cHand, iDeal As Integer
         Dim x0, y0 As Double
         Dim mM, mIn As String
         Dim dbg As Boolean = bdbg
@@ -50,8 +50,8 @@ Partial Public Module veltazo_bridgeCommon
         mIn &= "Possible to use free of charge in public domain"
         myOK = myHeader(myHdl, False, mIn)
         ' Each sheet holds four deals in two rows of two cards, front page then back page.
-        For aa = 1 To (3 + iDealsToPrint) \ 4
-            For n = 0 To 1
+        For iSheet = 1 To (3 + iDealsToPrint) \ 4
+            For iSide = 0 To 1
                 mypageN += 1
                 mM = "%%Page: " & mypageN & " " & mypageN
                 myOK = MyPrintOut(mM, myHdl)
@@ -59,11 +59,11 @@ Partial Public Module veltazo_bridgeCommon
                 myOK = MyDrawLine(mMargin, mYmaxA4 / 2, mXmaxA4 - mMargin, mYmaxA4 / 2, myHdl)
                 For i = 0 To 1
                     For j = 0 To 1
-                        iDeal = iDealsToPrintBeg + (aa - 1) * 4 + i * 2 + j
+                        iDeal = iDealsToPrintBeg + (iSheet - 1) * 4 + i * 2 + j
                         If iDeal <= iDealsToPrintEnd Then
                             ' The back page swaps the columns, so each back lies behind its front
                             ' when the sheet is turned over its long edge.
-                            x0 = IIf(n = 0, j, 1 - j) * mXmaxA4 / 2
+                            x0 = IIf(iSide = 0, j, 1 - j) * mXmaxA4 / 2
                             y0 = i * mYmaxA4 / 2
                             mFacitC.Type = 2
                             mFacitC.Size = 0.3
@@ -77,7 +77,7 @@ Partial Public Module veltazo_bridgeCommon
                             End If
                             mFacitC.mTxt = cvAsciiToPsNotation(mIn)
                             myOK = myWrite(mFacitC, False)
-                            If n = 0 Then
+                            If iSide = 0 Then
                                 ' The front is the deal's cell as fGenerateDealsPrintout draws it:
                                 ' suit symbols, then deal number, dealer/vulnerability and hands.
                                 x0 += 0.75
@@ -160,8 +160,8 @@ Partial Public Module veltazo_bridgeCommon
                 Next i
                 mM = "showpage "
                 myOK = MyPrintOut(mM, myHdl)
-            Next n
-        Next aa
+            Next iSide
+        Next iSheet
 
         myOK = myFooter(myHdl, False)
         FileClose(myHdl)
