@@ -33,7 +33,7 @@ Partial Public Module veltazo_bridgeCommon
         Dim iIndex As Integer
         Dim i1 As Integer
         Dim i0 As Integer
-        Dim iRowIndex As Integer
+        Dim iCell As Integer
         Dim myShow As Boolean
 
         On Error GoTo EndErr
@@ -396,14 +396,14 @@ Partial Public Module veltazo_bridgeCommon
                     ' Cells are numbered row by row from 1; with nX = 3, row k = 1 and column i =
                     ' 2 is cell 6. Cells past the number of deals on this page stay empty, so a
                     ' short last page is left partly blank.
-                    iRowIndex = 1 + k * nX + i
-                    If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                    iCell = 1 + k * nX + i
+                    If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                         ' iIndexC is the 0-based offset of the deal from the first deal printed:
                         ' the cell position plus selPerA4 for each earlier page. With selPerA4 =
                         ' 4, page i1 = 1 and cell 3, it is 6. The board number is iIndexC +
                         ' iDealsToPrintBeg, and the deal's slot in mCards, mHpoint and the
                         ' makeable arrays is one less than that.
-                        iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
+                        iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                         '
                         '
                         For l = 0 To 3 '0,1,2,3 giving CDsH
@@ -558,11 +558,11 @@ Partial Public Module veltazo_bridgeCommon
                 nTy.bolD = False
                 For k = 0 To nY - 1
                     For i = 0 To nX - 1
-                        iRowIndex = 1 + k * nX + i
-                        If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                        iCell = 1 + k * nX + i
+                        If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
+                            iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             For l = 0 To 3 '0,1,2,3 giving CDsH
@@ -605,11 +605,11 @@ Partial Public Module veltazo_bridgeCommon
                 nTy.center = True
                 For k = 0 To nY - 1
                     For i = 0 To nX - 1
-                        iRowIndex = 1 + k * nX + i
-                        If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                        iCell = 1 + k * nX + i
+                        If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
+                            iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             sExecStr5 = "before test makeabledataexists"
@@ -732,11 +732,11 @@ Partial Public Module veltazo_bridgeCommon
             nTy.center = False
             For k = 0 To nY - 1
                 For i = 0 To nX - 1
-                    iRowIndex = 1 + k * nX + i
-                    If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                    iCell = 1 + k * nX + i
+                    If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                         '
                         '
-                        iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
+                        iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                         '
                         '
                         If iIndexC <= iDealsToPrint Then
