@@ -2054,7 +2054,7 @@ L0:
             End If
         Else
             If bDebugRIC Then
-                Debug.WriteLine(myRoutine & " jPlace-->" & CShort(tPlace))
+                Debug.WriteLine(myRoutine & " jPlace-->" & tPlace)
             End If
             fReadImageCode = ""
         End If
@@ -2139,14 +2139,14 @@ L0:
         ' The value must be the only thing after /Width on its line and must fit a Short.
         ' Otherwise CShort raises and the handler below takes over.
         iOrigwidth = CShort(Trim(Mid(sTemp, w1Place + Len(sSearch), w2Place - w1Place - Len(sSearch))))
-        If bDebugCLS Then Debug.Print("iOrigWidth " & CShort(iOrigwidth))
+        If bDebugCLS Then Debug.Print("iOrigWidth " & iOrigwidth)
 
         sSearch = "/Height"
         setP = vbLf
         w1Place = InStr(sTemp, sSearch)
         w2Place = InStr(w1Place, sTemp, setP) '
         iOrighight = CShort(Trim(Mid(sTemp, w1Place + Len(sSearch), w2Place - w1Place - Len(sSearch))))
-        If bDebugCLS Then Debug.Print("iOrigHeight " & CShort(iOrighight))
+        If bDebugCLS Then Debug.Print("iOrigHeight " & iOrighight)
         Dim iUseW, iUseH As Integer
         iUseW = CShort(Math.Abs(jRight - iLeft)) ' test to pick up all
         iUseH = CShort(Math.Abs(kTop - nBottom)) ' and do manipulations on all
@@ -2179,7 +2179,7 @@ L0:
         dnewScale = dnewScale / 10000
 
         Dim sUseW, sUseH As String
-        sTmpScale = CDbl(dnewScale)
+        sTmpScale = dnewScale
         sScaleH = Replace(sTmpScale, ",", ".")
         Dim wTmp, wTxt As String
         ' kTop minus the scaled height, so the image's top edge lands on kTop.
@@ -2227,7 +2227,7 @@ L0:
 
         sTmp = Trim(Mid(sTemp, w1Place + Len(sSearch), w2Place - w1Place - Len(sSearch)))
         If bDebugCLS Then
-            Debug.Print("sOrigScale " & CStr(sTmp))
+            Debug.Print("sOrigScale " & sTmp)
         End If
         ' The scale operands become the printed width and height in points. For example 0.3333 *
         ' 800 gives "267", and 600 gives "200".
