@@ -175,7 +175,7 @@ Partial Public Module veltazo_bridgeCommon
                 ' Suit symbols and hands are only printed on the front page. The back page gets
                 ' the grid, deal numbers, seats and file name only.
                 If iSide = 0 Then
-                    mCurtainC.Type = 3 ' ZapfChancery
+                    mCurtainC.Type = 3 ' Symbol
                     mCurtainC.rot = 90
                     mCurtainC.Size = usedPrintData.FontSySz
 
@@ -212,7 +212,7 @@ Partial Public Module veltazo_bridgeCommon
 
                         Next j
                     Next i
-                    mCurtainC.Type = 2 'TimesBold
+                    mCurtainC.Type = 2 'Helvetica-Bold
                     mCurtainC.Size = usedPrintData.FontTxSz
                     For i = 0 To 3
                         mCurtainC.mYY = 0.5 + 5.6 + i * mYmaxA4 / 4
