@@ -11,9 +11,9 @@ Partial Public Module veltazo_bridgeCommon
 
         fGenerateCurtainStart = False
         Dim mCurtainC As TextModel
-        Dim aa, n, i, j, l As Integer
+        Dim iSheet, iSide, i, j, l As Integer
         Dim iCount, cRow As Integer
-        Dim mM, mIn As String, b As Boolean
+        Dim mM, mIn As String
         Dim dbg As Boolean = bdbg
         ' When curtain printing is off, the function returns True without writing anything. The
         ' note text is only sent to debug output.
@@ -53,7 +53,6 @@ Partial Public Module veltazo_bridgeCommon
         bOK = stdScale(dScaleFactorX, dScaleFactorY, True)
 
         myRoutine = "cmdgeneratecurtain"
-        b = True
         ' Old outputs are deleted first. This way the existence check after writing, and the PDF
         ' that gets opened, both belong to this run.
         If File.Exists(ps_FileCurtain) Then
@@ -79,12 +78,12 @@ Partial Public Module veltazo_bridgeCommon
         ' Each sheet holds four deals, one per row, so this is the deal count divided by four and
         ' rounded up. For example, 10 deals gives (3 + 10) \ 4 = 3 sheets. Each sheet is written
         ' as two pages, a front and a back.
-        For aa = 1 To (3 + sDealInfoArr(2)) \ 4
-            For n = 0 To 1
+        For iSheet = 1 To (3 + sDealInfoArr(2)) \ 4
+            For iSide = 0 To 1
                 mypageN += 1
-                ' l counts sheets and only advances on the front page, so the back page (n = 1)
+                ' l counts sheets and only advances on the front page, so the back page (iSide = 1)
                 ' reuses the same deals as its front.
-                If n = 0 Then l += 1 'flipped card should be generated after non f card
+                If iSide = 0 Then l += 1 'flipped card should be generated after non f card
                 lnP.lW = 0.5
                 mM = "%%Page: " & mypageN & " " & mypageN
                 myOK = MyPrintOut(mM, myHdl)
@@ -122,8 +121,8 @@ Partial Public Module veltazo_bridgeCommon
                 mCurtainC.iHdl = myHdl
                 For i = 0 To 3
 
-                    ' On the back page, n * 2 moves the card text by 2 units.
-                    mCurtainC.mYY = 0.5 + 0.7 + i * mYmaxA4 / 4 + n * 2
+                    ' On the back page, iSide * 2 moves the card text by 2 units.
+                    mCurtainC.mYY = 0.5 + 0.7 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
 
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
@@ -134,25 +133,23 @@ Partial Public Module veltazo_bridgeCommon
                             ' Right keeps only two digits, so deal 7 prints as "07" and any higher
                             ' digits are dropped.
                             mCurtainC.mTxt = "Deal #" & Right("00" & iDealsToPrintBeg + iCount, 2)
-                            b = False
-                            myOK = myWrite(mCurtainC, b)
+                            myOK = myWrite(mCurtainC, False)
                         End If
                         mCurtainC.mXX = -0.4 + (j + 1) * mxmaxa4 / 4
                         myOK = KGBlogoToLineCenter(mCurtainC.mXX, mCurtainC.mYY - 0.8, 0.16, 0.015, myHdl)
 
                     Next j
-                    mCurtainC.mYY = 2.1 + i * mYmaxA4 / 4 + n * 2
+                    mCurtainC.mYY = 2.1 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
-                        If n = 0 Then
+                        If iSide = 0 Then
                             mCurtainC.mTxt = mPl(j)
                         Else
                             ' The back page lists the seats in reverse column order.
                             mCurtainC.mTxt = mPl(3 - j)
                         End If
 
-                        b = False
-                        myOK = myWrite(mCurtainC, b)
+                        myOK = myWrite(mCurtainC, False)
                     Next j
                 Next i
                 mCurtainC.Size = 0.3
@@ -160,7 +157,7 @@ Partial Public Module veltazo_bridgeCommon
                 mCurtainC.bolD = True
                 For i = 0 To 3
 
-                    mCurtainC.mYY = 0.5 + 2.1 + i * mYmaxA4 / 4 + n * 2
+                    mCurtainC.mYY = 0.5 + 2.1 + i * mYmaxA4 / 4 + iSide * 2
                     For j = 0 To 3
                         mCurtainC.mXX = 0.6 + j * mxmaxa4 / 4
                         mIn = "File " & FileCommon
@@ -170,16 +167,15 @@ Partial Public Module veltazo_bridgeCommon
                             mIn = "File ..." & Right(FileCommon, 25)
                         End If
                         mCurtainC.mTxt = cvAsciiToPsNotation(mIn)
-                        b = False
-                        myOK = myWrite(mCurtainC, b)
+                        myOK = myWrite(mCurtainC, False)
                     Next j
                 Next i
 
 
                 ' Suit symbols and hands are only printed on the front page. The back page gets
                 ' the grid, deal numbers, seats and file name only.
-                If n = 0 Then
-                    mCurtainC.Type = 3 ' ZapfChancery
+                If iSide = 0 Then
+                    mCurtainC.Type = 3 ' Symbol
                     mCurtainC.rot = 90
                     mCurtainC.Size = usedPrintData.FontSySz
 
@@ -204,21 +200,19 @@ Partial Public Module veltazo_bridgeCommon
                                     mCurtainC.lW = 0.05
                                     myOK = myWriteOutline(mCurtainC, myHdl)
                                 Else
-                                    b = False
-                                    myOK = myWrite(mCurtainC, b)
+                                    myOK = myWrite(mCurtainC, False)
                                 End If
                                 ' Passing -1 selects the fallback black, so the colour is reset
                                 ' after every symbol and does not carry over into later text.
                                 If iBW <> -1 Then
-                                    Dim L1 As Integer = -1
-                                    mM = fPrintInColor(L1, iBW)
+                                    mM = fPrintInColor(-1, iBW)
                                     myOK = MyPrintOut(mM, myHdl)
                                 End If
                             Next cRow
 
                         Next j
                     Next i
-                    mCurtainC.Type = 2 'TimesBold
+                    mCurtainC.Type = 2 'Helvetica-Bold
                     mCurtainC.Size = usedPrintData.FontTxSz
                     For i = 0 To 3
                         mCurtainC.mYY = 0.5 + 5.6 + i * mYmaxA4 / 4
@@ -230,8 +224,7 @@ Partial Public Module veltazo_bridgeCommon
                                 If iCount <= iDealsToPrint Then
                                     mCurtainC.mTxt = mCards(cRow, j,
                                                                            iCount + iDealsToPrintBeg - 1)
-                                    b = False
-                                    myOK = myWrite(mCurtainC, b)
+                                    myOK = myWrite(mCurtainC, False)
                                 End If
                             Next cRow
 
@@ -249,26 +242,23 @@ Partial Public Module veltazo_bridgeCommon
                 mCurtainC.mXX = mXmaxA4 / 4 - 0.2
                 mCurtainC.mYY = 6.83254445
 
-                b = False
-                myOK = myWrite(mCurtainC, b)
+                myOK = myWrite(mCurtainC, False)
                 mCurtainC.mTxt = "   Lars P Holm"
                 mCurtainC.Type = 2
                 mCurtainC.bolD = False
-                b = False
-                myOK = myWrite(mCurtainC, b)
+                myOK = myWrite(mCurtainC, False)
 
                 mCurtainC.mXX = mXmaxA4 / 2 - 0.2
                 ' The printed version is Major.Minor.Revision, without the Build number.
                 mIn = FileCommon & " Generated by HandPrint version " & My.Application.Info.Version.Major & "." &
                     My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Revision
                 mCurtainC.mTxt = cvAsciiToPsNotation(mIn)
-                b = False
-                myOK = myWrite(mCurtainC, b)
+                myOK = myWrite(mCurtainC, False)
 
                 mM = "showpage "
                 myOK = MyPrintOut(mM, myHdl)
-            Next n
-        Next aa
+            Next iSide
+        Next iSheet
 
         myOK = myFooter(myHdl, False)
         FileClose(myHdl)
@@ -283,7 +273,6 @@ Partial Public Module veltazo_bridgeCommon
             Return fGenerateCurtainStart
         End If
         myroutine2 = "fgeneratecurtainstart"
-        b = True
         bOK = fRunGS64(ps_FileCurtain, pdfFileCurtain)
 
         Debug.WriteLineIf(dbg, "after call to fRunGS64 '" & ps_FileCurtain & "' " & bOK.ToString())
@@ -314,7 +303,6 @@ Partial Public Module veltazo_bridgeCommon
             If dbg Then
                 Debug.WriteLine(pdfFileCurtain)
             End If
-            b = True
             bOK = fLaunchAssociatedFile(pdfFileCurtain, False, False)
 
         Else

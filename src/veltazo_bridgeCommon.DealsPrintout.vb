@@ -25,15 +25,15 @@ Partial Public Module veltazo_bridgeCommon
         Dim bVuln As Boolean
         Dim nTy As New TextModel
         Dim mBOk As Boolean
-        Dim mTemp As String = ""
-        Dim myLogoString As String
+        Dim sImageCode As String = ""
+        Dim sHeaderText As String
         Dim sExecStr1 As String, sExecStr2 As String, sExecStr3 As String, sExecStr4 As String, sExecStr5 As String
-        Dim sDbgStr As String, ext_dbg_str2 As String, sExtDbgStr1 As String
+        Dim sOut As String, ext_dbg_str2 As String, sExtDbgStr1 As String
         Dim sNone As String = ""
         Dim iIndex As Integer
         Dim i1 As Integer
         Dim i0 As Integer
-        Dim iRowIndex As Integer
+        Dim iCell As Integer
         Dim myShow As Boolean
 
         On Error GoTo EndErr
@@ -268,8 +268,8 @@ Partial Public Module veltazo_bridgeCommon
         '
         myRoutine = "fgeneratedealsprintout 1"
         Debug.WriteLineIf(myShow, myRoutine)
-        ' This is forced on, so a logo is always looked for. If none is found, mTemp stays empty
-        ' and the pages get no image.
+        ' This is forced on, so a logo is always looked for. If none is found, sImageCode stays
+        ' empty and the pages get no image.
         bJPG = True
         If bJPG Then
             bHasJPG = fGetLogoFile(False)
@@ -281,7 +281,7 @@ Partial Public Module veltazo_bridgeCommon
         If bHasJPG Then
             bOK = fChangeLogoSize(False)
             sExecStr4 = "after fchangelogosize"
-            mTemp = fReadImageCode(False)
+            sImageCode = fReadImageCode(False)
         End If
         '
         sExecStr4 = "after fReadImageCode"
@@ -305,13 +305,13 @@ Partial Public Module veltazo_bridgeCommon
         sExecStr4 = "before Open ps_FileDeals FILE= " & ps_FileDeals
         Debug.WriteLineIf(myShow, sExecStr4)
         FileOpen(myHdl, ps_FileDeals, OpenMode.Output)
-        myLogoString = "Deal print program,"
-        myLogoString = myLogoString & "Programmed by RalneTra,"
-        myLogoString = myLogoString & Now() & ","
-        myLogoString = myLogoString & "Possible to use free of charge in public domain"
+        sHeaderText = "Deal print program,"
+        sHeaderText = sHeaderText & "Programmed by RalneTra,"
+        sHeaderText = sHeaderText & Now() & ","
+        sHeaderText = sHeaderText & "Possible to use free of charge in public domain"
         'ok first print out header data to notepad file
         '
-        myOK = myHeader(myHdl, False, myLogoString)
+        myOK = myHeader(myHdl, False, sHeaderText)
         myRoutine = "fGenerateDealsPrintout2"
         Debug.WriteLineIf(myShow, myRoutine)
         '
@@ -323,8 +323,8 @@ Partial Public Module veltazo_bridgeCommon
             'NewPage within the loop
             bVuln = True
             If myShow Then
-                sDbgStr = "(Starting " & i1 & " processing) msg "
-                myOK = MyPrintOut(sDbgStr, myHdl)
+                sOut = "(Starting " & i1 & " processing) msg "
+                myOK = MyPrintOut(sOut, myHdl)
             End If
             '
             If bOPTPortraitUser Then
@@ -335,13 +335,13 @@ Partial Public Module veltazo_bridgeCommon
 
             '
             mypageN = i1 + 1
-            sDbgStr = "%%Page: " & mypageN & " " & mypageN
-            myOK = MyPrintOut(sDbgStr, myHdl)
+            sOut = "%%Page: " & mypageN & " " & mypageN
+            myOK = MyPrintOut(sOut, myHdl)
             '
             'maybe a picure of the club or organization
             '
-            If mTemp <> "" Then
-                myOK = MyPrintOut(mTemp, myHdl)
+            If sImageCode <> "" Then
+                myOK = MyPrintOut(sImageCode, myHdl)
             End If
 
             'ok and now the lines
@@ -360,8 +360,8 @@ Partial Public Module veltazo_bridgeCommon
                 ' A line whose two ends coincide is skipped; the same holds for the vertical lines
                 ' below.
                 If lnP.x2R <> 0 Then
-                    sDbgStr = "newpath " & myLine(lnP) & " stroke"
-                    myOK = MyPrintOut(sDbgStr, myHdl)
+                    sOut = "newpath " & myLine(lnP) & " stroke"
+                    myOK = MyPrintOut(sOut, myHdl)
                 End If
                 myRoutine = "fGenerateDealsPrintout4"
                 Debug.WriteLineIf(myShow, myRoutine)
@@ -373,8 +373,8 @@ Partial Public Module veltazo_bridgeCommon
                 lnP.y1 = yHI(i)
                 lnP.y2R = yLO(i) - yHI(i)
                 If lnP.y2R <> 0 Then
-                    sDbgStr = "newpath " & myLine(lnP) & " stroke"
-                    myOK = MyPrintOut(sDbgStr, myHdl)
+                    sOut = "newpath " & myLine(lnP) & " stroke"
+                    myOK = MyPrintOut(sOut, myHdl)
                 End If
                 myRoutine = "fGenerateDealsPrintout5"
                 Debug.WriteLineIf(myShow, myRoutine)
@@ -396,21 +396,21 @@ Partial Public Module veltazo_bridgeCommon
                     ' Cells are numbered row by row from 1; with nX = 3, row k = 1 and column i =
                     ' 2 is cell 6. Cells past the number of deals on this page stay empty, so a
                     ' short last page is left partly blank.
-                    iRowIndex = 1 + k * nX + i
-                    If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                    iCell = 1 + k * nX + i
+                    If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                         ' iIndexC is the 0-based offset of the deal from the first deal printed:
                         ' the cell position plus selPerA4 for each earlier page. With selPerA4 =
                         ' 4, page i1 = 1 and cell 3, it is 6. The board number is iIndexC +
                         ' iDealsToPrintBeg, and the deal's slot in mCards, mHpoint and the
                         ' makeable arrays is one less than that.
-                        iIndexC = iRowIndex - 1 + i1 * usedPrintData.selPerA4
+                        iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                         '
                         '
                         For l = 0 To 3 '0,1,2,3 giving CDsH
                             If iIndexC <= iDealsToPrint Then
                                 If iBW <> -1 Then
-                                    sDbgStr = fPrintInColor(l, iBW)
-                                    myOK = MyPrintOut(sDbgStr, myHdl)
+                                    sOut = fPrintInColor(l, iBW)
+                                    myOK = MyPrintOut(sOut, myHdl)
                                 End If
                                 ' These are PostScript octal escapes: \252, \251 and \250 for l =
                                 ' 0..2 and \247 for l = 3, in the font selected by Type 3. The
@@ -459,8 +459,8 @@ Partial Public Module veltazo_bridgeCommon
                                 ' This pairs with the colour call above: -1 is sent after the
                                 ' symbols of each suit.
                                 If iBW <> -1 Then
-                                    sDbgStr = fPrintInColor(-1, iBW)
-                                    myOK = MyPrintOut(sDbgStr, myHdl)
+                                    sOut = fPrintInColor(-1, iBW)
+                                    myOK = MyPrintOut(sOut, myHdl)
                                 End If
                             End If
                         Next
@@ -479,7 +479,7 @@ Partial Public Module veltazo_bridgeCommon
             nTy.rot = 0
             nTy.center = False
             nTy.bolD = bBLDdeal
-            Debug.WriteLineIf(myShow, "iFirstdealOnPage(jPageIndex): " & CStr(iFirstDealOnPage(CInt(i1.ToString))) & "  iLastDealOnPage(jPageIndex): " & CStr(iLastDealOnPage(CInt(i1.ToString))))
+            Debug.WriteLineIf(myShow, "iFirstdealOnPage(jPageIndex): " & CStr(iFirstDealOnPage(i1)) & "  iLastDealOnPage(jPageIndex): " & CStr(iLastDealOnPage(i1)))
             Debug.WriteLineIf(myShow, "cardsindex0: " & mCards.GetUpperBound(0).ToString)
             Debug.WriteLineIf(myShow, "cardsindex1: " & mCards.GetUpperBound(1).ToString)
             Debug.WriteLineIf(myShow, "cardsindex2: " & mCards.GetUpperBound(2).ToString)
@@ -487,7 +487,7 @@ Partial Public Module veltazo_bridgeCommon
                 For i = 0 To nX - 1
                     iFArrayIx = k * nX + i + 1
                     If iFArrayIx <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
-                        iIndexC = CInt((iFArrayIx - 1 + i1 * usedPrintData.selPerA4))
+                        iIndexC = iFArrayIx - 1 + i1 * usedPrintData.selPerA4
                         '
                         For l = 0 To 3 ' CDsH
                             If iIndexC <= iDealsToPrint Then
@@ -558,11 +558,11 @@ Partial Public Module veltazo_bridgeCommon
                 nTy.bolD = False
                 For k = 0 To nY - 1
                     For i = 0 To nX - 1
-                        iRowIndex = 1 + k * nX + i
-                        If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                        iCell = 1 + k * nX + i
+                        If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                            iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             For l = 0 To 3 '0,1,2,3 giving CDsH
@@ -605,15 +605,15 @@ Partial Public Module veltazo_bridgeCommon
                 nTy.center = True
                 For k = 0 To nY - 1
                     For i = 0 To nX - 1
-                        iRowIndex = 1 + k * nX + i
-                        If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                        iCell = 1 + k * nX + i
+                        If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                             '
                             '
-                            iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                            iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                             '
                             '
                             sExecStr5 = "before test makeabledataexists"
-                            If iIndexC <= iDealsToPrint And bMakeableDataExists(CInt(iIndexC - 1 + iDealsToPrintBeg)) Then
+                            If iIndexC <= iDealsToPrint And bMakeableDataExists(iIndexC - 1 + iDealsToPrintBeg) Then
                                 '** bmakeabledataexists means that the band gave some data to crunch
                                 sExecStr5 = "after test makeabledataexists"
                                 nTy.center = True
@@ -671,7 +671,7 @@ Partial Public Module veltazo_bridgeCommon
                                 For l = 4 To 5
                                     nTy.mXX = mLeftM + i * usedPrintData.SizeX + usedPrintData.OpointXcent
                                     nTy.mYY = A4hight - mUpperM + k * usedPrintData.SizeY + ((l * 3 / 5) + 1) * usedPrintData.RowStep + usedPrintData.Margin - usedPrintData.MpointYoffs
-                                    sExecStr3 = sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim
+                                    sExecStr3 = sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim
                                     If sExecStr3 <> sNotCalculated Then
                                         ' An optimum that is not calculated or is "?" prints
                                         ' nothing, neither label nor value.
@@ -699,19 +699,19 @@ Partial Public Module veltazo_bridgeCommon
                                 ' An optimum of "?" forces "0", and "0" is never printed, so such
                                 ' a deal shows no trick counts. A real count of 0 is not printed
                                 ' either.
-                                If sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim = "?" Then
+                                If sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim = "?" Then
                                     nTy.mTxt = "0"
                                 Else
-                                    nTy.mTxt = CStr(iAmaxSCns(CInt(iIndexC - 1 + iDealsToPrintBeg))).Trim
+                                    nTy.mTxt = CStr(iAmaxSCns(iIndexC - 1 + iDealsToPrintBeg)).Trim
                                 End If
                                 If nTy.mTxt <> "0" Then
                                     myOK = myWriteR(nTy, 0) 'to right
                                 End If
                                 nTy.mYY = A4hight - mUpperM + k * usedPrintData.SizeY + ((l - 1) * 3 / 5 + 9) * usedPrintData.RowStep + usedPrintData.Margin - usedPrintData.MpointYoffs
-                                If sOptimum(CInt(iIndexC - 1 + iDealsToPrintBeg)).Trim = "?" Then
+                                If sOptimum(iIndexC - 1 + iDealsToPrintBeg).Trim = "?" Then
                                     nTy.mTxt = "0"
                                 Else
-                                    nTy.mTxt = CStr(iAmaxSCew(CInt(iIndexC - 1 + iDealsToPrintBeg))).Trim
+                                    nTy.mTxt = CStr(iAmaxSCew(iIndexC - 1 + iDealsToPrintBeg)).Trim
                                 End If
                                 If nTy.mTxt <> "0" Then
                                     myOK = myWriteR(nTy, 0) 'to right
@@ -732,11 +732,11 @@ Partial Public Module veltazo_bridgeCommon
             nTy.center = False
             For k = 0 To nY - 1
                 For i = 0 To nX - 1
-                    iRowIndex = 1 + k * nX + i
-                    If iRowIndex <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
+                    iCell = 1 + k * nX + i
+                    If iCell <= 1 + iLastDealOnPage(i1) - iFirstDealOnPage(i1) Then
                         '
                         '
-                        iIndexC = CInt(iRowIndex - 1 + i1 * usedPrintData.selPerA4)
+                        iIndexC = iCell - 1 + i1 * usedPrintData.selPerA4
                         '
                         '
                         If iIndexC <= iDealsToPrint Then
@@ -802,8 +802,8 @@ Partial Public Module veltazo_bridgeCommon
             nTy.mYY = A4hight - mUpperM + iCopyRightPlace * usedPrintData.SizeY
             sExecStr1 = "before real textcopyight"
             myOK = myWrite(nTy, False)
-            sDbgStr = "    RalneTra " & "  " & FileCommon & " Generated by HandPrint version " & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Revision
-            nTy.mTxt = cvAsciiToPsNotation(sDbgStr)
+            sOut = "    RalneTra " & "  " & FileCommon & " Generated by HandPrint version " & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Revision
+            nTy.mTxt = cvAsciiToPsNotation(sOut)
             nTy.Type = 2
             nTy.bolD = False
             myOK = myWrite(nTy, False)
@@ -865,12 +865,12 @@ Partial Public Module veltazo_bridgeCommon
             sExecStr2 = "before eject page"
             '
             If myShow Then
-                sDbgStr = "(After all page data) msg "
-                myOK = MyPrintOut(sDbgStr, myHdl)
+                sOut = "(After all page data) msg "
+                myOK = MyPrintOut(sOut, myHdl)
             End If
             '
-            sDbgStr = "showpage "
-            myOK = MyPrintOut(sDbgStr, myHdl)
+            sOut = "showpage "
+            myOK = MyPrintOut(sOut, myHdl)
             '
         Next
         '
@@ -917,15 +917,15 @@ Partial Public Module veltazo_bridgeCommon
             ' four suit holdings joined by dots, and hands are separated by spaces; the trailing
             ' space is trimmed. Holdings go out in suit index order 0..3, and PBN lists spades
             ' first.
-            sDbgStr = "N:"
+            sOut = "N:"
             For iHandNo = 0 To 3
                 For iIndex = 0 To 3
-                    sDbgStr = sDbgStr & mCards(iIndex, iHandNo, i0)
-                    If iIndex <> 3 Then sDbgStr = sDbgStr & "."
-                    If iIndex = 3 Then sDbgStr = sDbgStr & " "
+                    sOut = sOut & mCards(iIndex, iHandNo, i0)
+                    If iIndex <> 3 Then sOut = sOut & "."
+                    If iIndex = 3 Then sOut = sOut & " "
                 Next
             Next
-            nPBNty.PBNdeal = sDbgStr.Trim
+            nPBNty.PBNdeal = sOut.Trim
             nPBNty.PBNboard = CStr(1 + i0)
             bOK = mySetPBNclsData(0)
             ' Cleared after every board so no field carries over to the next board.
