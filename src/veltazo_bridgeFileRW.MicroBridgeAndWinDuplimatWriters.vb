@@ -382,7 +382,7 @@ EXIT_FUNC:
         PrintLine(myFileNum, "All copies=1")
 
         FileClose(myFileNum)
-        Return nPBNco.Count
+        Return CShort(nPBNco.Count)
     End Function
 
 End Module
