@@ -7,7 +7,7 @@ Partial Class FNotResponding
         MyBase.New()
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        Form_Initialize_Renamed()
+        Form_Initialize()
     End Sub
 
     'Form overrides dispose to clean up the component list.

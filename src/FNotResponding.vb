@@ -63,7 +63,7 @@ Public Class FNotResponding
         veltazoMain.bOK = fGetHelp(sHtmlHelp, sPdfHelp)
     End Sub
 
-    Private Sub Form_Initialize_Renamed()
+    Private Sub Form_Initialize()
         m_Wait = 10 '5 is too short, 10 mostly OK
     End Sub
 

@@ -990,11 +990,11 @@ Out:
     ''' <summary>
     ''' New instances create missing keys on write by default.
     ''' </summary>
-    Private Sub Class_Initialize_Renamed()
+    Private Sub Class_Initialize()
         createNoExists = True
     End Sub
 
     Public Sub New()
-        Class_Initialize_Renamed()
+        Class_Initialize()
     End Sub
 End Class
